@@ -1,0 +1,57 @@
+Partial Class OnePageConfig
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents UnitLabel As System.Windows.Forms.Label
+    Friend WithEvents SelectFreqCombo As System.Windows.Forms.ComboBox
+    Public WithEvents SelectFreqTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents LoadButton As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents LoadMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents SLP_USB_PI As System.Windows.Forms.Button
+    Friend WithEvents SLP_USB_FT As System.Windows.Forms.Button
+    Public WithEvents VoltageLabel As System.Windows.Forms.Label
+    Friend WithEvents VoltageTextBox As System.Windows.Forms.TextBox
+    Public WithEvents QtyText As System.Windows.Forms.TextBox
+    Public WithEvents QtyCheck As System.Windows.Forms.CheckBox
+    Public WithEvents MaskText As System.Windows.Forms.TextBox
+    Public WithEvents IDCheck As System.Windows.Forms.CheckBox
+    Public WithEvents OutFileButton As System.Windows.Forms.Button
+    Public WithEvents VerifyButton As System.Windows.Forms.Button
+    Public WithEvents ProductInfoButton As System.Windows.Forms.Button
+    Public WithEvents CustomerInfoButton As System.Windows.Forms.Button
+    Public WithEvents EraseButton As System.Windows.Forms.Button
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents SaveFolderDialog As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents Config2_Button As System.Windows.Forms.Button
+    Friend WithEvents MessagePanel As System.Windows.Forms.Panel
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents OwTmpCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents UFFFFFFFF_CheckBox As System.Windows.Forms.CheckBox
+    Public WithEvents Text5 As System.Windows.Forms.TextBox
+    Friend WithEvents TrimOWCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents OnSiteTrimRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents FactTrimRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents ToolSButton As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents DownloadRecord As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OperatingModeButton1 As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents SoftwareDevelopmentToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProductionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveButton2 As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents ProjectFileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProductionFileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UserManualA As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SupplementA As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FirmwareFileInformationTS As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExtractFirmwareFileTS As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProgFillRstRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents DataFillRstRadio As System.Windows.Forms.RadioButton
+    Public WithEvents Button3 As System.Windows.Forms.Button
+    Public WithEvents ReadButton As System.Windows.Forms.Button
+    Public WithEvents VerifyProgImage As System.Windows.Forms.Button
+    Friend WithEvents DebugButton As System.Windows.Forms.Button
+End Class

@@ -1,0 +1,916 @@
+Imports System.IO
+Imports System.Drawing.Printing
+
+Partial Public Class OnePageConfig
+    Inherits System.Windows.Forms.Form
+
+
+    Private Sub Import_DCMP_File(ByVal sFileName As String, ByVal iMode As Integer)
+        Dim RetPath_OnePageConfig As String = ""
+        Dim Account As String = frm_login.SelectAccountName()
+
+        ' Any runtime error in extraction or project load lands at ErrHand and shows one generic
+        ' message.
+        On Error GoTo ErrHand
+        ' An empty file name returns before anything on the form changes.
+        If sFileName = "" Then Return
+
+        ' Only mode 1 does any work; 2 and every other value fall through.
+        Select Case iMode
+            Case 1
+                If Extract_DCMP_File(sFileName, RetPath_OnePageConfig) Then
+                    ' The extract menu item is shown only for these two account names and hidden
+                    ' for all others.
+                    If Account = "Test version! not MP" Or Account = "Evririx" Then
+                        ExtractFirmwareFileTS.Visible = True
+                    Else
+                        ExtractFirmwareFileTS.Visible = False
+                    End If
+                    ' Misc_B runs after LoadProject, so its settings reads and the trimming UI
+                    ' reset come last.
+                    LoadProject(RetPath_OnePageConfig)
+                    Misc_B()
+                End If
+            Case 2
+        End Select
+
+        ' Keeps the normal path from falling into the error handler.
+        Exit Sub
+ErrHand:
+        MsgBox("Unexpected Error! (0x8000)")
+    End Sub
+
+    'Link to Message File
+    Private Sub DownloadRecord_Click(sender As Object, e As EventArgs) Handles DownloadRecord.Click
+        Dim Path As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        Path = System.IO.Path.Combine(Path, "Evririx")
+        Path = System.IO.Path.Combine(Path, "SLP")
+        Path = System.IO.Path.Combine(Path, "Log")
+        Dim CurrentYear As String = CStr(System.DateTime.Today.Year)
+        ' The last folder is the four-digit current year. explorer's /select highlights that
+        ' folder inside Log.
+        Path = System.IO.Path.Combine(Path, CurrentYear)
+        Run_Process("explorer.exe", " /select," & Path, False)
+    End Sub
+
+    Private Sub UserManualA_Click(sender As Object, e As EventArgs) Handles UserManualA.Click
+        Run_Process("https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual.htm", "", False)
+    End Sub
+
+    Private Sub SupplementA_Click(sender As Object, e As EventArgs) Handles SupplementA.Click
+        Run_Process("https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual_Supplementary.htm", "", False)
+    End Sub
+
+    Private Sub FirmwareFileInformationTS_Click(sender As Object, e As EventArgs) Handles FirmwareFileInformationTS.Click
+        File_Inform.ShowDialog()
+    End Sub
+
+    Private Sub ExtractFirmwareFileTS_Click(sender As Object, e As EventArgs) Handles ExtractFirmwareFileTS.Click
+        Dim Ext As String = "*.dcx"
+        Dim Path As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        Path = System.IO.Path.Combine(Path, "Evririx")
+        Path = System.IO.Path.Combine(Path, "SLP")
+        Path = System.IO.Path.Combine(Path, "TempC")
+
+        ' GetFiles throws DirectoryNotFoundException if TempC does not exist.
+        Dim MyFiles As String() = Directory.GetFiles(Path, Ext)
+        ' With no .dcx file nothing opens. Otherwise only the first match is selected, and
+        ' GetFiles does not guarantee order.
+        If MyFiles.Length = 0 Then Return
+        Run_Process("explorer.exe", " /select," & MyFiles(0), False)
+    End Sub
+
+    Private Sub ProductionToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ProductionToolStripMenuItem.Click
+        ' The mode is set first so ExitProgram and ProductionMode_Init run with iOperatingMode 2
+        ' and the production title.
+        OperatingMode(2)
+        ExitProgram(2)
+        ProductionMode_Init()
+    End Sub
+
+    Private Sub ProductionMode_Init()
+        SourceFileType = True
+
+        ' The template from the program folder is loaded before SETTINGS.TXT, so the settings
+        ' reads come after the template values.
+        Dim InternalTemplateFin As String = Path.Combine(My.Application.Info.DirectoryPath, "SETTINGS-TEMPLATE.TXT")
+        ImportPrjStatus = LoadP2_Rev5_0_0(InternalTemplateFin)
+
+        GetSettingsB("SETTINGS.TXT", True)
+        GetSettingsC("SETTINGS.TXT")
+        Tot_Dev = FindSelectOrClear(NumSLPortCombo, Tot_Dev, "-Please Select-")
+
+        Set_Trimming_UI(Me.FactTrimRadio, Me.OnSiteTrimRadio, Me.TrimOWCheck, 0)
+
+    End Sub
+
+    ''' <summary>
+    ''' Values other than 1 or 2 change nothing. Mode 2 leaves the extract item's visibility as
+    ''' Import_DCMP_File last set it.
+    ''' </summary>
+    Private Sub OperatingMode(ByVal iMode As Integer)
+        Dim Temp3 As String = ""
+
+        If iMode = 1 Then
+            'Software Development Mode
+            iOperatingMode = 1
+            SaveButton2.Enabled = True
+            SelectDeviceBox.Enabled = True
+            SelectFreqBox.Enabled = True
+            SoftwareDevelopmentToolStripMenuItem.Checked = True
+            ProductionToolStripMenuItem.Checked = False
+            Title_OperatingMode = " [Software Development]"
+            ExtractFirmwareFileTS.Visible = False
+            Clean_TempC(Temp3)
+        ElseIf iMode = 2 Then
+            'Production Mode
+            iOperatingMode = 2
+            SaveButton2.Enabled = False
+            SelectDeviceBox.Enabled = False
+            SelectFreqBox.Enabled = False
+            SoftwareDevelopmentToolStripMenuItem.Checked = False
+            ProductionToolStripMenuItem.Checked = True
+            Title_OperatingMode = " [Production]"
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Only mode 2 disables; Mode_Flash_Size2 re-enables unconditionally. The other Mode_ pairs
+    ''' below follow the same rule.
+    ''' </summary>
+    Private Sub Mode_Flash_Size(ByVal iMode As Integer)
+        If iMode = 2 Then
+            SelectProgSizeCombo.Enabled = False
+            ProgSizeLabel.Enabled = False
+        End If
+    End Sub
+
+    Private Sub Mode_Flash_Size2()
+        SelectProgSizeCombo.Enabled = True
+        ProgSizeLabel.Enabled = True
+    End Sub
+
+    Private Sub Mode_ProgramFile(ByVal iMode As Integer)
+
+        If iMode = 2 Then
+            ProgFileLabel.Enabled = False
+            SelectProgFileCombo.Enabled = False
+            ProgBrowseButton.Enabled = False
+            ProgFillLabel.Enabled = False
+            ProgFill00Radio.Enabled = False
+            ProgFillFFRadio.Enabled = False
+            ProgFillRstRadio.Enabled = False
+        End If
+
+    End Sub
+
+    Private Sub Mode_ProgramFile2()
+        ProgFileLabel.Enabled = True
+        SelectProgFileCombo.Enabled = True
+        ProgBrowseButton.Enabled = True
+        ProgFillLabel.Enabled = True
+        ProgFill00Radio.Enabled = True
+        ProgFillFFRadio.Enabled = True
+        ProgFillRstRadio.Enabled = True
+    End Sub
+
+    Private Sub Mode_DataFile(ByVal iMode As Integer)
+
+        If iMode = 2 Then
+            DataFileLabel.Enabled = False
+            SelectDataFileCombo.Enabled = False
+            DataBrowseButton.Enabled = False
+            DataFillLabel.Enabled = False
+            DataFill00Radio.Enabled = False
+            DataFillFFRadio.Enabled = False
+            DataFillRstRadio.Enabled = False
+        End If
+
+    End Sub
+
+    Private Sub Mode_DataFile2()
+        DataFileLabel.Enabled = True
+        SelectDataFileCombo.Enabled = True
+        DataBrowseButton.Enabled = True
+        DataFillLabel.Enabled = True
+        DataFill00Radio.Enabled = True
+        DataFillFFRadio.Enabled = True
+        DataFillRstRadio.Enabled = True
+    End Sub
+
+
+    Private Sub Mode_CustFile(ByVal iMode As Integer)
+
+        If iMode = 2 Then
+            CustInfoPanel.Enabled = False
+        End If
+
+    End Sub
+
+    Private Sub Mode_CustFile2()
+        CustInfoPanel.Enabled = True
+    End Sub
+
+    Private Sub SoftwareDevelopmentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SoftwareDevelopmentToolStripMenuItem.Click
+        OperatingMode(1)
+        EnableReadOM = False
+        OnePageConfig_Load1()
+    End Sub
+
+
+    Private Sub NumSLPortCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles NumSLPortCombo.SelectedIndexChanged
+        ' Changes raised while SelectFamilyCombo_Event is False leave Tot_Dev and the status
+        ' untouched.
+        If SelectFamilyCombo_Event = True Then
+            Tot_Dev = CStr(NumSLPortCombo.SelectedItem)
+            ResetStatusA()
+        End If
+    End Sub
+
+
+    Private Sub OnePageConfig_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+
+        ' SetAccount runs only when frm_login_closed is 1 after the dialog.
+        If e.Control AndAlso e.KeyCode = Keys.L Then
+            frmLogin.ShowDialog()
+            If frm_login.frm_login_closed = 1 Then
+                SetAccount()
+            End If
+        End If
+
+        ' Ctrl+T and Ctrl+Y are exact inverses. One shows and checks GenTmpCheckBox alone, the
+        ' other the remaining two. Action5 reads all three.
+        If e.Control AndAlso e.KeyCode = Keys.T Then
+            GenTmpCheckBox.Visible = True
+            GenTmpCheckBox.Checked = True
+            OwTmpCheckBox.Visible = False
+            OwTmpCheckBox.Checked = False
+            UFFFFFFFF_CheckBox.Visible = False
+            UFFFFFFFF_CheckBox.Checked = False
+        End If
+
+        If e.Control AndAlso e.KeyCode = Keys.Y Then
+            GenTmpCheckBox.Visible = False
+            GenTmpCheckBox.Checked = False
+            OwTmpCheckBox.Visible = True
+            OwTmpCheckBox.Checked = True
+            UFFFFFFFF_CheckBox.Visible = True
+            UFFFFFFFF_CheckBox.Checked = True
+        End If
+
+        If e.Control AndAlso e.KeyCode = Keys.K Then
+        End If
+    End Sub
+
+    Private Sub BuzzerCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles BuzzerCheckBox.CheckedChanged
+        ' Stored as the string "True" or "False".
+        Buzzer_Val = CStr(BuzzerCheckBox.Checked)
+        ResetStatusA()
+    End Sub
+
+    Private Sub ProgramICCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles ProgramICCheckBox.CheckedChanged
+        IC_Program = CStr(ProgramICCheckBox.Checked)
+        ResetStatusA()
+    End Sub
+
+    Private Sub TrimOWCheck_CheckedChanged(sender As Object, e As EventArgs) Handles TrimOWCheck.CheckedChanged
+        If Me.TrimOWCheck.Checked = True Then
+            TrimOE_Enable = True
+        Else
+            TrimOE_Enable = False
+        End If
+    End Sub
+
+    Private Sub FactTrimRadio_CheckedChanged(sender As Object, e As EventArgs) Handles FactTrimRadio.CheckedChanged
+        ' CheckedChanged fires on both check and uncheck, so Trim_Method tracks FactTrimRadio
+        ' whichever radio is clicked.
+        Trim_Method = CStr(Me.FactTrimRadio.Checked)
+    End Sub
+
+    Private Sub AboutButton_Click(sender As Object, e As EventArgs) Handles AboutButton.Click
+        frmAbout.ShowDialog()
+    End Sub
+
+    ''' <summary>
+    ''' Same as ResetStatusB but also rebuilds the window title from its three parts.
+    ''' </summary>
+    Private Sub ResetStatusA()
+        AutoRichTextBox1.Clear()
+        ProgressBar.ForeColor = Color.Blue
+        ProgressBar.Value = 0
+        StatusLabel.Text = "Ready"
+        Me.Text = MainTitle & Title_OperatingMode & SubTitle
+    End Sub
+
+
+    Private Sub ResetStatusB()
+        AutoRichTextBox1.Clear()
+        ProgressBar.ForeColor = Color.Blue
+        ProgressBar.Value = 0
+        StatusLabel.Text = "Ready"
+    End Sub
+
+    ''' <summary>
+    ''' Device families not listed here keep the radios' current enabled state.
+    ''' </summary>
+    Private Sub ResetSatatusC()
+        'Declare Family
+        Dim TempDeviceFamily As String = Launch_Wizard.NowSelectWhichFamily
+        Dim TempDevice As String = Launch_Wizard.NowSelectWhichDevice
+        Dim TempPartNo As String = Launch_Wizard.NowSelectWhichPartNo2
+
+
+        If TempDeviceFamily = "DC6288" Then
+
+            If TempDevice = "DC6288FT" Or TempDevice = "DC6288FO" Then
+                ProgFillRstRadio.Enabled = True
+                DataFillRstRadio.Enabled = True
+            Else
+                ProgFillRstRadio.Enabled = False
+                DataFillRstRadio.Enabled = False
+            End If
+        ElseIf TempDeviceFamily = "DC6388" Then
+
+            If TempDevice = "DC6388FD" Then
+                ProgFillRstRadio.Enabled = True
+                DataFillRstRadio.Enabled = True
+            Else
+                ProgFillRstRadio.Enabled = False
+                DataFillRstRadio.Enabled = False
+            End If
+
+        ElseIf TempDeviceFamily = "DC6688" Then
+            If TempDevice = "DC6688BT" Then
+                ProgFillRstRadio.Enabled = True
+                DataFillRstRadio.Enabled = True
+            ElseIf TempDevice = "DC6688FLT" Then
+                ProgFillRstRadio.Enabled = True
+                DataFillRstRadio.Enabled = True
+            ElseIf TempDevice = "DC6688FST" Or TempDevice = "DC6688F2SPN" Or TempDevice = "DC6688F2STR" Or TempDevice = "DC6688F2SER" Then
+                ProgFillRstRadio.Enabled = True
+                DataFillRstRadio.Enabled = False
+
+            Else
+                ProgFillRstRadio.Enabled = False
+                DataFillRstRadio.Enabled = False
+            End If
+
+
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Watches the whole folder for every file with the same extension, so DetectFile_Changed must
+    ''' compare full paths. Each call adds another Changed handler, so calling this twice on one
+    ''' watcher shows every message twice.
+    ''' </summary>
+    Private Sub DetectFileChangeA(ByRef fwatcher As FileSystemWatcher, ByVal FileName As String)
+
+        fwatcher.Path = GetFilepath(FileName)
+        fwatcher.Filter = "*" & GetFileExt(FileName)
+
+        fwatcher.NotifyFilter = (NotifyFilters.FileName Or NotifyFilters.LastWrite)
+        AddHandler fwatcher.Changed, AddressOf DetectFile_Changed
+        fwatcher.EnableRaisingEvents = True
+
+
+    End Sub
+
+
+    ''' <summary>
+    ''' A single save can raise Changed more than once, so the same message may appear repeatedly.
+    ''' </summary>
+    Private Sub DetectFile_Changed(sender As Object, e As FileSystemEventArgs)
+        '-------------- Program
+        If e.FullPath = Launch_Wizard.NowSelectedFileNameProgram Then
+            DisplayErrMessage(ShowMsgMode, "Program File is changed!", sFile_SYS, ErrLineNo, 0, "Checking Config...")
+        End If
+        '-------------- Data
+        If e.FullPath = Launch_Wizard.NowSelectedFileNameData Then
+            DisplayErrMessage(ShowMsgMode, "Data File is changed!", sFile_SYS, ErrLineNo, 0, "Checking Config...")
+        End If
+        '-------------- CustomInfo
+        If e.FullPath = Launch_Wizard.NowSelectedFileNameCustom Then
+            DisplayErrMessage(ShowMsgMode, "Custom Info is changed!", sFile_SYS, ErrLineNo, 0, "Checking Config...")
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Unknown codes give empty Device and PartNo. Two codes map to the same device with different
+    ''' part numbers.
+    ''' </summary>
+    Private Sub MapDS_Device_PartNo2(ByRef bA As Byte, ByRef Device As String, ByRef PartNo As String)
+
+        Select Case bA
+            Case &H25
+                Device = "DC6288FT"
+                PartNo = "DC6288FT32"
+            Case &H22
+                Device = "DC6688BT"
+                PartNo = "DC6688BT96UZ"
+            Case &H1D
+                Device = "DC6688BT"
+                PartNo = "DC6688BT32UL"
+            Case &H20
+                Device = "DC6688F2SPN"
+                PartNo = "DC6688F2SPN/K"
+            Case &H1F
+                Device = "DC6688FST"
+                PartNo = "DC6688F30ST/STT/STE"
+            Case Else
+                Device = ""
+                PartNo = ""
+        End Select
+
+
+    End Sub
+
+    Private Sub Misc_B()
+        GetSettingsB("SETTINGS.TXT", False)
+        GetSettingsC("SETTINGS.TXT")
+        RstDeviceNo()
+        Set_Trimming_UI(Me.FactTrimRadio, Me.OnSiteTrimRadio, Me.TrimOWCheck, 1)
+    End Sub
+
+    Private Sub LoadProgQty_Cmd()
+        Dim gv As String = SLPQ_Qty
+
+        ' An empty quantity leaves QtyCheck and QtyText unchanged.
+        If gv = "" Then Return
+
+        QtyCheck.Checked = True
+        QtyText.Text = SLPQ_Qty
+
+    End Sub
+
+    Private Sub SetAccount()
+        Dim Account As String = frm_login.SelectAccountName()
+
+        ' OnePageConfig_Load2 runs before the title and layout are set, so the account-specific
+        ' settings below come after it.
+        OnePageConfig_Load2()
+
+        ' /P ignores the account. /EMT only appends it to the title. Other modes pick the layout
+        ' from the account, and unknown names get the default layout.
+        If UI_Mode(0) = "/P" Then
+            MainTitle = ""
+            Title_OperatingMode = ""
+            SubTitle = "Download to Emulator"
+            Me.Text = MainTitle & Title_OperatingMode & SubTitle
+        ElseIf UI_Mode(0) = "/EMT" Then
+            MainTitle = ""
+            Title_OperatingMode = ""
+            SubTitle = "Programming Settings"
+
+            If Account = "" Then
+            Else
+                SubTitle = SubTitle & " - " & Account
+            End If
+
+            Me.Text = MainTitle & Title_OperatingMode & SubTitle
+            Environment_Default()
+        Else
+            If Account = "" Then
+                ' With no account selected, only login account "develop" gets the test subtitle.
+                If frm_login.Account = "develop" Then
+                    SubTitle = " - Test version! not MP"
+                Else
+                    SubTitle = ""
+                End If
+
+                Me.Text = MainTitle & Title_OperatingMode & SubTitle
+                Environment_Default()
+            Else
+                SubTitle = " - " & Account
+                Me.Text = MainTitle & Title_OperatingMode & SubTitle
+                If Account = "Test version! not MP" Or Account = "Evririx" Then
+                    Environment_DC()
+                ElseIf Account = "Dalrodex" Then
+                    Environment_DALRODEX()
+                ElseIf Account = "Macro" Then
+                    Environment_MACRO()
+                ElseIf Account = "Factory Test" Then
+                    Environment_TB()
+                ElseIf Account = "Ixnonia" Then
+                    Environment_EDP_Verify()
+                Else
+                    Environment_Default()
+                End If
+
+            End If
+        End If
+
+    End Sub
+
+    Private Sub Environment_DC()
+        Dim MySize As New Point(900, 424)
+        ' Width is GroupBox1's right edge plus SelectDeviceBox's left offset, giving equal side
+        ' margins; height is kept. Example: GroupBox1 at X 400 with width 450 and SelectDeviceBox
+        ' at X 12 gives 862.
+        MySize.X = GroupBox1.Location.X + GroupBox1.Size.Width + SelectDeviceBox.Location.X
+        MySize.Y = Me.Height
+
+        ' /SLPX keeps the current window size.
+        If UI_Mode(0) = "/SLPX" Then
+        Else
+            Me.Size = MySize
+        End If
+
+
+        SLP_USB_PI.Visible = True
+        SLP_USB_FT.Visible = True
+
+        GenTmpCheckBox.Visible = True
+        GenTmpCheckBox.Checked = False
+
+        VerifyButton.Visible = True
+        ReadButton.Visible = True
+        Product_Additional_OptionB()
+
+
+        RstMiscBox()
+
+    End Sub
+
+    Private Sub Environment_SLP_API()
+        Dim MySize As New Point(900, 424)
+
+        ' Equal minimum and maximum size fix the window at 900 x 424.
+        Me.MaximumSize = MySize
+        Me.MinimumSize = MySize
+        MenuBar.Enabled = False
+
+
+    End Sub
+
+    Private Sub Environment_EDP_Verify()
+        Dim MySize As New Point(900, 424)
+        MySize.X = GroupBox1.Location.X + GroupBox1.Size.Width + SelectDeviceBox.Location.X
+        MySize.Y = Me.Height
+        Me.Size = MySize
+
+        SLP_USB_PI.Visible = False
+        SLP_USB_FT.Visible = False
+
+
+        GenTmpCheckBox.Visible = False
+        GenTmpCheckBox.Checked = False
+
+        VerifyButton.Visible = True
+        CtrlSet_4()
+
+    End Sub
+    Private Sub Environment_TB()
+        Dim MySize As New Point(900, 424)
+        MySize.X = GroupBox1.Location.X + GroupBox1.Size.Width + SelectDeviceBox.Location.X
+        MySize.Y = Me.Height
+        Me.Size = MySize
+
+        SLP_USB_PI.Visible = False
+        SLP_USB_FT.Visible = True
+
+
+        GenTmpCheckBox.Visible = False
+        GenTmpCheckBox.Checked = False
+
+        VerifyButton.Visible = False
+        CtrlSet_4()
+    End Sub
+
+    Private Sub Environment_DALRODEX()
+        Dim MySize As New Point(900, 424)
+        MySize.X = GroupBox1.Location.X + GroupBox1.Size.Width + SelectDeviceBox.Location.X
+        MySize.Y = Me.Height
+        Me.Size = MySize
+
+
+        SLP_USB_PI.Visible = True
+        SLP_USB_FT.Visible = False
+
+        GenTmpCheckBox.Visible = False
+        GenTmpCheckBox.Checked = False
+
+        VerifyButton.Visible = True
+        CtrlSet_2()
+
+
+    End Sub
+
+
+    Private Sub Environment_MACRO()
+        Dim MySize As New Point(900, 424)
+        MySize.X = GroupBox1.Location.X + GroupBox1.Size.Width + SelectDeviceBox.Location.X
+        MySize.Y = Me.Height
+        Me.Size = MySize
+
+
+        SLP_USB_PI.Visible = False
+        SLP_USB_FT.Visible = False
+
+        GenTmpCheckBox.Visible = False
+        GenTmpCheckBox.Checked = False
+
+        VerifyButton.Visible = False
+
+        CtrlSet_3()
+
+    End Sub
+
+
+    Private Sub Environment_Default()
+
+        SLP_USB_PI.Visible = False
+        SLP_USB_FT.Visible = False
+        GenTmpCheckBox.Visible = False
+        GenTmpCheckBox.Checked = False
+        VerifyButton.Visible = False
+        CtrlSet_4()
+
+    End Sub
+
+    Private Sub Product_Additional_OptionB()
+        Dim TempDevice As String = Launch_Wizard.NowSelectWhichDevice
+        Dim TempPartNo As String = Launch_Wizard.NowSelectWhichPartNo2
+
+        ' Button3 is shown only when all four checks pass; every other path hides it.
+        If frm_login.Account = "dcmango" Then
+            If TempDevice = "DC6688FLT" Then
+                If TempPartNo = "DC6688FL32TH" Or TempPartNo = "DC6688FL32TT" Or TempPartNo = "DC6688FL32TC" Then
+                    'Check Production Checking Board Type
+                    If Launch_Wizard.NowMSG_ISPBoard = "DC6688EDP-USB Rev2.0" Then
+                        Button3.Visible = True
+                    Else
+                        Button3.Visible = False
+                    End If
+                Else
+                    Button3.Visible = False
+                End If
+            Else
+                Button3.Visible = False
+            End If
+        Else
+            Button3.Visible = False
+        End If
+
+    End Sub
+
+    Private Sub CtrlSet_1()
+        OutFileButton.Visible = True
+        QtyCheck.Visible = True
+        QtyText.Visible = True
+        IDCheck.Visible = True
+        MaskText.Visible = True
+        VoltageLabel.Visible = True
+        VoltageTextBox.Visible = True
+        VerifyProgImage.Visible = True
+        DebugButton.Visible = False
+        Set_Text5Box(Text5, Label1)
+    End Sub
+
+    ''' <summary>
+    ''' Unlike sets 1, 4 and 5, sets 2 and 3 do not call Set_Text5Box.
+    ''' </summary>
+    Private Sub CtrlSet_2()
+        OutFileButton.Visible = True
+        QtyCheck.Visible = False
+        QtyText.Visible = False
+        IDCheck.Visible = False
+        MaskText.Visible = False
+        VoltageLabel.Visible = False
+        VoltageTextBox.Visible = False
+        VerifyProgImage.Visible = False
+        DebugButton.Visible = False
+
+    End Sub
+
+    Private Sub CtrlSet_3()
+        OutFileButton.Visible = False
+        QtyCheck.Visible = True
+        QtyText.Visible = True
+        IDCheck.Visible = False
+        MaskText.Visible = False
+        VoltageLabel.Visible = False
+        VoltageTextBox.Visible = False
+        VerifyProgImage.Visible = False
+        DebugButton.Visible = False
+
+    End Sub
+
+    Private Sub CtrlSet_4()
+        OutFileButton.Visible = False
+        QtyCheck.Visible = False
+        QtyText.Visible = False
+        IDCheck.Visible = False
+        MaskText.Visible = False
+        VoltageLabel.Visible = False
+        VoltageTextBox.Visible = False
+        VerifyProgImage.Visible = False
+        DebugButton.Visible = False
+        Set_Text5Box(Text5, Label1)
+    End Sub
+
+
+    Private Sub CtrlSet_5()
+
+        OutFileButton.Visible = False
+        QtyCheck.Visible = False
+        QtyText.Visible = False
+        IDCheck.Visible = False
+        MaskText.Visible = False
+        VoltageLabel.Visible = True
+        VoltageTextBox.Visible = True
+        VerifyProgImage.Visible = False
+        DebugButton.Visible = True
+        Set_Text5Box(Text5, Label1)
+    End Sub
+    ''' <summary>
+    ''' A compact progress-only window that stays on top.
+    ''' </summary>
+    Private Sub Environment_DN()
+        Dim MySize As New Point(185, 57)
+        MenuBar.Visible = False
+        SelectDeviceBox.Visible = False
+        ISPBoardBox.Visible = False
+        SelectFreqBox.Visible = False
+        SLBoardOption.Visible = False
+        FileBox.Visible = False
+        FirmwareInfoBox.Visible = False
+        MessagePanel.Visible = False
+        Config2_Button.Visible = False
+        ConfigButton.Visible = False
+        GroupBox1.Visible = False
+        Me.TopMost = True
+        MySize.X = 200
+        MySize.Y = 22
+        ProgressBar.Size = MySize
+
+        ProgressBar.Step = 20
+
+        ' Width is the bar plus the label plus 100; height is 32 plus the menu and status bar
+        ' heights.
+        MySize.X = ProgressBar.Width + StatusLabel.Width + 100
+        MySize.Y = 32 + MenuBar.Height + StatusBar.Height
+        Me.Size = MySize
+
+        ' Centres on the working area. Example: 1920 wide with a 500-wide form gives Left 710.
+        Me.Left = CInt((My.Computer.Screen.WorkingArea.Width - Me.Width) / 2)
+        Me.Top = CInt((My.Computer.Screen.WorkingArea.Height - Me.Height) / 2)
+
+    End Sub
+
+    Private Sub SLP_USB_PI_Click(sender As Object, e As EventArgs) Handles SLP_USB_PI.Click
+        MiscCtrlA.ShowDialog()
+    End Sub
+
+    Private Sub SLP_USB_FT_Click(sender As Object, e As EventArgs) Handles SLP_USB_FT.Click
+        Factory_Test.ShowDialog()
+    End Sub
+
+
+    ''' <summary>
+    ''' The timer is switched off first so it fires once. A zero DN_Result closes the program; any
+    ''' other value leaves the window open with the error shown.
+    ''' </summary>
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+        Timer1.Enabled = False
+        Action1(ConfigButton)
+        AllowCloseApp = True
+        If DN_Result = 0 Then
+            Application.Exit()
+        End If
+
+    End Sub
+
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+
+    End Sub
+
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
+
+    End Sub
+
+    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
+        Action_TEST()
+    End Sub
+
+    ''' <summary>
+    ''' Only development mode (iOperatingMode 1) locks the setup controls for the run and unlocks
+    ''' them afterwards. Production mode leaves them as they are. AllowCloseApp stays False until
+    ''' the end.
+    ''' </summary>
+    Private Sub Action5(ByVal WhichAction As Button)
+
+        If iOperatingMode = 1 Then
+            SelectDeviceBox.Enabled = False
+            ISPBoardBox.Enabled = False
+            SelectFreqBox.Enabled = False
+            FileBox.Enabled = False
+            SLBoardOption.Enabled = False
+            FirmwareInfoBox.Enabled = False
+            ConfigButton.Enabled = False
+            GroupBox1.Enabled = False
+
+        End If
+        AllowCloseApp = False
+        StatusLabel.Text = "Checking"
+
+        Dim TempForm As New Form
+        Dim TempTextBox As New TextBox
+        Dim SubButton As New Button
+
+        If Check_SettingsA(0) Then
+
+            ' In /SLPX mode the board name is replaced by B_SLP before the files are reloaded.
+            If UI_Mode(0) = "/SLPX" Then
+                Launch_Wizard.NowMSG_ISPBoard = B_SLP
+            End If
+            ResetStatusB()
+
+            '-------------------------- Run Project
+            StatusLabel.Text = "Reloading Files. . ."
+            ' DoEvents lets the new status text paint before the blocking reload starts.
+            Application.DoEvents()
+
+            LoadFile1()
+            ' The checkbox states are stored as the strings "True"/"False", read after LoadFile1.
+            GenTmp = CStr(GenTmpCheckBox.Checked)
+            OwTmp = CStr(OwTmpCheckBox.Checked)
+            Test_Xilinx_File = CStr(UFFFFFFFF_CheckBox.Checked)
+
+            ResetStatusB()
+            '-------------------------- Doing Run Project
+
+            StatusLabel.Text = "Running. . ."
+            Application.DoEvents()
+
+            ' Dispatch is on the button caption, so the text must be exactly "Verify" for anything
+            ' to run.
+            Select Case WhichAction.Text
+                Case "Verify"
+
+                    Action_Verify2()
+            End Select
+            ' Setting Value to 15000 requires ProgressBar.Maximum to be at least 15000; a lower
+            ' maximum throws ArgumentOutOfRangeException.
+            ProgressBar.Value = 15000
+        End If
+
+        '-------------------------------- Checking Result
+        If DN_Result = 0 Then
+            ProgressBar.ForeColor = Color.GreenYellow
+            StatusLabel.Text = "OK!"
+        Else
+            ProgressBar.ForeColor = Color.Red
+            StatusLabel.Text = "Error!"
+        End If
+
+
+
+
+
+        If iOperatingMode = 1 Then
+            SelectDeviceBox.Enabled = True
+            ISPBoardBox.Enabled = True
+            SelectFreqBox.Enabled = True
+            FileBox.Enabled = True
+            RstMiscBox()
+
+            FirmwareInfoBox.Enabled = True
+            ConfigButton.Enabled = True
+            GroupBox1.Enabled = True
+            Set_Trimming_UI(Me.FactTrimRadio, Me.OnSiteTrimRadio, Me.TrimOWCheck, 0)
+
+        End If
+        AllowCloseApp = True
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' readISP runs on a worker thread while this thread steps the bar every 100 ms. Join(100)
+    ''' returns True once the thread has ended. The loop has no timeout, so this returns only when
+    ''' readISP finishes.
+    ''' </summary>
+    Private Sub Action_Verify2()
+
+        Control.CheckForIllegalCrossThreadCalls = False
+        Dim t As New Threading.Thread(AddressOf readISP)
+
+        t.Start()
+
+        Do
+            ' PerformStep stops at Maximum, so a long read leaves the bar full rather than
+            ' overflowing.
+            ProgressBar.PerformStep()
+            If t.Join(100) Then
+                Exit Sub
+            End If
+        Loop
+
+
+
+    End Sub
+
+End Class
