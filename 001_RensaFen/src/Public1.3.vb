@@ -1,6 +1,5 @@
 Imports System.IO.Ports
 Partial Module Public1
-    Public Const Setting_BLK As Integer = &H100
 
 
     ''' <summary>
