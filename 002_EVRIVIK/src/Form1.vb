@@ -137,7 +137,11 @@ Public Class Form1
         ' While the placeholder stays selected, the selection variable keeps the "" set by the
         ' reset. The lower levels are still reset.
         If SelectFamilyCombo.SelectedItem <> "-Please Select-" Then
+            ' Mono raises SelectedIndexChanged again from inside Remove; the flag keeps that
+            ' nested call from removing another entry.
+            SelectFamilyCombo_Event = False
             SelectFamilyCombo.Items.Remove("-Please Select-")
+            SelectFamilyCombo_Event = True
             NowSelectWhichFamily = SelectFamilyCombo.SelectedItem
         End If
 
@@ -219,7 +223,11 @@ Public Class Form1
         End If
 
         If SelectDeviceCombo.SelectedItem <> "-Please Select-" Then
+            ' Mono raises SelectedIndexChanged again from inside Remove; the flag keeps that
+            ' nested call from removing another entry.
+            SelectDeviceCombo_Event = False
             SelectDeviceCombo.Items.Remove("-Please Select-")
+            SelectDeviceCombo_Event = True
             NowSelectWhichDevice = SelectDeviceCombo.SelectedItem
         End If
 
@@ -283,7 +291,11 @@ Public Class Form1
         End If
 
         If SelectPartNoCombo.SelectedItem <> "-Please Select-" Then
+            ' Mono raises SelectedIndexChanged again from inside Remove; the flag keeps that
+            ' nested call from removing another entry.
+            SelectPartNoCombo_Event = False
             SelectPartNoCombo.Items.Remove("-Please Select-")
+            SelectPartNoCombo_Event = True
             NowSelectWhichPartNo2 = SelectPartNoCombo.SelectedItem
         End If
 

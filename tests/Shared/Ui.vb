@@ -1,0 +1,58 @@
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' Runs a test on a UI thread of its own, as the program's window would run, and answers the
+''' framework's modal windows (message boxes, folder and file dialogs) the program opens, keeping
+''' the text of each message box.
+''' </summary>
+Public Module Ui
+
+    Public Messages As New List(Of String)
+    Public Answer As DialogResult = DialogResult.OK
+
+    Public Sub Run(body As Action)
+        Dim err As Exception = Nothing
+        Messages.Clear()
+        Answer = DialogResult.OK
+        Dim t As New Thread(Sub()
+                                Dim tm As New Windows.Forms.Timer With {.Interval = 50}
+                                AddHandler tm.Tick, AddressOf AnswerModal
+                                tm.Start()
+                                Try
+                                    body()
+                                Catch ex As Exception
+                                    err = ex
+                                End Try
+                                tm.Stop()
+                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                    f.Dispose()
+                                Next
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        t.Join()
+        If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
+    End Sub
+
+    Private Sub AnswerModal(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.Visible AndAlso f.Modal AndAlso f.GetType().Assembly Is GetType(Form).Assembly Then
+                Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                If text IsNot Nothing Then Messages.Add(CStr(text.GetValue(f)))
+                f.DialogResult = Answer
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Selects the entry as a user's pick would, and lets the window catch up.</summary>
+    Public Sub Pick(combo As ComboBox, entry As String)
+        combo.SelectedIndex = combo.FindStringExact(entry)
+        Application.DoEvents()
+    End Sub
+
+    Public Function Entries(combo As ComboBox) As String()
+        Return combo.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToArray()
+    End Function
+
+End Module
