@@ -1,4 +1,10 @@
 Module AutoDC6388FD32
+    Private Enum EDP_def
+        no_error = EC_OK
+    End Enum
+    ' Whether the last program attempt of P3 failed with status -252 (1) or not (0).
+    Private ComErrorFlag As Integer
+
     ''' <summary>
     ''' Reloads the selected files, then runs the sequence for the connected board. Returns the
     ''' reload error code if it is nonzero; otherwise returns AutoResult, which is 0 on success.
@@ -276,6 +282,37 @@ L0:
         AutoResult = 28
         Exit Function
     End Function
+
+    ''' <summary>
+    ''' Copies the data-file fill option from the module field into the target profile.
+    ''' </summary>
+    Private Sub Data_Fill_Old_to_New()
+        ProjectProfileTarget.eFile.eFillNotUsedByteData = FillNotUsedByteDataOld
+    End Sub
+
+    ''' <summary>
+    ''' CalculateCheckSum over StartIndex to EndIndex inclusive, plus InitValue, returned in k.
+    ''' </summary>
+    Private Sub CalculateCheckSum3V2_0(ByRef k As Long, ByRef BufferA() As Byte, ByVal StartIndex As Long, ByVal EndIndex As Long, ByVal InitValue As Long)
+        CalculateCheckSum(k, BufferA, StartIndex, EndIndex + 1)
+        k += InitValue
+    End Sub
+
+    Private Class BMDS
+        ''' <summary>
+        ''' Writes bits 8 to 31 of Value at Offset as three bytes, low byte first, so &amp;H17C0000
+        ''' gives 00 7C 01. Returns 1 without writing when the three bytes do not fit in BufferA,
+        ''' otherwise 0.
+        ''' </summary>
+        Public Shared Function offset_24_set(ByVal Offset As Integer, ByRef BufferA() As Byte, ByVal Value As Long) As Integer
+            If Offset < 0 Or Offset + 2 > UBound(BufferA) Then Return 1
+            Dim SizeByte() As Byte = BitConverter.GetBytes(Value)
+            BufferA(Offset) = SizeByte(1)
+            BufferA(Offset + 1) = SizeByte(2)
+            BufferA(Offset + 2) = SizeByte(3)
+            Return 0
+        End Function
+    End Class
 #End Region
 
 #Region "Run2_DC6388FD32_P3() Programming Chip"

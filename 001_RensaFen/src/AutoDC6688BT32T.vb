@@ -1,6 +1,7 @@
 Imports System.Threading
 
 Module AutoDC6688BT32T
+    Private Const FT_OK As Integer = EC_OK ' OpenDevice opened the board
 
 #Region "  F1: RunT_DC6688BT32T() "
     ''' <summary>

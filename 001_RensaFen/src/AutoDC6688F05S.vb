@@ -1,4 +1,8 @@
 Module AutoDC6688F05S
+    Private Const EXIT_SUCCESS As Integer = EC_OK
+    Private Const EXIT_FAILURE As Integer = 1 ' as CheckVoltageTextBox returns on failure
+    Private Const EXIT_TIMEOUT As Integer = EC_HSU_NG ' the hardware_settings call failed
+
     Function RunT_DC6688F05S(ByRef Auto_RTB As RichTextBox, VOLT_TB As TextBox, PLK_CKB As CheckBox, DEV_CBB As ComboBox, BUZ_CKB As CheckBox, ProgIC As Boolean, item As Int16) As Integer
         ' Later steps only set AutoResult on failure, so it must start as success on every run.
         AutoResult = EXIT_SUCCESS

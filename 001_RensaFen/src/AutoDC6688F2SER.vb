@@ -1,4 +1,6 @@
 Module AutoDC6688F2SER
+    Private Const ISP_SUCCESS As Integer = EC_OK
+
     Public Function RunT_DC6688F2SER(ByRef Auto_RTB As RichTextBox, ByVal VOLT_TB As TextBox, ByVal PLK_CKB As CheckBox, ByVal DLK_CKB As CheckBox, ByVal DEV_CBB As ComboBox, ByVal QTY_TB As TextBox, ByVal MSK_TB As TextBox, ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal ProgIC As Boolean, ByVal item As Short, ByRef TSPB As ToolStripProgressBar, ByRef TSL As ToolStripStatusLabel) As Integer
         Dim Loop_i As Integer
         AutoResult = ISP_SUCCESS

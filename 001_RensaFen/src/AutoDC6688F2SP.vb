@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 Module AutoDC6688F2SP
+    Private Const Err_No_Error As Integer = EC_OK
     ''' <summary>
     ''' Reloads the selected files, then runs the sequence that matches the board. Returns
     ''' AutoResult, or the reload code when reloading fails.
@@ -185,7 +186,7 @@ Module AutoDC6688F2SP
 
             From = &H10
             TO_ = 2000
-            F = Data_Program_Size(From, TO_)
+            Data_Program_Size(From, TO_)
 
             PROG_PinLocation()
 

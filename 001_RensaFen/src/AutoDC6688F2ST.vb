@@ -1,4 +1,8 @@
 Module AutoDC6688F2ST
+    ' Option_1 of CalculateCheckSumByDevice: 2 computes the checksums of the selected device.
+    Private Enum Device
+        DC6688F2ST = 2
+    End Enum
 
 
     Public Function RunT_DC6688F2ST(ByRef Auto_RTB As RichTextBox, ByVal VOLT_TB As System.Windows.Forms.TextBox, ByVal PLK_CKB As CheckBox, ByVal DLK_CKB As CheckBox, ByVal DEV_CBB As ComboBox, ByVal QTY_TB As TextBox, ByVal MSK_TB As TextBox, ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal ProgIC As Boolean, ByVal item As Short, ByRef TSPB As ToolStripProgressBar, ByRef TSL As ToolStripStatusLabel, ByVal TMPCO_TB As TextBox) As Integer

@@ -1,7 +1,4 @@
 Imports System.Threading
-Imports System.Windows.Forms.CheckBox
-Imports System.Windows.Forms.RichTextBox
-Imports System.Windows.Forms.TextBox
 
 
 Module AutoDC6688FL32TH

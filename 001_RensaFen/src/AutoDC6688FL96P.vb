@@ -835,7 +835,7 @@ L0:
             Else
                 iTemp = Select_File_1.LoadFileProgramSubProcedure2(SelectedFileNameProgram, "Program")
                 If iTemp = 0 Then
-                    iTemp = Select_File_1.LoadFileProgramSubProcedure3(SelectedFileNameProgram)
+                    Select_File_1.LoadFileProgramSubProcedure3(SelectedFileNameProgram)
                 Else
                     Return 2
                 End If
@@ -853,7 +853,7 @@ L0:
             Else
                 iTemp = Select_File_2.LoadFileDataSubProcedure2(SelectedFileNameData, "Data")
                 If iTemp = 0 Then
-                    iTemp = Select_File_2.LoadFileDataSubProcedure3(SelectedFileNameData)
+                    Select_File_2.LoadFileDataSubProcedure3(SelectedFileNameData)
                 Else
                     Return 4
                 End If

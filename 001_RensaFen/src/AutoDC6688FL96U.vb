@@ -1,4 +1,7 @@
 Module AutoDC6688FL96U
+    Private Const BufferUA_DataLen As Integer = UnitSize
+    ' Clk_Div of every OpenDevice here; 11 is the divisor the SLP program-IC steps use.
+    Private Const OW_SL_Version As UInt32 = 11
     ''' <summary>
     ''' Reloads the selected files, then runs the programming flow chosen by the board name. Reload
     ''' failures return their own code 1..5. Otherwise the result is AutoResult, which stays 0 when

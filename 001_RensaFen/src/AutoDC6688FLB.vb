@@ -1,4 +1,5 @@
 Module AutoDC6688FLB
+    Private Const NO_ERROR As Integer = EC_OK
     ''' <summary>
     ''' A reload failure returns its code (1-5) directly; otherwise the AutoResult from the run is
     ''' returned. A part number or board not listed below runs nothing and returns NO_ERROR.

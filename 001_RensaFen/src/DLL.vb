@@ -45,7 +45,7 @@ Module DLL
     ''' not. Declare uses the Winapi convention, so an argument list that disagrees with the export
     ''' corrupts the stack rather than failing cleanly.
     ''' </summary>
-    Public Declare Unicode Function hardware_settings_usb_02 Lib "PFLASH1.dll" Alias "hardware_settings_usb_02" (ByVal item As Short, ByVal BoardName As String, ByVal Timeout As Short, ByVal Flash_Chip As Short, ByVal SrcFile As String, ByVal DesFile As String, ByVal OptionA As Short) As UInt32
+    Public Declare Unicode Function hardware_settings_usb_02 Lib "PFLASH1.dll" Alias "hardware_settings_usb_02" (ByVal item As Short, ByVal BoardName As String, ByVal Timeout As Short, ByVal Flash_Chip As Short, ByVal SrcFile As String, ByVal DesFile As String, Optional ByVal OptionA As Short = 0) As UInt32
     Public Declare Unicode Function hardware_settings_usb_01 Lib "PFLASH1.dll" Alias "hardware_settings_usb_01" (ByVal item As Short, ByVal BoardName As String, ByVal Timeout As Short, ByVal Flash_Chip As Short, ByVal SrcFile As String, ByVal DesFile As String, ByVal OptionA As Short) As UInt32
     '-------DC6688FLX
     Public Declare Unicode Function hardware_settings_usb_DC6688FLX Lib "PFLASH1.dll" Alias "hardware_settings_usb_DC6688FLX" (ByVal item As Short, ByVal BoardName As String, ByVal Timeout As Short, ByVal Flash_Chip As Short, ByVal SrcFile As String, ByVal DesFile As String) As UInt32

@@ -241,7 +241,7 @@ errorhandler:
         End If
 
         'MyFile is the file to edit.  This Opens an existing file
-        FileOpen(MyFile, Filename, OpenMode.Input)
+        FileOpen(MyFile, Filename, Microsoft.VisualBasic.OpenMode.Input)
         NumberOfLines = LOF(MyFile)
         StrFile = InputString(MyFile, NumberOfLines)
 
@@ -283,7 +283,7 @@ errorhandler:
         FileClose(MyFile)
 
         'Open the temp file
-        FileOpen(TempFile, "temp.txt", OpenMode.Output)
+        FileOpen(TempFile, "temp.txt", Microsoft.VisualBasic.OpenMode.Output)
 
         'print the string to the temp file
         PrintLine(TempFile, StrBefore & Str_Renamed & StrFile)

@@ -11,6 +11,11 @@ Imports RensaFen.SelectOscFrequency
 ''' spell them identically.
 ''' </summary>
 Module ISP_Board
+    ' One flag for each board EnableISP_BOARD can offer.
+    Public ISPBOARD_DC6688SLP_USB_V3_3, ISPBOARD_DC6688EDP_USB_V3_0, ISPBOARD_FT2232D_TEST_V1_0 As Boolean
+    Public ISPBOARD_DC6688EDP_USB_V2, ISPBOARD_DC6688SLP_USB_V3_2_Dalrodex, ISPBOARD_DC6688SLP_USB_V3_2 As Boolean
+    Public ISPBOARD_DC6688SLP_USB_V3_1, ISPBOARD_DC6688SLP_USB_V3, ISPBOARD_DC6688SLP_USB_V2 As Boolean
+
     ''' <summary>
     ''' A D2XXDLL_ready of zero turns every board flag on, and any other value clears them all. With
     ''' all flags cleared, ISPBoard_FormLoad adds nothing and InitialTargetISPBoard leaves

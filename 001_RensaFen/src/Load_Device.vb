@@ -60,6 +60,14 @@ Module Load_Device
         End If
     End Sub
 
+    ''' <summary>
+    ''' The step after the part number and flash size: the expected checksums for files not chosen.
+    ''' Callers run it only once the flash size is set, which InitialChecksum parses.
+    ''' </summary>
+    Public Sub InitialOtherSteps3()
+        Call InitialChecksum()
+    End Sub
+
     Public Sub LoadDeviceNo(ByRef Dev_CBB As System.Windows.Forms.ComboBox)
         Dev_CBB.SelectedIndex = SearchListIndex(Dev_CBB, Tot_Dev)
     End Sub

@@ -122,4 +122,139 @@ Partial Public Class OnePageConfig
         SetAccount()
     End Sub
 
+    ''' <summary>
+    ''' Runs first in SetAccount, so again after each log-in. The family list is refilled every time
+    ''' (it depends on the account). The rest runs once per start-up, while EnableReadOM is set:
+    ''' a command-line mode loads the project named in UI_Mode(1) and, for the modes Action1 can
+    ''' run, starts Timer1, whose tick calls Action1(ConfigButton). A plain start reads the
+    ''' operating mode from SETTINGS.TXT, then loads the production template (mode 2) or the last
+    ''' session and file history saved by SaveSettingsA (mode 1).
+    ''' </summary>
+    Private Sub OnePageConfig_Load2()
+        Dim SettFile As String = Path.Combine(My.Application.Info.DirectoryPath, "SETTINGS.TXT")
+
+        ' Every project loader matches the stored family against this list.
+        SelectFamilyCombo_Event = False
+        SelectFamilyCombo.Items.Clear()
+        DeviceFamilyList3 = Init_DeviceFamilyList3()
+        Make_DeviceList(DeviceFamilyList3, SelectFamilyCombo)
+        NowSelectWhichFamily = FindSelectOrClear(SelectFamilyCombo, NowSelectWhichFamily, "-Please Select-")
+        Call RstDeviceCombo()
+        SelectFamilyCombo_Event = True
+
+        If Not EnableReadOM Then Exit Sub
+        EnableReadOM = False
+
+        If UI_Mode(0) <> "" Then
+            ImportPrjStatus = LoadProjectB(UI_Mode(1))
+            Call Misc_B()
+            Call SLPX_RstTrimmingOption(FactTrimRadio, OnSiteTrimRadio)
+            Call LoadProgQty_Cmd()
+            ' Only these modes have a job in Action1, and only a full load (40, as LoadProject
+            ' counts it) is run; otherwise the window waits for the user.
+            If (UI_Mode(0) = SLPA_cmd Or UI_Mode(0) = SLPV_cmd) And ImportPrjStatus = 40 Then
+                Timer1.Enabled = True
+            End If
+        Else
+            GetSettings_OperatingMode(SettFile)
+            OperatingMode(iOperatingMode)
+            If iOperatingMode = 2 Then
+                ProductionMode_Init()
+            Else
+                GetSettingsA(SettFile)
+                Call UpdateFileHistory3(LoadButton, "")
+                SourceFileType = True
+                ImportPrjStatus = LoadP2_Rev5_0_0(SettFile)
+                Call Misc_B()
+            End If
+        End If
+
+        ' The buzzer and IC programming choices read from SETTINGS.TXT go to their check boxes.
+        If Buzzer_Val = "True" Or Buzzer_Val = "False" Then BuzzerCheckBox.Checked = CBool(Buzzer_Val)
+        If IC_Program = "True" Or IC_Program = "False" Then ProgramICCheckBox.Checked = CBool(IC_Program)
+    End Sub
+
+    ''' <summary>
+    ''' Selects the item equal to Value and returns Value. When no item equals it, Placeholder is
+    ''' put first and selected, and "" is returned, the empty choice Check_SettingsA rejects.
+    ''' </summary>
+    Private Function FindSelectOrClear(ByVal Combo As ComboBox, ByVal Value As String, ByVal Placeholder As String) As String
+        Dim k As Integer
+
+        Combo.Items.Remove(Placeholder)
+        k = SearchListIndex(Combo, Value)
+        If k <> -1 Then
+            Combo.SelectedIndex = k
+            Return Value
+        End If
+
+        Combo.Items.Insert(0, Placeholder)
+        Combo.SelectedIndex = 0
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Refills the device list for NowSelectWhichFamily and keeps NowSelectWhichDevice when it is
+    ''' still listed. The callers reset the part number and the boxes below it themselves.
+    ''' </summary>
+    Private Sub RstDeviceCombo()
+        SelectDeviceCombo_Event = False
+        SelectDeviceCombo.Items.Clear()
+
+        Select Case NowSelectWhichFamily
+            Case "DC6088"
+                For Each a As String In DC6088DeviceList
+                    SelectDeviceCombo.Items.Add(a)
+                Next
+            Case "DC6288"
+                DC6288DeviceList = Init_DC6288DeviceList()
+                Make_DeviceList(DC6288DeviceList, SelectDeviceCombo)
+            Case "DC6388"
+                DC6388DeviceList = Init_DC6388DeviceList()
+                Make_DeviceList(DC6388DeviceList, SelectDeviceCombo)
+            Case "DC6688"
+                DC6688DeviceList3 = Init_DC6688DeviceList3()
+                Make_DeviceList(DC6688DeviceList3, SelectDeviceCombo)
+        End Select
+
+        If SelectDeviceCombo.Items.Count = 0 Then
+            NowSelectWhichDevice = ""
+            SelectDeviceCombo.Enabled = False
+        Else
+            NowSelectWhichDevice = FindSelectOrClear(SelectDeviceCombo, NowSelectWhichDevice, "-Please Select-")
+            SelectDeviceCombo.Enabled = True
+        End If
+
+        SelectDeviceCombo_Event = True
+    End Sub
+
+    ''' <summary>
+    ''' Refills the part list for the chosen family and device. A single part is taken and the box
+    ''' is locked; otherwise NowSelectWhichPartNo2 is kept when it is still listed.
+    ''' </summary>
+    Private Sub RstPartNoCombo()
+        SelectPartNoCombo_Event = False
+        SelectPartNoCombo.Items.Clear()
+
+        If NowSelectWhichFamily = "" Or NowSelectWhichDevice = "" Then
+            NowSelectWhichPartNo2 = ""
+            SelectPartNoCombo.Enabled = False
+        Else
+            PartNo_FormLoad(SelectPartNoCombo)
+            If SelectPartNoCombo.Items.Count = 0 Then
+                NowSelectWhichPartNo2 = ""
+                SelectPartNoCombo.Enabled = False
+            ElseIf SelectPartNoCombo.Items.Count = 1 Then
+                SelectPartNoCombo.SelectedIndex = 0
+                NowSelectWhichPartNo2 = SelectPartNoCombo.SelectedItem
+                SelectPartNoCombo.Enabled = False
+            Else
+                NowSelectWhichPartNo2 = FindSelectOrClear(SelectPartNoCombo, NowSelectWhichPartNo2, "-Please Select-")
+                SelectPartNoCombo.Enabled = True
+            End If
+        End If
+
+        SelectPartNoCombo_Event = True
+    End Sub
+
 End Class

@@ -145,6 +145,192 @@ L1:
 
     End Sub
 
+    ''' <summary>
+    ''' Worker of the Download button (Action1): runs the RunT_ module of the committed family,
+    ''' device and part with item USB_AutoFn, and keeps its result in DN_Result. A part that no
+    ''' module handles gives EC_PART_NO_MISMATCH.
+    ''' </summary>
+    Private Sub writeISP()
+        Dim SWD, SWP As String
+        Dim ProgIC As Boolean = ProgramICCheckBox.Checked
+        Dim item As Short = USB_AutoFn
+
+        SWD = Public1.SelectWhichDevice
+        SWP = Public1.SelectWhichPartNo2
+
+        Select Case SWD
+            Case "DC6088F5"
+                DN_Result = RunT_DC6088F5(AutoRichTextBox1, ProgLockCheckBox)
+            Case "DC6288FT"
+                DN_Result = RunT_DC6288FT32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6288FO"
+                DN_Result = RunT_DC6288Fo32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6388F30"
+                DN_Result = RunT_DC6388F30(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6388FL32"
+                DN_Result = RunT_DC6388FL32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6388FD"
+                DN_Result = RunT_DC6388FD32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688BT"
+                If SWP = "DC6688BT96UZ" Then
+                    DN_Result = RunT_DC6688BT96U(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                ElseIf SWP = "DC6688BT32UL" Then
+                    DN_Result = RunT_DC6688BT32T(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                Else
+                    DN_Result = EC_PART_NO_MISMATCH
+                End If
+            Case "DC6688F2SPN"
+                DN_Result = RunT_DC6688F2SP(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6688F2STR"
+                DN_Result = RunT_DC6688F2ST(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6688F2SEN"
+                DN_Result = RunT_DC6688F2SEN(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688F2SCN"
+                DN_Result = RunT_DC6688F2SCN(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688FST"
+                DN_Result = RunT_DC6688FST(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6688FLP"
+                DN_Result = RunT_DC6688FL96P(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688F2SER"
+                DN_Result = RunT_DC6688F2SER(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688F2T"
+                DN_Result = RunT_DC6688F2T(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688FSE"
+                ' The 62 KB part has its own module; every other FSE part uses AutoDC6688FSE.
+                If SWP = "DC6688F62SE/SER/SEE" Then
+                    DN_Result = RunT_DC6688F94SX(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+                Else
+                    DN_Result = RunT_DC6688FSE(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+                End If
+            Case "DC6688F05S"
+                DN_Result = RunT_DC6688F05S(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688FLT"
+                Select Case SWP
+                    Case "DC6688FL96TE/TET", "DC6688FL64TE/TET", "DC6688FL48T/TT"
+                        DN_Result = RunT_DC6688FL96TE(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+                    Case "DC6688FL96TH4", "DC6688FL96TT/TH", "DC6688FL64TT/TH", "DC6688FL48TT/TH"
+                        DN_Result = RunT_DC6688FL96U(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                    Case "DC6688FL32TH", "DC6688FL32TT", "DC6688FL32TC", "DC6688FL16TT", "DC6688FL16TK/TV"
+                        DN_Result = RunT_DC6688FL32T(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                    Case "DC6688FL32TH6(ES_B6)"
+                        DN_Result = RunT_DC6688FL32TH(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                    Case Else
+                        DN_Result = EC_PART_NO_MISMATCH
+                End Select
+            Case "DC6688FLE"
+                Select Case SWP
+                    Case "DC6688FL96E/ET", "DC6688FL64E/ET/EE/EET", "DC6688FL48E/ET"
+                        DN_Result = RunT_DC6688FL96X(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+                    Case "DC6688FL32E/ET", "DC6688FL16E/ET"
+                        DN_Result = RunT_DC6688FL32E(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+                    Case Else
+                        DN_Result = EC_PART_NO_MISMATCH
+                End Select
+            Case "DC6688FLB"
+                DN_Result = RunT_DC6688FLB(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688FLX"
+                DN_Result = RunT_DC6688FLX(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688FSB"
+                DN_Result = RunT_DC6688FSB(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688FSX"
+                DN_Result = RunT_DC6688FSX(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case Else
+                DN_Result = EC_PART_NO_MISMATCH
+        End Select
+
+    End Sub
+
+    ''' <summary>
+    ''' Verify worker (Action_Verify2): the same choice of module as writeISP, running its
+    ''' RunT_Verify function with item USB_VerifyFn. DC6688F05S has no verify module.
+    ''' </summary>
+    Private Sub readISP()
+        Dim SWD, SWP As String
+        Dim ProgIC As Boolean = ProgramICCheckBox.Checked
+        Dim item As Short = USB_VerifyFn
+
+        SWD = Public1.SelectWhichDevice
+        SWP = Public1.SelectWhichPartNo2
+
+        Select Case SWD
+            Case "DC6088F5"
+                DN_Result = RunT_VerifyDC6088F5(AutoRichTextBox1, ProgLockCheckBox)
+            Case "DC6288FT"
+                DN_Result = RunT_VerifyDC6288FT32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6288FO"
+                DN_Result = RunT_VerifyDC6288Fo32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6388F30"
+                DN_Result = RunT_VerifyDC6388F30(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6388FL32"
+                DN_Result = RunT_VerifyDC6388FL32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6388FD"
+                DN_Result = RunT_VerifyDC6388FD32(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688BT"
+                If SWP = "DC6688BT96UZ" Then
+                    DN_Result = RunT_VerifyDC6688BT96U(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                ElseIf SWP = "DC6688BT32UL" Then
+                    DN_Result = RunT_VerifyDC6688BT32T(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                Else
+                    DN_Result = EC_PART_NO_MISMATCH
+                End If
+            Case "DC6688F2SPN"
+                DN_Result = RunT_VerifyDC6688F2SP(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6688F2STR"
+                DN_Result = RunT_VerifyDC6688F2ST(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6688F2SEN"
+                DN_Result = RunT_VerifyDC6688F2SEN(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688F2SCN"
+                DN_Result = RunT_VerifyDC6688F2SCN(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688FST"
+                DN_Result = RunT_VerifyDC6688FST(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+            Case "DC6688FLP"
+                DN_Result = RunT_VerifyDC6688FL96P(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688F2SER"
+                DN_Result = RunT_VerifyDC6688F2SER(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688F2T"
+                DN_Result = RunT_VerifyDC6688F2T(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688FSE"
+                If SWP = "DC6688F62SE/SER/SEE" Then
+                    DN_Result = RunT_VerifyDC6688F94SX(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+                Else
+                    DN_Result = RunT_VerifyDC6688FSE(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+                End If
+            Case "DC6688FLT"
+                Select Case SWP
+                    Case "DC6688FL96TE/TET", "DC6688FL64TE/TET", "DC6688FL48T/TT"
+                        DN_Result = RunT_VerifyDC6688FL96TE(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+                    Case "DC6688FL96TH4", "DC6688FL96TT/TH", "DC6688FL64TT/TH", "DC6688FL48TT/TH"
+                        DN_Result = RunT_VerifyDC6688FL96U(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                    Case "DC6688FL32TH", "DC6688FL32TT", "DC6688FL32TC", "DC6688FL16TT", "DC6688FL16TK/TV"
+                        DN_Result = RunT_VerifyDC6688FL32T(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                    Case "DC6688FL32TH6(ES_B6)"
+                        DN_Result = RunT_VerifyDC6688FL32TH(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel, Text5)
+                    Case Else
+                        DN_Result = EC_PART_NO_MISMATCH
+                End Select
+            Case "DC6688FLE"
+                Select Case SWP
+                    Case "DC6688FL96E/ET", "DC6688FL64E/ET/EE/EET", "DC6688FL48E/ET"
+                        DN_Result = RunT_VerifyDC6688FL96X(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+                    Case "DC6688FL32E/ET", "DC6688FL16E/ET"
+                        DN_Result = RunT_VerifyDC6688FL32E(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+                    Case Else
+                        DN_Result = EC_PART_NO_MISMATCH
+                End Select
+            Case "DC6688FLB"
+                DN_Result = RunT_VerifyDC6688FLB(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case "DC6688FLX"
+                DN_Result = RunT_VerifyDC6688FLX(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688FSB"
+                DN_Result = RunT_VerifyDC6688FSB(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item, ProgressBar, StatusLabel)
+            Case "DC6688FSX"
+                DN_Result = RunT_VerifyDC6688FSX(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgIC, item)
+            Case Else
+                DN_Result = EC_PART_NO_MISMATCH
+        End Select
+
+    End Sub
+
     Private Sub Config2_Button_Click(sender As Object, e As EventArgs) Handles Config2_Button.Click
 
         Dim FileN(0) As String
@@ -243,6 +429,31 @@ L0:
 
         Exit Sub
 L0:
+    End Sub
+
+    ''' <summary>
+    ''' Puts FileName first in the recent-project list (RecentProjectBuffer, which SaveSettingsA
+    ''' keeps) and rebuilds the history items of DropButton from it. Each item's text is the full
+    ''' path that LoadButton_DropDownItemClicked opens. An empty FileName only rebuilds the items.
+    ''' </summary>
+    Private Sub UpdateFileHistory3(ByVal DropButton As ToolStripDropDownButton, ByVal FileName As String)
+        Dim i As Integer
+        Dim OutputSearch As Integer
+
+        If FileName <> "" Then
+            OutputSearch = SearchStringArray(RecentProjectBuffer, RecentProjectIndex, FileName)
+            OutputSearch = ReorderArray(OutputSearch, RecentProjectBuffer, RecentProjectIndex, FileName)
+        End If
+
+        ' The first two items, "Browse..." and the separator, stay.
+        Do While DropButton.DropDownItems.Count > 2
+            DropButton.DropDownItems.RemoveAt(2)
+        Loop
+        For i = 0 To RecentProjectIndex
+            If RecentProjectBuffer(i) <> "" Then
+                DropButton.DropDownItems.Add(RecentProjectBuffer(i))
+            End If
+        Next
     End Sub
 
     Private Sub LoadMenuItem_Click(sender As Object, e As EventArgs) Handles LoadMenuItem.Click

@@ -482,6 +482,77 @@ Final_Step:
     End Function
 
     ''' <summary>
+    ''' Shows FileName in the program file box (with history in mode 1, by name only otherwise),
+    ''' sets the fill options from NowFillNotUsedByteProgram and loads the image into
+    ''' NowBufferProgram. Returns 0 when the file is taken; an empty name clears the selection and
+    ''' also returns 0. On failure NowSelectedFileNameProgram is cleared, as the box is.
+    ''' </summary>
+    Private Function OpenProgFile(ByVal FileName As String) As Integer
+        Dim Result As Integer
+
+        If FileName = "" Then
+            SelectProgFileCombo.SelectedIndex = -1
+            SelectProgFileCombo.Text = ""
+            Return 0
+        End If
+
+        Result = CheckFile(SelectProgFileCombo, WizardNextButton, ProgFillLabel, ProgFill00Radio, ProgFillFFRadio, ProgFillRstRadio, RecentProgramFileBuffer, RecentProgramFileIndex, FileName, "Program", NowProgSize, NowFillNotUsedByteProgram, False, iOperatingMode = 1)
+        If Result = 0 Then
+            ' LoadFile2NowBufferProgram takes the fill from the stored radio states, which CheckFile
+            ' has just set.
+            CfgPage_Store_ProgFillByte(ProgFill00Radio, ProgFillFFRadio)
+            Result = LoadFile2NowBufferProgram(FileName)
+        End If
+        If Result <> 0 Then
+            NowSelectedFileNameProgram = ""
+        End If
+        Return Result
+    End Function
+
+    ''' <summary>
+    ''' The data flash counterpart of OpenProgFile, loading NowBufferData.
+    ''' </summary>
+    Private Function OpenDataFile(ByVal FileName As String) As Integer
+        Dim Result As Integer
+
+        If FileName = "" Then
+            SelectDataFileCombo.SelectedIndex = -1
+            SelectDataFileCombo.Text = ""
+            Return 0
+        End If
+
+        Result = CheckFile(SelectDataFileCombo, WizardNextButton, DataFillLabel, DataFill00Radio, DataFillFFRadio, DataFillRstRadio, RecentDataFileBuffer, RecentDataFileIndex, FileName, "Data", NowDataSize, NowFillNotUsedByteData, True, iOperatingMode = 1)
+        If Result = 0 Then
+            CfgPage_Store_DataFillByte(DataFill00Radio, DataFillFFRadio)
+            Result = LoadFile2NowBufferData(FileName)
+        End If
+        If Result <> 0 Then
+            NowSelectedFileNameData = ""
+        End If
+        Return Result
+    End Function
+
+    ''' <summary>
+    ''' Loads the custom info file through CheckFile3, which also shows model, version and checksum
+    ''' in Text2 to Text4. Returns 0 when loaded; an empty name clears the selection and returns 0.
+    ''' </summary>
+    Private Function OpenCustFile(ByVal FileName As String) As Integer
+        Dim Result As Integer
+
+        If FileName = "" Then
+            SelectCustInfoCombo.SelectedIndex = -1
+            SelectCustInfoCombo.Text = ""
+            Return 0
+        End If
+
+        Result = CheckFile3(SelectCustInfoCombo, RecentCustomFileBuffer, RecentCustomFileIndex, FileName, Text2, Text3, Text4, iOperatingMode = 1)
+        If Result <> 0 Then
+            NowSelectedFileNameCustom = ""
+        End If
+        Return Result
+    End Function
+
+    ''' <summary>
     ''' Uses a different wizard initializer, and returns whatever ReadDCX_A returns, without the
     ''' 40-based count.
     ''' </summary>

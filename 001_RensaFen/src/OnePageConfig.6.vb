@@ -73,7 +73,7 @@ ErrHand:
         Path = System.IO.Path.Combine(Path, "TempC")
 
         ' GetFiles throws DirectoryNotFoundException if TempC does not exist.
-        Dim MyFiles As String() = Directory.GetFiles(Path, Ext)
+        Dim MyFiles As String() = IO.Directory.GetFiles(Path, Ext)
         ' With no .dcx file nothing opens. Otherwise only the first match is selected, and
         ' GetFiles does not guarantee order.
         If MyFiles.Length = 0 Then Return
@@ -210,6 +210,43 @@ ErrHand:
 
     Private Sub Mode_CustFile2()
         CustInfoPanel.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' Enables the file panels that apply to the chosen part and flash size, by the same next-step
+    ''' rule the old wizard used: a data file page ("8") and then a custom info page ("9"). Nothing
+    ''' applies until the part and, when it has a list, the flash size are chosen.
+    ''' </summary>
+    Private Sub RstFileBox()
+        If NowSelectWhichPartNo2 = "" Or (SelectProgSizeCombo.Enabled And SelectProgSizeCombo.Text = "-Please Select-") Then
+            ProgFilePanel.Enabled = False
+            DataFilePanel.Enabled = False
+            CustInfoPanel.Enabled = False
+            Exit Sub
+        End If
+
+        Mode_ProgramFile2()
+        ProgFilePanel.Enabled = True
+
+        WizardIndex = ""
+        SelectProgNextStep()
+        If WizardIndex = Ct_SelectFile_2 Then
+            Mode_DataFile2()
+            DataFilePanel.Enabled = True
+            DataLockCheckBox.Enabled = Array.IndexOf(DataLockSupportDev, NowSelectWhichDevice) <> -1
+            SelectFile2_NextStep()
+        Else
+            DataFilePanel.Enabled = False
+        End If
+        If WizardIndex = Ct_SelectCustomInfo_2 Then
+            Mode_CustFile2()
+        Else
+            CustInfoPanel.Enabled = False
+        End If
+
+        ' Mode_ProgramFile2 and Mode_DataFile2 enable every fill option; the restart fill is
+        ' offered only where the device has it.
+        ResetSatatusC()
     End Sub
 
     Private Sub SoftwareDevelopmentToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SoftwareDevelopmentToolStripMenuItem.Click
@@ -433,6 +470,110 @@ ErrHand:
         GetSettingsC("SETTINGS.TXT")
         RstDeviceNo()
         Set_Trimming_UI(Me.FactTrimRadio, Me.OnSiteTrimRadio, Me.TrimOWCheck, 1)
+    End Sub
+
+    ''' <summary>
+    ''' Lists the programmer boards offered for the chosen part (none while the USB driver is not
+    ''' loaded) and keeps NowMSG_ISPBoard when it is still offered.
+    ''' </summary>
+    Private Sub RstSLBoardBox()
+        SelectSLBoardCombo_Event = False
+        SelectSLBoardCombo.Items.Clear()
+
+        EnableISP_BOARD()
+        If NowSelectWhichPartNo2 <> "" Then
+            ISPBoard_FormLoad(NowSelectWhichFamily, NowSelectWhichDevice, NowSelectWhichPartNo2, SelectSLBoardCombo)
+        End If
+
+        If SelectSLBoardCombo.Items.Count = 0 Then
+            NowMSG_ISPBoard = ""
+            SelectSLBoardCombo.Enabled = False
+        Else
+            NowMSG_ISPBoard = FindSelectOrClear(SelectSLBoardCombo, NowMSG_ISPBoard, "-Please Select-")
+            SelectSLBoardCombo.Enabled = True
+        End If
+
+        SelectSLBoardCombo_Event = True
+    End Sub
+
+    ''' <summary>
+    ''' Lists the program flash sizes of the chosen part. A part with no list leaves the box
+    ''' disabled, which the project loaders take as a size already chosen.
+    ''' </summary>
+    Private Sub RstProgSizeBox()
+        SelectProgSizeCombo_Event = False
+        SelectProgSizeCombo.Items.Clear()
+
+        If NowSelectWhichPartNo2 <> "" Then
+            FlashSize_FormLoad(SelectProgSizeCombo, WizardNextButton)
+        End If
+
+        If SelectProgSizeCombo.Items.Count = 0 Then
+            SelectProgSizeCombo.Enabled = False
+            ProgSizeLabel.Enabled = False
+        Else
+            NowSelectFlashSize = FindSelectOrClear(SelectProgSizeCombo, NowSelectFlashSize, "-Please Select-")
+            Mode_Flash_Size2()
+        End If
+
+        SelectProgSizeCombo_Event = True
+    End Sub
+
+    ''' <summary>
+    ''' Sets up the frequency combo or text box for the chosen part and board and shows
+    ''' NowSelectWhichFrequency in it. With no board the list stays empty.
+    ''' </summary>
+    Private Sub RstFreqBox()
+        SelectFreqCombo_Event = False
+        SelectFreqCombo.Items.Clear()
+
+        If NowMSG_ISPBoard <> "" Then
+            OscFrequency_FormLoad(NowSelectWhichFamily, NowSelectWhichDevice, NowSelectWhichPartNo2, NowMSG_ISPBoard, NowSelectWhichFrequency, Me, SelectFreqBox, SelectFreqTextBox, UnitLabel, WizardFreqLabel2, SelectFreqCombo)
+        End If
+
+        SelectFreqCombo_Event = True
+    End Sub
+
+    ''' <summary>
+    ''' A voltage given with /SLPG replaces the programming voltage; otherwise the box keeps its
+    ''' text.
+    ''' </summary>
+    Private Sub RstProgVoltage()
+        If SLPG_Voltage <> "" Then
+            VoltageTextBox.Text = SLPG_Voltage
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Lists 1 to 10 programming ports (settings bytes 16 to 25) and selects Tot_Dev, which /SLPD
+    ''' overrides. An unlisted Tot_Dev leaves nothing selected.
+    ''' </summary>
+    Private Sub RstDeviceNo()
+        Dim i As Integer
+        ' Clearing the list raises NumSLPortCombo_SelectedIndexChanged, which would empty Tot_Dev.
+        Dim sTotDev As String = Tot_Dev
+
+        NumSLPortCombo.Items.Clear()
+        For i = 1 To 10
+            NumSLPortCombo.Items.Add(CStr(i))
+        Next
+        Tot_Dev = sTotDev
+
+        SLPX_RstDeviceNo()
+        LoadDeviceNo(NumSLPortCombo)
+    End Sub
+
+    ''' <summary>
+    ''' The SL board options (ports, buzzer, IC programming) apply to the SLP boards only. The run
+    ''' frames disable them during a run and call this instead of re-enabling them.
+    ''' </summary>
+    Private Sub RstMiscBox()
+        Select Case NowMSG_ISPBoard
+            Case "DCT-SLP Rev3.3", "DC6688SLP-USB Rev3.2", "DC6688SLP-USB Rev3.1", "DC6688SLP-USB Rev3.0", "DC6688SLP-USB Rev2.0"
+                SLBoardOption.Enabled = True
+            Case Else
+                SLBoardOption.Enabled = False
+        End Select
     End Sub
 
     Private Sub LoadProgQty_Cmd()
@@ -797,6 +938,27 @@ ErrHand:
     End Sub
 
     ''' <summary>
+    ''' The job of ConfigButton ("Download to SLP"), also run by Timer1 in the command-line modes.
+    ''' It shares the Action5 frame, which picks the worker by the button caption.
+    ''' </summary>
+    Private Sub Action1(ByVal WhichAction As Button)
+        ' A run stopped by Check_SettingsA never sets DN_Result, and Timer1_Tick exits on 0.
+        DN_Result = EC_Unkown
+        Action5(WhichAction)
+    End Sub
+
+    ''' <summary>
+    ''' Reloads the program and data files from disk, then commits the form's choices (the Now*
+    ''' values) to the settings the Auto and Verify modules read. A file that no longer loads
+    ''' keeps its last image here and is reported by the module's own reload.
+    ''' </summary>
+    Private Sub LoadFile1()
+        Call LoadFile2NowBufferProgram(NowSelectedFileNameProgram)
+        Call LoadFile2NowBufferData(NowSelectedFileNameData)
+        Call SaveParameter_LaunchWizard2()
+    End Sub
+
+    ''' <summary>
     ''' Only development mode (iOperatingMode 1) locks the setup controls for the run and unlocks
     ''' them afterwards. Production mode leaves them as they are. AllowCloseApp stays False until
     ''' the end.
@@ -846,12 +1008,19 @@ ErrHand:
             StatusLabel.Text = "Running. . ."
             Application.DoEvents()
 
-            ' Dispatch is on the button caption, so the text must be exactly "Verify" for anything
-            ' to run.
+            ' Dispatch is on the button caption, so the text must be exactly "Verify" or
+            ' "Download to SLP" for anything to run.
             Select Case WhichAction.Text
                 Case "Verify"
 
                     Action_Verify2()
+                Case "Download to SLP"
+                    ' /SLPV runs the Download button's job as a verify.
+                    If UI_Mode(0) = SLPV_cmd Then
+                        Action_Verify2()
+                    Else
+                        Action_Run(AddressOf writeISP)
+                    End If
             End Select
             ' Setting Value to 15000 requires ProgressBar.Maximum to be at least 15000; a lower
             ' maximum throws ArgumentOutOfRangeException.
@@ -888,15 +1057,19 @@ ErrHand:
         Application.DoEvents()
     End Sub
 
-    ''' <summary>
-    ''' readISP runs on a worker thread while this thread steps the bar every 100 ms. Join(100)
-    ''' returns True once the thread has ended. The loop has no timeout, so this returns only when
-    ''' readISP finishes.
-    ''' </summary>
     Private Sub Action_Verify2()
+        Action_Run(AddressOf readISP)
+    End Sub
+
+    ''' <summary>
+    ''' Job (readISP for Verify, writeISP for Download) runs on a worker thread while this thread
+    ''' steps the bar every 100 ms. Join(100) returns True once the thread has ended. The loop has
+    ''' no timeout, so this returns only when Job finishes.
+    ''' </summary>
+    Private Sub Action_Run(ByVal Job As Threading.ThreadStart)
 
         Control.CheckForIllegalCrossThreadCalls = False
-        Dim t As New Threading.Thread(AddressOf readISP)
+        Dim t As New Threading.Thread(Job)
 
         t.Start()
 

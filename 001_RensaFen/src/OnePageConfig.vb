@@ -45,4 +45,12 @@ Partial Public Class OnePageConfig
     ''' </summary>
     Dim AllowCloseApp As Boolean
 
+    ''' <summary>
+    ''' The step helpers shared with the old wizard (CheckFile, FlashSize_FormLoad,
+    ''' OscFrequency_FormLoad) also set that wizard's Next button and second frequency label. This
+    ''' form has neither, so the helpers get these two, which are never shown.
+    ''' </summary>
+    Dim WizardNextButton As New Button
+    Dim WizardFreqLabel2 As New Label
+
 End Class

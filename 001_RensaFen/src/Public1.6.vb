@@ -914,7 +914,7 @@ Partial Module Public1
     ''' Fills indexes StrAddr through iSize - 1, so iSize is an end index, not a count. For example,
     ''' StrAddr 4 and iSize 8 set indexes 4 to 7. Nothing is written when StrAddr &gt;= iSize.
     ''' </summary>
-    Public Sub ClrSLInfoB(ByRef bufferA() As Byte, ByVal StrAddr As Integer, ByVal iSize As Integer, ByVal iValue As Byte)
+    Public Sub ClrSLInfoB(ByRef bufferA() As Byte, ByVal StrAddr As Integer, ByVal iSize As Integer, Optional ByVal iValue As Byte = &HFF)
         Dim loop1 As Long
         For loop1 = StrAddr To iSize - 1
             bufferA(loop1) = iValue

@@ -239,7 +239,7 @@ Partial Module Public1
         End Select
     End Function
 
-    Public Sub ShowErrA(ByVal iK As Integer, ByVal sA As String, ByVal bShow As Boolean)
+    Public Sub ShowErrA(ByVal iK As Integer, ByVal sA As String, Optional ByVal bShow As Boolean = True)
         Dim stringA1 As String, stringA2 As String, stringA3 As String
         stringA1 = "USB communication error! Try again."
         stringA2 = "If error continues, Please unplug cable and re-try"
@@ -301,7 +301,7 @@ Partial Module Public1
         End If
     End Sub
 
-    Public Sub ShowErrB(ByVal iK As Integer, ByVal sA As String, ByVal bShow As Boolean)
+    Public Sub ShowErrB(ByVal iK As Integer, Optional ByVal sA As String = "", Optional ByVal bShow As Boolean = True)
         If bShow = False Then
         Else
             Dim sTmp As String = ""

@@ -581,6 +581,13 @@ Partial Module Public1
     Public toolTip_CustFile As New ToolTip
 
     ''' <summary>
+    ''' Option_1 of CalBufferSize: Base counts 16-byte units.
+    ''' </summary>
+    Public Enum EraseSizeEnum
+        Base = 2
+    End Enum
+
+    ''' <summary>
     ''' Option 1 counts 512-byte units and option 2 counts 16-byte units. For example, 8 gives 4096
     ''' or 128. Any other option returns 0.
     ''' </summary>
@@ -611,7 +618,7 @@ Partial Module Public1
     ''' 4096 gives a 4097-byte array with the status in element 4096. Callers must check the status
     ''' before using the data and must not treat the last byte as image data.
     ''' </summary>
-    Public Function ReadBinaryToBuffer(FillNotUsedByteValue As Integer, LastBufferAIndex As Long, FileName1 As String, Message1 As String) As Byte()
+    Public Function ReadBinaryToBuffer(FillNotUsedByteValue As Integer, LastBufferAIndex As Long, FileName1 As String, Optional Message1 As String = "") As Byte()
         Dim LineNo As Integer
         Dim HexReader As IO.StreamReader
         Dim HexLine As String

@@ -11,6 +11,19 @@ Module Public2
     Public Const ControllerDataSize As Int32 = 0
     Public Const ControllerInfoByte As Int32 = 512
 
+    ' Names this module uses for the shared temp files and result codes of Public1.
+    Private Const PASS As Integer = EC_OK
+    Private Const WriteFileName As String = File_E
+    Private Const ReadFileName As String = File_T
+    Private Const CommandFileName As String = File_N
+    Private Const CommandFileName2 As String = File_S
+    Private Const PASS26_Fail_Read As Integer = EC_SLP_P4_Unknown
+    Private Const PASS29_Fail_Read As Integer = EC_SLP_P3_Unknown
+    Private Const PASS31_No_Trim_value As Integer = EC_Trim_Corrupt
+    Private Const Err31_FTDI_Eeprom_Not_found_Tr As Integer = EC_Trim_Corrupt
+    Private Const PASS62_No_USBsubID As Integer = EC_USBSubID_Corrupt
+    Private Const Stop_Read_Err As Integer = 4 ' Stop, as in OwTmpF
+
 #Region "Download Size Setting"
     Sub SPIProg_DownloadSize1(ByVal iProgSize As Int32, ByVal iDataSize As Int32)
         SPIBoardProgramSize = iProgSize

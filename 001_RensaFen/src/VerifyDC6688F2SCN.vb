@@ -1,4 +1,21 @@
 Module VerifyDC6688F2SCN
+    Private Enum eResult
+        PASS = EC_OK
+        FAIL = 1
+        UUT_NO_POWER = 3 ' no power on the target after UpdateControllerFirmware
+    End Enum
+
+    ' pProgState of PowerOffOnIC and port of SelectProgChannel.
+    Private Enum eTB As Byte
+        TB0 = 0
+        TB7 = 7
+    End Enum
+
+    ' Item numbers of Hw_SettingsB.
+    Private Enum eIspToolStringIndex As Short
+        DC6688_READ_LOCKs_ = 23
+        DC6688_CHG_150ms_NO_READ_ = 25
+    End Enum
 
     Public Function RunT_VerifyDC6688F2SCN(ByRef Auto_RTB As RichTextBox, VOLT_TB As TextBox, PLK_CKB As CheckBox, DEV_CBB As ComboBox, QTY_TB As TextBox,
                                    MSK_TB As TextBox, ID_CKB As CheckBox, QTY_CKB As CheckBox, BUZ_CKB As CheckBox, ProgIC As Boolean, item As Int16) As Integer

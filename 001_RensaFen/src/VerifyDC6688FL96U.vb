@@ -3,6 +3,8 @@
 ''' AutoResult rather than a return value, so callers must test AutoResult after every call.
 ''' </summary>
 Module VerifyDC6688FL96U
+    Private Const RET_SUCCESS As Integer = EC_OK
+    Private Const RET_FAIL As Integer = 1
     ''' <summary>
     ''' Picks a verify path from the board name string. A board name that matches no branch does
     ''' nothing and returns RET_SUCCESS.
