@@ -195,4 +195,13 @@ Module ISP_MAIN_
         Return DN_Result
 
     End Function
+
+    ''' <summary>
+    ''' Stands before the runtime's ChDrive for every caller. A path with no drive letter (as on
+    ''' Linux) has no drive to change to, so only a drive path is passed on.
+    ''' </summary>
+    Public Sub ChDrive(ByVal Drive As String)
+        If Drive Like "[A-Za-z]:*" Then FileSystem.ChDrive(Drive)
+    End Sub
+
 End Module
