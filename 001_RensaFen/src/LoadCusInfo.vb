@@ -419,6 +419,47 @@ Module LoadCusInfo
     End Sub
 
     ''' <summary>
+    ''' Shows model, version and checksum in Text2 to Text4 by the display routine of the selected
+    ''' family and device. CheckFile3 uses it after loading a custom file, and the main window after
+    ''' loading a program or data file.
+    ''' </summary>
+    Public Sub UpdateCustomInfoDisplayA(ByRef Text2 As TextBox, ByRef Text3 As TextBox, ByRef Text4 As TextBox)
+        Dim NowSelectWhichFamily As String = Launch_Wizard.NowSelectWhichFamily
+        Dim NowSelectWhichDevice As String = Launch_Wizard.NowSelectWhichDevice
+
+        ' Under DC6288 and DC6388, a device not named here leaves all three text boxes
+        ' unchanged. Under DC6688, any other device falls through to the plain display.
+        If NowSelectWhichFamily = "DC6288" Then
+            If NowSelectWhichDevice = "DC6288FT" Then
+                UpdateCustomInfoDisplay12(Text2, Text3, Text4)
+            ElseIf NowSelectWhichDevice = "DC6288FO" Then
+                UpdateCustomInfoDisplay10(Text2, Text3, Text4)
+            End If
+        ElseIf NowSelectWhichFamily = "DC6388" Then
+            If NowSelectWhichDevice = "DC6388FL32" Then
+                UpdateCustomInfoDisplay7(Text2, Text3, Text4)
+            ElseIf NowSelectWhichDevice = "DC6388FD" Then
+                UpdateCustomInfoDisplay9(Text2, Text3, Text4)
+            End If
+        ElseIf NowSelectWhichFamily = "DC6688" Then
+            If NowSelectWhichDevice = "DC6688BT" Then
+                UpdateCustomInfoDisplay11(Text2, Text3, Text4)
+            ElseIf NowSelectWhichDevice = "DC6688FLP" Then
+                UpdateCustomInfoDisplay8(Text2, Text3, Text4)
+            ElseIf NowSelectWhichDevice = "DC6688FLE" Then
+                UpdateCustomInfoDisplay4(Text2, Text3, Text4)
+            ElseIf NowSelectWhichDevice = "DC6688FLT" Then
+                UpdateCustomInfoDisplay6(Text2, Text3, Text4)
+            ElseIf NowSelectWhichDevice = "DC6688FLX" Then
+                UpdateCustomInfoDisplay2(Text2, Text3, Text4)
+            Else
+                UpdateCustomInfoDisplay(Text2, Text3, Text4)
+            End If
+
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Returns 0 when the file is loaded and displayed, 1 when the file is not found, 2 for an
     ''' empty name, and 3 when CheckFile8 rejects the file size. BufferA and IndexA hold the file
     ''' history and are reordered in place when UpdateCombo is True.
@@ -491,36 +532,7 @@ Module LoadCusInfo
             ' because those routines read them.
             CustomInfoResult = NowLoadFileCustomSubProcedure(FileName, CustomFileSize)
 
-            ' Under DC6288 and DC6388, a device not named here leaves all three text boxes
-            ' unchanged. Under DC6688, any other device falls through to the plain display.
-            If NowSelectWhichFamily = "DC6288" Then
-                If NowSelectWhichDevice = "DC6288FT" Then
-                    UpdateCustomInfoDisplay12(Text2, Text3, Text4)
-                ElseIf NowSelectWhichDevice = "DC6288FO" Then
-                    UpdateCustomInfoDisplay10(Text2, Text3, Text4)
-                End If
-            ElseIf NowSelectWhichFamily = "DC6388" Then
-                If NowSelectWhichDevice = "DC6388FL32" Then
-                    UpdateCustomInfoDisplay7(Text2, Text3, Text4)
-                ElseIf NowSelectWhichDevice = "DC6388FD" Then
-                    UpdateCustomInfoDisplay9(Text2, Text3, Text4)
-                End If
-            ElseIf NowSelectWhichFamily = "DC6688" Then
-                If NowSelectWhichDevice = "DC6688BT" Then
-                    UpdateCustomInfoDisplay11(Text2, Text3, Text4)
-                ElseIf NowSelectWhichDevice = "DC6688FLP" Then
-                    UpdateCustomInfoDisplay8(Text2, Text3, Text4)
-                ElseIf NowSelectWhichDevice = "DC6688FLE" Then
-                    UpdateCustomInfoDisplay4(Text2, Text3, Text4)
-                ElseIf NowSelectWhichDevice = "DC6688FLT" Then
-                    UpdateCustomInfoDisplay6(Text2, Text3, Text4)
-                ElseIf NowSelectWhichDevice = "DC6688FLX" Then
-                    UpdateCustomInfoDisplay2(Text2, Text3, Text4)
-                Else
-                    UpdateCustomInfoDisplay(Text2, Text3, Text4)
-                End If
-
-            End If
+            Call UpdateCustomInfoDisplayA(Text2, Text3, Text4)
 
             CheckFile3 = 0 'OK
         End If

@@ -61,10 +61,14 @@ Module Load_Device
     End Sub
 
     ''' <summary>
-    ''' The step after the part number and flash size: the expected checksums for files not chosen.
-    ''' Callers run it only once the flash size is set, which InitialChecksum parses.
+    ''' The step after the part number and flash size: the program and data sizes (in 16-byte units)
+    ''' that the file checks and loads read, then the expected checksums for files not chosen.
+    ''' Callers run it only once the flash size is set, which SelectSize and InitialChecksum parse.
     ''' </summary>
     Public Sub InitialOtherSteps3()
+        Dim FlashSizeA() As Integer = SelectSize(NowSelectWhichFamily, NowSelectWhichDevice, NowSelectWhichPartNo2, NowSelectFlashSize)
+        NowProgSize = FlashSizeA(1)
+        NowDataSize = FlashSizeA(2)
         Call InitialChecksum()
     End Sub
 

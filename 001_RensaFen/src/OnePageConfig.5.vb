@@ -485,7 +485,8 @@ Final_Step:
     ''' Shows FileName in the program file box (with history in mode 1, by name only otherwise),
     ''' sets the fill options from NowFillNotUsedByteProgram and loads the image into
     ''' NowBufferProgram. Returns 0 when the file is taken; an empty name clears the selection and
-    ''' also returns 0. On failure NowSelectedFileNameProgram is cleared, as the box is.
+    ''' also returns 0. On failure NowSelectedFileNameProgram is cleared, as the box is. Either way
+    ''' the firmware ID label follows.
     ''' </summary>
     Private Function OpenProgFile(ByVal FileName As String) As Integer
         Dim Result As Integer
@@ -493,6 +494,7 @@ Final_Step:
         If FileName = "" Then
             SelectProgFileCombo.SelectedIndex = -1
             SelectProgFileCombo.Text = ""
+            Call RstChecksumLabel()
             Return 0
         End If
 
@@ -506,6 +508,7 @@ Final_Step:
         If Result <> 0 Then
             NowSelectedFileNameProgram = ""
         End If
+        Call RstChecksumLabel()
         Return Result
     End Function
 
@@ -518,6 +521,7 @@ Final_Step:
         If FileName = "" Then
             SelectDataFileCombo.SelectedIndex = -1
             SelectDataFileCombo.Text = ""
+            Call RstChecksumLabel()
             Return 0
         End If
 
@@ -529,6 +533,7 @@ Final_Step:
         If Result <> 0 Then
             NowSelectedFileNameData = ""
         End If
+        Call RstChecksumLabel()
         Return Result
     End Function
 
@@ -542,6 +547,7 @@ Final_Step:
         If FileName = "" Then
             SelectCustInfoCombo.SelectedIndex = -1
             SelectCustInfoCombo.Text = ""
+            Call RstChecksumLabel()
             Return 0
         End If
 
@@ -549,6 +555,7 @@ Final_Step:
         If Result <> 0 Then
             NowSelectedFileNameCustom = ""
         End If
+        Call RstChecksumLabel()
         Return Result
     End Function
 

@@ -256,6 +256,412 @@ ErrHand:
     End Sub
 
 
+    Private Sub SelectFamilyCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectFamilyCombo.SelectedIndexChanged
+        ' Selections made by code (the project loaders, the Rst routines) come with the flag False
+        ' and are left to the code that made them.
+        If SelectFamilyCombo_Event = False Then
+            Exit Sub
+        End If
+
+        ' While the placeholder stays selected, the family keeps the "" the reset gave it. The
+        ' levels below are still reset.
+        If SelectFamilyCombo.SelectedItem <> "-Please Select-" Then
+            ' Mono raises SelectedIndexChanged again from inside Remove; the flag keeps that
+            ' nested call from removing another entry.
+            SelectFamilyCombo_Event = False
+            SelectFamilyCombo.Items.Remove("-Please Select-")
+            SelectFamilyCombo_Event = True
+            NowSelectWhichFamily = SelectFamilyCombo.SelectedItem
+            LoadFamily_Confirm2()
+        End If
+
+        ' The Rst routines do not call each other, so every level below is reset here in turn.
+        Call RstDeviceCombo()
+        Call RstBelowDevice()
+        ResetStatusA()
+    End Sub
+
+    Private Sub SelectDeviceCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectDeviceCombo.SelectedIndexChanged
+        If SelectDeviceCombo_Event = False Then
+            Exit Sub
+        End If
+
+        If SelectDeviceCombo.SelectedItem <> "-Please Select-" Then
+            SelectDeviceCombo_Event = False
+            SelectDeviceCombo.Items.Remove("-Please Select-")
+            SelectDeviceCombo_Event = True
+            LoadDevice_SettingSave(SelectDeviceCombo)
+            LoadDevice_Confirm2()
+        End If
+
+        Call RstBelowDevice()
+        ResetStatusA()
+    End Sub
+
+    Private Sub SelectPartNoCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectPartNoCombo.SelectedIndexChanged
+        If SelectPartNoCombo_Event = False Then
+            Exit Sub
+        End If
+
+        If SelectPartNoCombo.SelectedItem <> "-Please Select-" Then
+            SelectPartNoCombo_Event = False
+            SelectPartNoCombo.Items.Remove("-Please Select-")
+            SelectPartNoCombo_Event = True
+            PartNo_SettingSave(SelectPartNoCombo)
+            PartNo_Confirm2()
+        End If
+
+        Call RstBelowPartNo()
+        ResetStatusA()
+    End Sub
+
+    Private Sub SelectSLBoardCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectSLBoardCombo.SelectedIndexChanged
+        If SelectSLBoardCombo_Event = False Then
+            Exit Sub
+        End If
+
+        If SelectSLBoardCombo.SelectedItem <> "-Please Select-" Then
+            SelectSLBoardCombo_Event = False
+            SelectSLBoardCombo.Items.Remove("-Please Select-")
+            SelectSLBoardCombo_Event = True
+            ' A new board also takes the device's default frequency (InitialOscFrequency).
+            ISPBoard_SettingSave(SelectSLBoardCombo)
+        End If
+
+        Call RstBelowSLBoard()
+        ResetStatusA()
+    End Sub
+
+    Private Sub SelectFreqCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectFreqCombo.SelectedIndexChanged
+        ' OscFrequency_SettingSave parses the selected entry, so an empty selection is skipped.
+        If SelectFreqCombo_Event = False Or SelectFreqCombo.SelectedIndex = -1 Then
+            Exit Sub
+        End If
+
+        If OscFrequency_SettingSave(Me, SelectFreqTextBox, SelectFreqCombo) = 1 Then
+            OscFrequency_Confirm2()
+        End If
+        ResetStatusA()
+    End Sub
+
+    ''' <summary>
+    ''' The typed frequency (the text box replaces the list where the part takes any frequency):
+    ''' only digits, the period and the editing keys get through.
+    ''' </summary>
+    Private Sub SelectFreqTextBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles SelectFreqTextBox.KeyPress
+        Dim KeyAscii As Integer = Asc(e.KeyChar)
+
+        OscFrequencyKeyPress(KeyAscii)
+        If KeyAscii = 0 Then
+            e.Handled = True
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Enter takes the typed frequency. OscFrequency_SettingSave refuses an empty, non-numeric or
+    ''' out-of-specification value with its message and keeps the frequency held before.
+    ''' </summary>
+    Private Sub SelectFreqTextBox_KeyDown(sender As Object, e As KeyEventArgs) Handles SelectFreqTextBox.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            If OscFrequency_SettingSave(Me, SelectFreqTextBox, SelectFreqCombo) = 1 Then
+                OscFrequency_Confirm2()
+                ResetStatusA()
+            End If
+        End If
+    End Sub
+
+    Private Sub SelectProgSizeCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectProgSizeCombo.SelectedIndexChanged
+        If SelectProgSizeCombo_Event = False Then
+            Exit Sub
+        End If
+
+        If SelectProgSizeCombo.SelectedItem <> "-Please Select-" Then
+            SelectProgSizeCombo_Event = False
+            SelectProgSizeCombo.Items.Remove("-Please Select-")
+            SelectProgSizeCombo_Event = True
+            FlashSize_SettingSave(SelectProgSizeCombo)
+        End If
+
+        Call RstBelowProgSize()
+        ResetStatusA()
+    End Sub
+
+    ''' <summary>
+    ''' Everything below the device, in the order the project loaders reset it: the part list, then
+    ''' what the part decides.
+    ''' </summary>
+    Private Sub RstBelowDevice()
+        Call RstPartNoCombo()
+        Call RstBelowPartNo()
+    End Sub
+
+    ''' <summary>
+    ''' What the part number decides: the voltage, the board list, the flash size list and the
+    ''' device count, then the levels below the board and the size. The frequency goes back to the
+    ''' device's default, since the part decides the frequency list too.
+    ''' </summary>
+    Private Sub RstBelowPartNo()
+        Call InitialOscFrequency()
+        Call RstProgVoltage()
+        Call RstSLBoardBox()
+        Call RstProgSizeBox()
+        Call RstDeviceNo()
+        Call RstBelowSLBoard()
+        Call RstBelowProgSize()
+    End Sub
+
+    Private Sub RstBelowSLBoard()
+        Call RstFreqBox()
+        Call RstMiscBox()
+    End Sub
+
+    ''' <summary>
+    ''' Once the size is known (chosen from the list, or fixed for a part without one), sets the
+    ''' program and data sizes and checksums the files are checked against, and shows the firmware
+    ''' ID for them. Then the file boxes that apply are opened.
+    ''' </summary>
+    Private Sub RstBelowProgSize()
+        If NowSelectWhichPartNo2 <> "" And Not (SelectProgSizeCombo.Enabled And SelectProgSizeCombo.Text = "-Please Select-") Then
+            Call InitialOtherSteps3()
+            Call FlashSize_Confirm2()
+            Call RstChecksumLabel()
+        End If
+        Call RstFileBox()
+    End Sub
+
+    Private Sub ProgBrowseButton_Click(sender As Object, e As EventArgs) Handles ProgBrowseButton.Click
+        OpenFile1ClickProcess1(OpenFileDialog1, SelectProgFileCombo, WizardNextButton, ProgFillLabel, ProgFill00Radio, ProgFillFFRadio, ProgFillRstRadio, RecentProgramFileBuffer, RecentProgramFileIndex, NowProgSize)
+        Call TakeProgFile()
+    End Sub
+
+    Private Sub SelectProgFileCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectProgFileCombo.SelectedIndexChanged
+        ' CheckFile clears SF_Toggle while it sets the selection itself, and a cleared box has
+        ' nothing to load.
+        If SF_Toggle = False Or SelectProgFileCombo.SelectedIndex = -1 Then
+            Exit Sub
+        End If
+
+        Combo1ClickProcess1(SelectProgFileCombo, WizardNextButton, ProgFillLabel, ProgFill00Radio, ProgFillFFRadio, ProgFillRstRadio, RecentProgramFileBuffer, RecentProgramFileIndex, NowProgSize)
+        Call TakeProgFile()
+    End Sub
+
+    ''' <summary>
+    ''' Enter loads the path typed into the box, as a project names it.
+    ''' </summary>
+    Private Sub SelectProgFileCombo_KeyDown(sender As Object, e As KeyEventArgs) Handles SelectProgFileCombo.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            NowSelectedFileNameProgram = SelectProgFileCombo.Text
+            Call OpenProgFile(NowSelectedFileNameProgram)
+            ResetStatusA()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' After CheckFile has put a file into the box as its selected entry, loads that file into
+    ''' NowBufferProgram with the fill shown and makes it the program file. A file CheckFile
+    ''' refused leaves the box cleared, and the program file is cleared with it.
+    ''' </summary>
+    Private Sub TakeProgFile()
+        If SelectProgFileCombo.SelectedIndex = -1 Then
+            NowSelectedFileNameProgram = ""
+        ElseIf LoadFile2NowBufferProgram(CStr(SelectProgFileCombo.SelectedItem)) = 0 Then
+            NowSelectedFileNameProgram = CStr(SelectProgFileCombo.SelectedItem)
+        Else
+            NowSelectedFileNameProgram = ""
+        End If
+        Call RstChecksumLabel()
+        ResetStatusA()
+    End Sub
+
+    Private Sub DataBrowseButton_Click(sender As Object, e As EventArgs) Handles DataBrowseButton.Click
+        OpenFile1ClickProcess20(OpenFileDialog1, SelectDataFileCombo, WizardNextButton, DataFillLabel, DataFill00Radio, DataFillFFRadio, DataFillRstRadio, RecentDataFileBuffer, RecentDataFileIndex, NowDataSize)
+        Call TakeDataFile()
+    End Sub
+
+    Private Sub SelectDataFileCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectDataFileCombo.SelectedIndexChanged
+        If SF_Toggle = False Or SelectDataFileCombo.SelectedIndex = -1 Then
+            Exit Sub
+        End If
+
+        Combo1ClickProcess20(SelectDataFileCombo, WizardNextButton, DataFillLabel, DataFill00Radio, DataFillFFRadio, DataFillRstRadio, RecentDataFileBuffer, RecentDataFileIndex, NowDataSize)
+        Call TakeDataFile()
+    End Sub
+
+    Private Sub SelectDataFileCombo_KeyDown(sender As Object, e As KeyEventArgs) Handles SelectDataFileCombo.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            NowSelectedFileNameData = SelectDataFileCombo.Text
+            Call OpenDataFile(NowSelectedFileNameData)
+            ResetStatusA()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The data flash counterpart of TakeProgFile, loading NowBufferData.
+    ''' </summary>
+    Private Sub TakeDataFile()
+        If SelectDataFileCombo.SelectedIndex = -1 Then
+            NowSelectedFileNameData = ""
+        ElseIf LoadFile2NowBufferData(CStr(SelectDataFileCombo.SelectedItem)) = 0 Then
+            NowSelectedFileNameData = CStr(SelectDataFileCombo.SelectedItem)
+        Else
+            NowSelectedFileNameData = ""
+        End If
+        Call RstChecksumLabel()
+        ResetStatusA()
+    End Sub
+
+    ''' <summary>
+    ''' No browse routine exists for the custom info file, so the dialog is used as
+    ''' OpenFile1ClickProcess1 uses it for the program file: the name it holds afterwards is
+    ''' loaded, and an empty name loads nothing.
+    ''' </summary>
+    Private Sub CustBrowseButton_Click(sender As Object, e As EventArgs) Handles CustBrowseButton.Click
+        OpenFileDialog1.Filter = "Intel hex file (*.hex)|*.hex|Binary File (*.bin)|*.bin"
+        OpenFileDialog1.CheckFileExists = True
+        OpenFileDialog1.RestoreDirectory = False
+        OpenFileDialog1.ShowDialog()
+        If OpenFileDialog1.FileName <> "" Then
+            Call TakeCustFile(OpenFileDialog1.FileName)
+        End If
+    End Sub
+
+    Private Sub SelectCustInfoCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectCustInfoCombo.SelectedIndexChanged
+        ' CheckFile3 clears LC_Toggle while it sets the selection itself.
+        If LC_Toggle = False Or SelectCustInfoCombo.SelectedIndex = -1 Then
+            Exit Sub
+        End If
+
+        Call TakeCustFile(CStr(SelectCustInfoCombo.SelectedItem))
+    End Sub
+
+    Private Sub SelectCustInfoCombo_KeyDown(sender As Object, e As KeyEventArgs) Handles SelectCustInfoCombo.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            Call TakeCustFile(SelectCustInfoCombo.Text)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Loads the custom info file through OpenCustFile, which takes model, version and trimming from
+    ''' it and shows the firmware ID they give.
+    ''' </summary>
+    Private Sub TakeCustFile(ByVal FileName As String)
+        NowSelectedFileNameCustom = FileName
+        Call OpenCustFile(NowSelectedFileNameCustom)
+        ResetStatusA()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the firmware ID, model:version:checksum, for the files now chosen. InitialChecksum
+    ''' gives the sums of the areas no file fills; the program and data files are then summed as
+    ''' the run sums them (CheckFile4, CheckFile6).
+    ''' </summary>
+    Private Sub RstChecksumLabel()
+        Call InitialChecksum()
+        If NowSelectedFileNameProgram <> "" Then
+            CheckFile4(NowSelectedFileNameProgram, "Program", NowProgSize, NowFillNotUsedByteProgram, NowCheckSum(1))
+        End If
+        If NowSelectedFileNameData <> "" Then
+            CheckFile6(NowSelectedFileNameData, "Data", NowDataSize, NowFillNotUsedByteData, NowCheckSum(3))
+        End If
+
+        ' The plain display first, for the devices that have no display routine of their own
+        ' (UpdateCustomInfoDisplayA leaves the boxes as they are for those).
+        Call UpdateCustomInfoDisplay(Text2, Text3, Text4)
+        Call UpdateCustomInfoDisplayA(Text2, Text3, Text4)
+        ChecksumLabel.Text = Text2.Text & ":" & Text3.Text & ":" & Text4.Text
+    End Sub
+
+    Private Sub ProgFill00Radio_CheckedChanged(sender As Object, e As EventArgs) Handles ProgFill00Radio.CheckedChanged
+        ' Each change raises the event twice, for the radio cleared and the one checked; only the
+        ' second counts.
+        If ProgFill00Radio.Checked = True Then ProgFillChanged(0)
+    End Sub
+
+    Private Sub ProgFillFFRadio_CheckedChanged(sender As Object, e As EventArgs) Handles ProgFillFFRadio.CheckedChanged
+        If ProgFillFFRadio.Checked = True Then ProgFillChanged(1)
+    End Sub
+
+    Private Sub ProgFillRstRadio_CheckedChanged(sender As Object, e As EventArgs) Handles ProgFillRstRadio.CheckedChanged
+        If ProgFillRstRadio.Checked = True Then ProgFillChanged(3)
+    End Sub
+
+    ''' <summary>
+    ''' FillCode is the NowFillNotUsedByteProgram code of the radio checked: 0 for 0x00, 1 for 0xFF,
+    ''' 3 for the restart pattern. CheckFile checks the radio of the code already in use, which
+    ''' changes nothing here; a new choice reloads the program file with it.
+    ''' </summary>
+    Private Sub ProgFillChanged(ByVal FillCode As Integer)
+        CfgPage_Store_ProgFillByte(ProgFill00Radio, ProgFillFFRadio)
+        ' CfgPage_Store_ProgFillByte keeps only the first two options.
+        Option3_value_1 = ProgFillRstRadio.Checked
+        If FillCode = NowFillNotUsedByteProgram Then Exit Sub
+
+        NowFillNotUsedByteProgram = FillCode
+        If NowSelectedFileNameProgram <> "" Then
+            If LoadFile2NowBufferProgram(NowSelectedFileNameProgram) <> 0 Then NowSelectedFileNameProgram = ""
+            Call RstChecksumLabel()
+        End If
+        ResetStatusA()
+    End Sub
+
+    Private Sub DataFill00Radio_CheckedChanged(sender As Object, e As EventArgs) Handles DataFill00Radio.CheckedChanged
+        If DataFill00Radio.Checked = True Then DataFillChanged(0)
+    End Sub
+
+    Private Sub DataFillFFRadio_CheckedChanged(sender As Object, e As EventArgs) Handles DataFillFFRadio.CheckedChanged
+        If DataFillFFRadio.Checked = True Then DataFillChanged(1)
+    End Sub
+
+    Private Sub DataFillRstRadio_CheckedChanged(sender As Object, e As EventArgs) Handles DataFillRstRadio.CheckedChanged
+        If DataFillRstRadio.Checked = True Then DataFillChanged(3)
+    End Sub
+
+    ''' <summary>
+    ''' The data flash counterpart of ProgFillChanged.
+    ''' </summary>
+    Private Sub DataFillChanged(ByVal FillCode As Integer)
+        CfgPage_Store_DataFillByte(DataFill00Radio, DataFillFFRadio)
+        Option3_value_2 = DataFillRstRadio.Checked
+        If FillCode = NowFillNotUsedByteData Then Exit Sub
+
+        NowFillNotUsedByteData = FillCode
+        If NowSelectedFileNameData <> "" Then
+            If LoadFile2NowBufferData(NowSelectedFileNameData) <> 0 Then NowSelectedFileNameData = ""
+            Call RstChecksumLabel()
+        End If
+        ResetStatusA()
+    End Sub
+
+    ''' <summary>
+    ''' Stored as the string "True" or "False", as the settings and project files keep it. The run
+    ''' takes it from here (SaveParameter_LaunchWizard2) and reads the box itself.
+    ''' </summary>
+    Private Sub ProgLockCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles ProgLockCheckBox.CheckedChanged
+        NowSelectProgramLock = CStr(ProgLockCheckBox.Checked)
+        ResetStatusA()
+    End Sub
+
+    Private Sub DataLockCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles DataLockCheckBox.CheckedChanged
+        NowSelectDataLock = CStr(DataLockCheckBox.Checked)
+        ResetStatusA()
+    End Sub
+
+    ''' <summary>
+    ''' The run reads the check box and, while it is checked, the programming quantity in QtyText.
+    ''' </summary>
+    Private Sub QtyCheck_CheckedChanged(sender As Object, e As EventArgs) Handles QtyCheck.CheckedChanged
+        QtyText.Enabled = QtyCheck.Checked
+        ResetStatusA()
+    End Sub
+
+    ''' <summary>
+    ''' The run reads the check box and, while it is checked, the customer ID mask in MaskText.
+    ''' </summary>
+    Private Sub IDCheck_CheckedChanged(sender As Object, e As EventArgs) Handles IDCheck.CheckedChanged
+        MaskText.Enabled = IDCheck.Checked
+        ResetStatusA()
+    End Sub
+
     Private Sub NumSLPortCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles NumSLPortCombo.SelectedIndexChanged
         ' Changes raised while SelectFamilyCombo_Event is False leave Tot_Dev and the status
         ' untouched.

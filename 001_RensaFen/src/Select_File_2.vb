@@ -531,7 +531,7 @@ Module Select_File_2
 
         CheckData = Path.GetExtension(FileName1)
         If FileName1 <> "" Then
-            ' Only hex files take the fill value from the option buttons. If neither option is
+            ' Only hex files take the fill value from the option buttons. If no option is
             ' checked, NowFillNotUsedByteData keeps its previous value. For .bin and .tmp the next
             ' call overrides it with 2.
             If CheckData.ToLower = ".hex" Then
@@ -539,6 +539,8 @@ Module Select_File_2
                     NowFillNotUsedByteData = 0
                 ElseIf Option2_value_2 = True Then
                     NowFillNotUsedByteData = 1
+                ElseIf Option3_value_2 = True Then
+                    NowFillNotUsedByteData = 3
                 End If
             End If
             i = LoadFileDataSubProcedure2(FileName1, "Data")
