@@ -142,7 +142,7 @@ static uint32_t slp(int item, const char *src, const char *des)
  * block: [1..2] family, [3] product, [5..7] size (never set by a command: 0 unless
  * written into the file), [4] lock status, [8..15] model, version, checksum, trim (low
  * byte first), [16..] more customer bytes. A blank chip reads lock = unlocked, FF from
- * byte 8 to 22. op 1 erase+write: memory = src, lock unlocked. 2 erase: memory = FF
+ * byte 8 to 22. A chip whose product code has one lock (F2SCN, F2SEN) is unlocked at 0x03. op 1 erase+write: memory = src, lock unlocked. 2 erase: memory = FF
  * for len(src), lock unlocked, des (if any) = that memory. 3 info: des = the block (usb3:
  * 64 bytes from byte 2). 4 lock: status = command.tmp byte 2 with its nibbles swapped,
  * masked by "unlocked" (0x33: program and data lock, 0x03: one lock). 5 read: des =
@@ -168,6 +168,10 @@ static uint32_t edp(const char *chip, int op, const char *src, const char *des,
     if (c)
         memcpy(info, c, cn < INFO ? cn : INFO);
     free(c);
+    /* The chip's product code (byte 3) tells its locks: F2SCN (0x87) and F2SEN (0x9A) have
+     * program flash only and one lock, which reads 0x03 unlocked and 0x00 locked. */
+    if (info[3] == 0x87 || info[3] == 0x9A)
+        unlocked = 0x03;
 
     switch (op) {
     case 1:

@@ -33,14 +33,16 @@ Module FileManage
     '取文件名
 
     Public Function GetFilename(ByVal Path As String) As String
-        GetFilename = Mid$(Path, InStrRev(Path, "\") + 1)
+        ' "/" also ends a folder, as it does in the paths Mono gives.
+        GetFilename = Mid$(Path, Math.Max(InStrRev(Path, "\"), InStrRev(Path, "/")) + 1)
     End Function
     '------------------------------------------------------------
     '取文件路径
 
     Public Function GetFilepath(ByVal Path As String) As String
-        ' The trailing "\" is kept, so "C:\a\b.hex" gives "C:\a\". A path with no "\" gives "".
-        GetFilepath = Mid$(Path, 1, InStrRev(Path, "\"))
+        ' The trailing "\" (or "/") is kept, so "C:\a\b.hex" gives "C:\a\". A path with neither
+        ' gives "".
+        GetFilepath = Mid$(Path, 1, Math.Max(InStrRev(Path, "\"), InStrRev(Path, "/")))
     End Function
     '------------------------------------------------------------
     '取文件的后缀，如.HEX,.TXT等，包括小数点

@@ -30,6 +30,9 @@ Module ISP_MAIN_
         ' Stays 255 when no /PPT switch is given.
         PPT_Port = 255
         SpecialProgrID.eDescription = ""
+        ' The target profile's checksum slots 0 to 6, as Initial_Controller_Profile gives the
+        ' controller's; the file loads and the runs fill them.
+        ProjectProfileTarget.eMVC.eCheckSum = New Long(6) {}
         Init_Board_ID()
         Init_Board_ID2()
 

@@ -19,6 +19,7 @@ Partial Public Class OnePageConfig
         If SelectWhichFamily = "DC6288" Or SelectWhichFamily = "DC6388" Or SelectWhichFamily = "DC6688" Then
             Public1.AutoResult = 0
             Process_status = AnySLP_ReadSetting(Process_status, AutoRichTextBox1)
+            DN_Result = Public1.AutoResult
         End If
     End Sub
 
@@ -38,6 +39,9 @@ Partial Public Class OnePageConfig
         End If
         AllowCloseApp = False
         StatusLabel.Text = "Checking"
+        ' As in Action1: a run that Check_SettingsA stops, or a part with no test, shows "Error!"
+        ' rather than the result of the last run.
+        DN_Result = EC_Unkown
 
         Dim popupWindow As New Form()
 
@@ -121,7 +125,7 @@ L1:
 
     ''' <summary>
     ''' Only the listed DC6688FLT part numbers run a test. Any other selection returns at once and
-    ''' leaves DN_Result as it was.
+    ''' leaves DN_Result as Action_TEST set it (EC_Unkown).
     ''' </summary>
     Private Sub writeISP_Test()
 
@@ -329,6 +333,164 @@ L1:
                 DN_Result = EC_PART_NO_MISMATCH
         End Select
 
+    End Sub
+
+    Private Sub ConfigButton_Click(sender As Object, e As EventArgs) Handles ConfigButton.Click
+        Action1(ConfigButton)
+    End Sub
+
+    ''' <summary>
+    ''' Verify, Read, Erase, Verify Progr and Debug share the Download button's frame: Action1
+    ''' clears DN_Result, so a run that Check_SettingsA stops shows "Error!", and Action5 picks
+    ''' the worker by the button caption.
+    ''' </summary>
+    Private Sub VerifyButton_Click(sender As Object, e As EventArgs) Handles VerifyButton.Click
+        Action1(VerifyButton)
+    End Sub
+
+    Private Sub ReadButton_Click(sender As Object, e As EventArgs) Handles ReadButton.Click
+        Action1(ReadButton)
+    End Sub
+
+    Private Sub EraseButton_Click(sender As Object, e As EventArgs) Handles EraseButton.Click
+        Action1(EraseButton)
+    End Sub
+
+    Private Sub VerifyProgImage_Click(sender As Object, e As EventArgs) Handles VerifyProgImage.Click
+        Action1(VerifyProgImage)
+    End Sub
+
+    Private Sub DebugButton_Click(sender As Object, e As EventArgs) Handles DebugButton.Click
+        Action1(DebugButton)
+    End Sub
+
+    ''' <summary>
+    ''' Worker of the Erase button: RunT_Erase erases and blank-checks the chip on an EDP board.
+    ''' An SLP board has no erase of its own and gives 0.
+    ''' </summary>
+    Private Sub eraseISP()
+        DN_Result = RunT_Erase(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgramICCheckBox.Checked, USB_AutoFn, ProgressBar, StatusLabel, Text5)
+    End Sub
+
+    ''' <summary>
+    ''' Worker of the Verify Progr button: reads the program image back from the SLP board
+    ''' (Run2_VerifyDC6688FL96U). The reload result comes back as the function value, the read
+    ''' result in AutoResult.
+    ''' </summary>
+    Private Sub verifyImageISP()
+        DN_Result = Run2_VerifyDC6688FL96U(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, ProgramICCheckBox.Checked, USB_VerifyFn, ProgressBar, StatusLabel, Text5)
+        If DN_Result = 0 Then DN_Result = AutoResult
+    End Sub
+
+    ''' <summary>
+    ''' Worker of the Debug button: programs write6-test.tmp through the EDP3 controller and
+    ''' reads it back (Write128B_Only).
+    ''' </summary>
+    Private Sub debugISP()
+        AutoResult = 0
+        Write128B_Only(AutoRichTextBox1, VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, Text5)
+        DN_Result = AutoResult
+    End Sub
+
+    ''' <summary>
+    ''' The dialog reads the chip on the committed board, so the form's choices are committed
+    ''' first (no program file needed).
+    ''' </summary>
+    Private Sub ProductInfoButton_Click(sender As Object, e As EventArgs) Handles ProductInfoButton.Click
+        If Check_SettingsA(1) Then
+            LoadFile1()
+            ProductInfoDialog.ShowDialog()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' As for Device Info; the dialog's Run button reads the devices (Run_CustInfo).
+    ''' </summary>
+    Private Sub CustomerInfoButton_Click(sender As Object, e As EventArgs) Handles CustomerInfoButton.Click
+        If Check_SettingsA(1) Then
+            LoadFile1()
+            CustomInfoDialog.ShowDialog()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Writes the SLP image of the project (settings block and images) to a .bin file named in
+    ''' SaveFileDialog1, through OutFile of the committed part's module. DC6088F5 and DC6688F05S
+    ''' have none.
+    ''' </summary>
+    Private Sub OutFileButton_Click(sender As Object, e As EventArgs) Handles OutFileButton.Click
+        Dim SWP As String
+
+        If Not Check_SettingsA(0) Then Exit Sub
+        LoadFile1()
+        SWP = Public1.SelectWhichPartNo2
+
+        Select Case Public1.SelectWhichDevice
+            Case "DC6288FT"
+                OutFile_DC6288FT32(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+            Case "DC6288FO"
+                OutFile_DC6288Fo32(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+            Case "DC6388F30"
+                OutFile_DC6388F30(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6388FL32"
+                OutFile_DC6388FL32(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6388FD"
+                OutFile_DC6388FD32(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688BT"
+                If SWP = "DC6688BT96UZ" Then
+                    OutFile_DC6688BT96U(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+                ElseIf SWP = "DC6688BT32UL" Then
+                    OutFile_DC6688BT32T(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+                End If
+            Case "DC6688F2SPN"
+                OutFile_DC6688F2SP(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+            Case "DC6688F2STR"
+                OutFile_DC6688F2ST(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+            Case "DC6688F2SEN"
+                OutFile_DC6688F2SEN(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688F2SCN"
+                OutFile_DC6688F2SCN(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688FST"
+                OutFile_DC6688FST(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+            Case "DC6688FLP"
+                OutFile_DC6688FL96P(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688F2SER"
+                OutFile_DC6688F2SER(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688F2T"
+                OutFile_DC6688F2T(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688FSE"
+                If SWP = "DC6688F62SE/SER/SEE" Then
+                    OutFile_DC6688F94SX(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+                Else
+                    OutFile_DC6688FSE(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+                End If
+            Case "DC6688FLT"
+                Select Case SWP
+                    Case "DC6688FL96TE/TET", "DC6688FL64TE/TET", "DC6688FL48T/TT"
+                        OutFile_DC6688FL96TE(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+                    Case "DC6688FL96TH4", "DC6688FL96TT/TH", "DC6688FL64TT/TH", "DC6688FL48TT/TH"
+                        OutFile_DC6688FL96U(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+                    Case "DC6688FL32TH", "DC6688FL32TT", "DC6688FL32TC", "DC6688FL16TT", "DC6688FL16TK/TV"
+                        OutFile_DC6688FL32T(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+                    Case "DC6688FL32TH6(ES_B6)"
+                        OutFile_DC6688FL32TH(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1, Text5)
+                End Select
+            Case "DC6688FLE"
+                Select Case SWP
+                    Case "DC6688FL96E/ET", "DC6688FL64E/ET/EE/EET", "DC6688FL48E/ET"
+                        OutFile_DC6688FL96X(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+                    Case "DC6688FL32E/ET", "DC6688FL16E/ET"
+                        OutFile_DC6688FL32E(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+                End Select
+            Case "DC6688FLB"
+                OutFile_DC6688FLB(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688FLX"
+                OutFile_DC6688FLX(VoltageTextBox, ProgLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688FSB"
+                OutFile_DC6688FSB(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+            Case "DC6688FSX"
+                OutFile_DC6688FSX(VoltageTextBox, ProgLockCheckBox, DataLockCheckBox, NumSLPortCombo, QtyText, MaskText, IDCheck, QtyCheck, BuzzerCheckBox, SaveFileDialog1)
+        End Select
     End Sub
 
     Private Sub Config2_Button_Click(sender As Object, e As EventArgs) Handles Config2_Button.Click

@@ -1427,6 +1427,14 @@ ErrHand:
                     Else
                         Action_Run(AddressOf writeISP)
                     End If
+                Case "Read"
+                    Action_Run(AddressOf readSLP_Setting)
+                Case "Erase"
+                    Action_Run(AddressOf eraseISP)
+                Case "Verify Progr"
+                    Action_Run(AddressOf verifyImageISP)
+                Case "Debug"
+                    Action_Run(AddressOf debugISP)
             End Select
             ' Setting Value to 15000 requires ProgressBar.Maximum to be at least 15000; a lower
             ' maximum throws ArgumentOutOfRangeException.

@@ -1,0 +1,441 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Text
+Imports RensaFen
+
+''' <summary>
+''' The device jobs of the main window (Download to SLP, Verify, Read, Erase, Device Info, Custom
+''' Info, Erase + Program, File), each run through its button against the board stand-in of
+''' stubs/, whose state files lie beside the exe. A button that only some accounts see is made
+''' visible first, as that account's layout would.
+''' </summary>
+Public Class DeviceJobsTests
+
+    Private Const Family As String = "DC6688"
+    Private Const Device As String = "DC6688FSE"
+    Private Const Part As String = "DC6688F30SE/SET/SEE"
+    Private Const Slp As String = "DC6688SLP-USB Rev3.2"
+    Private Const Edp As String = "DC6688EDP-USB Rev2.0"
+    ' DC6688F30SE: 30 KB of program flash. The SLP board holds its settings and data area below
+    ' &H4000 and the program from there; the EDP2 chip takes the 64-byte data flash first.
+    Private Const ProgFlash As Integer = 30 * 1024
+    Private Const SlpImage As Integer = &H4000
+    Private Const EdpImage As Integer = 64
+
+    Private Shared ReadOnly Exe As String = AppDomain.CurrentDomain.BaseDirectory
+    Private Shared ReadOnly Work As String = Path.Combine(Path.GetTempPath(), "rensafen-devicejobs-" & Process.GetCurrentProcess().Id)
+    Private Shared DialogError As Exception
+
+    Public Sub New()
+        ' A blank board, no last session, no files of an earlier test.
+        For Each f In IO.Directory.GetFiles(Exe, "board_*")
+            File.Delete(f)
+        Next
+        File.Delete(Path.Combine(Exe, "SETTINGS.TXT"))
+        File.Delete(Path.Combine(Exe, "read.tmp"))
+        If IO.Directory.Exists(Work) Then IO.Directory.Delete(Work, True)
+        IO.Directory.CreateDirectory(Work)
+        DialogError = Nothing
+    End Sub
+
+    ''' <summary>A program image of n bytes; the seed makes another program.</summary>
+    Private Shared Function Program(name As String, n As Integer, seed As Integer) As String
+        Dim b(n - 1) As Byte
+        For i = 0 To n - 1
+            b(i) = CByte((i * 7 + seed) And &HFF)
+        Next
+        Dim p = Path.Combine(Work, name)
+        File.WriteAllBytes(p, b)
+        Return p
+    End Function
+
+    ''' <summary>The 16-bit sum of the part's program flash, unused bytes FF, as the chip reports it.</summary>
+    Private Shared Function Checksum(prog As String) As String
+        Dim b = File.ReadAllBytes(prog)
+        Return (b.Sum(Function(x) CInt(x)) + (ProgFlash - b.Length) * 255 And &HFFFF).ToString("X4")
+    End Function
+
+    ''' <summary>
+    ''' Picks the part and the board as a user does, then browses to the program file (and to the
+    ''' customer information file when one is given).
+    ''' </summary>
+    Private Shared Sub Choose(f As OnePageConfig, board As String, prog As String, Optional cust As String = "",
+                              Optional device As String = DeviceJobsTests.Device, Optional part As String = DeviceJobsTests.Part,
+                              Optional size As String = "")
+        Pick(f.SelectFamilyCombo, Family)
+        Pick(f.SelectDeviceCombo, device)
+        If part <> "" Then Pick(f.SelectPartNoCombo, part)
+        Pick(f.SelectSLBoardCombo, board)
+        If size <> "" Then Pick(f.SelectProgSizeCombo, size)
+        Browse(f, f.ProgBrowseButton, prog)
+        If cust <> "" Then Browse(f, f.CustBrowseButton, cust)
+    End Sub
+
+    Private Shared Sub Browse(f As OnePageConfig, button As Button, file As String)
+        f.OpenFileDialog1.FileName = file
+        button.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Starts the program as Main does, runs the job once the window shows, closes it.</summary>
+    Private Shared Sub WithWindow(job As Action(Of OnePageConfig))
+        Dim err As Exception = Nothing
+        Ui.Run(Sub()
+                   Dim tm As New Timer With {.Interval = 100}
+                   AddHandler tm.Tick, Sub()
+                                           Dim f = Application.OpenForms.OfType(Of OnePageConfig).FirstOrDefault()
+                                           If f Is Nothing OrElse Not f.Visible Then Return
+                                           tm.Stop()
+                                           Try
+                                               job(f)
+                                           Catch ex As Exception
+                                               err = ex
+                                           End Try
+                                           f.Close()
+                                       End Sub
+                   tm.Start()
+                   ISP_MAIN_.Main()
+               End Sub)
+        If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
+        If DialogError IsNot Nothing Then Throw New Exception(DialogError.ToString(), DialogError)
+    End Sub
+
+    ''' <summary>Once the program shows a dialog of type T, runs act on it and closes it.</summary>
+    Private Shared Sub OnDialog(Of T As Form)(act As Action(Of T))
+        Dim tm As New Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                Dim d = Application.OpenForms.OfType(Of T).FirstOrDefault()
+                                If d Is Nothing OrElse Not d.Visible Then Return
+                                tm.Stop()
+                                Try
+                                    act(d)
+                                Catch ex As Exception
+                                    DialogError = ex
+                                End Try
+                                d.Close()
+                            End Sub
+        tm.Start()
+    End Sub
+
+    ''' <summary>Types the name into the save dialog the program opens next and presses Save.</summary>
+    Private Shared Sub SaveAs(dlg As SaveFileDialog, name As String)
+        Const Hidden = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim form = CType(GetType(CommonDialog).GetField("form", Hidden).GetValue(dlg), Form)
+        Dim tm As New Timer With {.Interval = 50}
+        Ui.Answer = DialogResult.None
+        AddHandler tm.Tick, Sub()
+                                If Not form.Visible Then Return
+                                tm.Stop()
+                                CType(GetType(FileDialog).GetField("fileNameComboBox", Hidden).GetValue(dlg), ComboBox).Text = name
+                                CType(GetType(FileDialog).GetField("openSaveButton", Hidden).GetValue(dlg), Button).PerformClick()
+                                Ui.Answer = DialogResult.OK
+                            End Sub
+        tm.Start()
+    End Sub
+
+    Private Shared Function Board(name As String) As Byte()
+        Return File.ReadAllBytes(Path.Combine(Exe, name))
+    End Function
+
+    Private Shared Function Count(text As String, part As String) As Integer
+        Return (text.Length - text.Replace(part, "").Length) \ part.Length
+    End Function
+
+    Private Shared Function TreeText(nodes As TreeNodeCollection) As String
+        Dim s = ""
+        For Each n As TreeNode In nodes
+            s &= n.Text & vbLf & TreeText(n.Nodes)
+        Next
+        Return s
+    End Function
+
+    <Fact>
+    Public Sub DownloadToSlpProgramsTheChipThroughTheSlpBoardAndWritesTheDayLog()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim started = Date.Now.AddSeconds(-1)
+        Dim log = "", status = ""
+        WithWindow(Sub(f)
+                       Choose(f, Slp, prog)
+                       f.ConfigButton.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.Empty(Messages)
+        Assert.Equal("OK!", status)
+        Assert.Contains("1) Download to SL Programmer", log)
+        Assert.Contains("a) Driver v00001050. . .(1min 20s)Done !!", log)
+        Assert.Contains("Verifying Image File. . .Done !!", log)
+        Assert.Contains("2) Programming IC", log)
+        Assert.Equal(3, Count(log, "Done !!"))
+        Assert.DoesNotContain("Failed", log)
+        ' Port 1 holds what the board was given, the program at its place in the SLP image.
+        Dim chip = Board("board_slp_chip01.bin")
+        Assert.Equal(Board("board_slp.bin"), chip)
+        Assert.Equal(File.ReadAllBytes(prog), chip.Skip(SlpImage).Take(4096).ToArray())
+        Assert.All(chip.Skip(SlpImage + 4096).Take(ProgFlash - 4096), Sub(b) Assert.Equal(CByte(&HFF), b))
+        Dim logs = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Evririx", "SLP", "Log", CStr(Date.Today.Year))
+        Dim today = IO.Directory.GetFiles(logs, "log-*.txt").Where(Function(l) File.GetLastWriteTime(l) >= started)
+        Assert.Contains(today, Function(l) File.ReadAllText(l, Encoding.Unicode).Contains("Program Flash Memory=""" & prog & """"))
+    End Sub
+
+    <Fact>
+    Public Sub DownloadToSlpOnTheEdpBoardProgramsTheChipDirectly()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim log = "", status = ""
+        WithWindow(Sub(f)
+                       Choose(f, Edp, prog)
+                       f.ConfigButton.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.Empty(Messages)
+        Assert.Equal("OK!", status)
+        Assert.Contains("Verifying Program Flash Memory. . .Done !!", log)
+        Assert.Contains("Verifying Data Flash Memory. . .Done !!", log)
+        Assert.Contains("Check Sum for Program Flash Memory: 0x" & Checksum(prog), log)
+        Assert.Contains("Verifying Customer Info" & vbCrLf & ". . .Done !!", log)
+        Assert.DoesNotContain("Failed", log)
+        Dim chip = Board("board_edp_chip.bin")
+        Assert.Equal(EdpImage + ProgFlash, chip.Length)
+        Assert.Equal(File.ReadAllBytes(prog), chip.Skip(EdpImage).Take(4096).ToArray())
+        Assert.All(chip.Skip(EdpImage + 4096), Sub(b) Assert.Equal(CByte(&HFF), b))
+    End Sub
+
+    <Fact>
+    Public Sub VerifyPassesAfterTheDownloadAndFailsOnceAnotherProgramIsLoaded()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim other = Program("other.bin", 4096, 2)
+        Dim same = "", sameStatus = "", differs = "", differsStatus = ""
+        WithWindow(Sub(f)
+                       Choose(f, Edp, prog)
+                       f.ConfigButton.PerformClick()
+                       f.VerifyButton.Visible = True
+                       f.VerifyButton.PerformClick()
+                       same = f.AutoRichTextBox1.Text
+                       sameStatus = f.StatusLabel.Text
+                       Browse(f, f.ProgBrowseButton, other)
+                       f.VerifyButton.PerformClick()
+                       differs = f.AutoRichTextBox1.Text
+                       differsStatus = f.StatusLabel.Text
+                   End Sub)
+        Assert.Equal("OK!", sameStatus)
+        Assert.Contains("Checking Program Flash Memory Lock Status. . ." & vbCrLf & "Normal Access", same)
+        Assert.Contains("Verifying Program Flash Memory. . .Done !!", same)
+        Assert.DoesNotContain("Failed", same)
+        Assert.Equal("Error!", differsStatus)
+        Assert.Contains("Verifying Program Flash Memory. . .Failed !!", differs)
+        Assert.Contains("Check Sum for Program Flash Memory: 0x" & Checksum(prog), differs)
+        ' Verify only reads: the chip still holds the first program.
+        Assert.Equal(File.ReadAllBytes(prog), Board("board_edp_chip.bin").Skip(EdpImage).Take(4096).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub EraseBlanksTheChipAndVerifyThenReportsTheMismatch()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim erased = "", erasedStatus = "", verified = "", verifiedStatus = ""
+        WithWindow(Sub(f)
+                       Choose(f, Edp, prog)
+                       f.ConfigButton.PerformClick()
+                       f.EraseButton.Visible = True
+                       f.EraseButton.PerformClick()
+                       erased = f.AutoRichTextBox1.Text
+                       erasedStatus = f.StatusLabel.Text
+                       f.VerifyButton.Visible = True
+                       f.VerifyButton.PerformClick()
+                       verified = f.AutoRichTextBox1.Text
+                       verifiedStatus = f.StatusLabel.Text
+                   End Sub)
+        Assert.Equal("OK!", erasedStatus)
+        Assert.Equal("Erasing," & vbCrLf & "Verifying. . .Done !!", erased)
+        Assert.All(Board("board_edp_chip.bin"), Sub(b) Assert.Equal(CByte(&HFF), b))
+        Assert.Equal("Error!", verifiedStatus)
+        Assert.Contains("Verifying Program Flash Memory. . .Failed !!", verified)
+    End Sub
+
+    <Fact>
+    Public Sub ReadChecksTheSettingsBlockTheSlpBoardHolds()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim plain = "", withId = "", idCode = -1
+        ' The read ends in Console.ReadLine (Security.EncryptFile2); a window program has no
+        ' console input, so the line is there at once.
+        Console.SetIn(New StringReader(""))
+        WithWindow(Sub(f)
+                       Choose(f, Slp, prog)
+                       f.ConfigButton.PerformClick()
+                       f.ReadButton.Visible = True
+                       f.ReadButton.PerformClick()
+                       plain = f.StatusLabel.Text
+                       idCode = Public1.DN_Result
+                       ' The project ID a /SLPID run puts into the settings block.
+                       Public1.SLPID_ID = "42"
+                       f.ConfigButton.PerformClick()
+                       f.ReadButton.PerformClick()
+                       withId = f.StatusLabel.Text
+                   End Sub)
+        ' The window itself gives no project ID, which the read reports as 61.
+        Assert.Equal("Error!", plain)
+        Assert.Equal(61, idCode)
+        Assert.Equal("OK!", withId)
+        Dim read = Board("read.tmp")
+        Assert.Equal(Board("board_slp.bin").Take(512), read)
+        Assert.Equal(New Byte() {0, 0, 0, 42}, read.Skip(106).Take(4))
+    End Sub
+
+    <Fact>
+    Public Sub DeviceInfoShowsTheFamilyRevisionAndSizesOfTheChip()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim tree = "", code = -1
+        WithWindow(Sub(f)
+                       Choose(f, Edp, prog)
+                       f.ConfigButton.PerformClick()
+                       ' The chip in the socket: a DC6688 family part (88 66), product code &H95.
+                       Dim info = Board("board_edp_chip.info")
+                       info(1) = &H88 : info(2) = &H66 : info(3) = &H95
+                       File.WriteAllBytes(Path.Combine(Exe, "board_edp_chip.info"), info)
+                       OnDialog(Of ProductInfoDialog)(Sub(d)
+                                                          Dim t = Diagnostics.Stopwatch.StartNew()
+                                                          Do While d.PDInfo1.Nodes.Count = 0 OrElse d.PDInfo1.Nodes(0).Nodes.Count = 0
+                                                              If t.ElapsedMilliseconds > 5000 Then Exit Do
+                                                              Application.DoEvents()
+                                                          Loop
+                                                          tree = TreeText(d.PDInfo1.Nodes)
+                                                      End Sub)
+                       f.ProductInfoButton.Visible = True
+                       f.ProductInfoButton.PerformClick()
+                       code = Public1.DN_Result
+                   End Sub)
+        Assert.Equal(0, code)
+        Assert.Contains("Device Type: " & vbLf & "DC6688FSE", tree)
+        Assert.Contains("Revision: " & vbLf & "0x95", tree)
+        Assert.Contains("Program Flash Memory Lock Status: " & vbLf & "Normal Access", tree)
+        Assert.Contains("Program Flash Memory Space: " & vbLf & "See Marking on Package", tree)
+        Assert.Contains("Data Flash Memory Space: " & vbLf & "64 Bytes", tree)
+        Assert.Contains("Check Sum for Program Flash Memory: " & vbLf & "0x" & Checksum(prog), tree)
+    End Sub
+
+    <Fact>
+    Public Sub DeviceInfoOfAChipThatGivesNoFamilyEndsWith25()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim tree = "", code = -1
+        WithWindow(Sub(f)
+                       Choose(f, Edp, prog)
+                       OnDialog(Of ProductInfoDialog)(Sub(d)
+                                                          Dim t = Diagnostics.Stopwatch.StartNew()
+                                                          Do While Public1.DN_Result <> 25 AndAlso t.ElapsedMilliseconds < 3000
+                                                              Application.DoEvents()
+                                                          Loop
+                                                          tree = TreeText(d.PDInfo1.Nodes)
+                                                      End Sub)
+                       f.ProductInfoButton.Visible = True
+                       f.ProductInfoButton.PerformClick()
+                       code = Public1.DN_Result
+                   End Sub)
+        Assert.Equal(25, code)
+        Assert.Equal("Getting Information. . ." & vbLf, tree)
+    End Sub
+
+    <Fact>
+    Public Sub CustomInfoListsModelVersionAndChecksumOfEachDevice()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim cust = Path.Combine(Work, "cust.bin")
+        File.WriteAllBytes(cust, New Byte() {&H12, &H34, &H56, &H78, 0, 0})
+        Dim text = ""
+        WithWindow(Sub(f)
+                       Choose(f, Slp, prog, cust)
+                       f.ConfigButton.PerformClick()
+                       OnDialog(Of CustomInfoDialog)(Sub(d)
+                                                         d.RunButton.PerformClick()
+                                                         text = d.CustomInfoRichTextBox1.Text
+                                                     End Sub)
+                       f.CustomerInfoButton.Visible = True
+                       f.CustomerInfoButton.PerformClick()
+                   End Sub)
+        Assert.Contains("a) Driver v00000880. . .(1min 20s)Done !!", text)
+        Assert.Contains("Device 1:" & vbCrLf & "Model: 1234" & vbCrLf & "Version: 5678" & vbCrLf & "Checksum: " & Checksum(prog), text)
+        ' Ports 2 to 10 are not in use: no chip answers there.
+        Assert.Contains("Device 10:" & vbCrLf & "Model: FFFF" & vbCrLf & "Version: FFFF" & vbCrLf & "Checksum: FFFF", text)
+        Assert.Equal(10, Count(text, "Device "))
+    End Sub
+
+    <Fact>
+    Public Sub EraseAndProgramRewritesTheChip()
+        Dim prog = Program("prog.bin", 4096, 3)
+        Dim log = "", status = ""
+        WithWindow(Sub(f)
+                       ' The button's own part and board: DC6688FL32TT on the EDP2 board.
+                       Choose(f, Edp, prog, device:="DC6688FLT", part:="DC6688FL32TT", size:="31")
+                       f.Button3.Visible = True
+                       f.Button3.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.Equal("OK!", status)
+        Assert.Equal("Erasing," & vbCrLf & "Programming. . .Done !!", log)
+        Dim chip = Board("board_edp_chip.bin")
+        Assert.Equal(31 * 1024, chip.Length)
+        Assert.Equal(File.ReadAllBytes(prog), chip.Take(4096).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub FileWritesTheSlpImageOfTheProjectToTheNamedBin()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim out = Path.Combine(Work, "image.bin")
+        WithWindow(Sub(f)
+                       Choose(f, Slp, prog)
+                       SaveAs(f.SaveFileDialog1, out)
+                       f.OutFileButton.Visible = True
+                       f.OutFileButton.PerformClick()
+                   End Sub)
+        Assert.Empty(Messages)
+        Dim image = File.ReadAllBytes(out)
+        ' The whole SLP image, &H1C000 bytes, as the board would be given it.
+        Assert.Equal(&H1C000, image.Length)
+        Assert.Equal(File.ReadAllBytes(prog), image.Skip(SlpImage).Take(4096).ToArray())
+        ' The settings block carries the part name for the board's display.
+        Assert.Equal("DC6688F30SE", Encoding.ASCII.GetString(image, 48, 11))
+        Assert.False(File.Exists(Path.Combine(Exe, "image.bin")))
+        Assert.False(File.Exists(Path.Combine(Exe, "write2.tmp")))
+    End Sub
+
+    <Fact>
+    Public Sub ALockedDownloadThroughTheEdp3ControllerChecksTheOneLockOfAnF2scn()
+        Dim prog = Program("prog.bin", 1024, 1)
+        Dim log = "", status = "", verified = ""
+        ' The chip in the socket: a DC6688F2SCN (product code &H87), which has one lock.
+        Dim info(71) As Byte
+        info(1) = &H88 : info(2) = &H66 : info(3) = &H87 : info(4) = &H3
+        For i = 8 To 22
+            info(i) = &HFF
+        Next
+        File.WriteAllBytes(Path.Combine(Exe, "board_edp3_chip.info"), info)
+        WithWindow(Sub(f)
+                       Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688F2SCN", part:="")
+                       f.ProgLockCheckBox.Checked = True
+                       f.ConfigButton.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                       f.VerifyButton.Visible = True
+                       f.VerifyButton.PerformClick()
+                       verified = f.AutoRichTextBox1.Text
+                   End Sub)
+        Assert.Equal("OK!", status)
+        Assert.Contains("Locking," & vbCrLf & "Verifying. . ." & vbCrLf & vbCrLf & "Verifying Customer Info. . .Done !!", log)
+        Assert.DoesNotContain("Failed", log)
+        Assert.Equal(File.ReadAllBytes(prog), Board("board_edp3_chip.bin").Take(1024).ToArray())
+        ' Locked, the chip no longer gives its program back.
+        Assert.Contains("Checking Program Flash Memory Lock Status. . ." & vbCrLf & "No Readback Access", verified)
+    End Sub
+
+    <Fact>
+    Public Sub ARunWithNoPartChosenStopsWithNoIcFamilySelected()
+        Dim status = ""
+        WithWindow(Sub(f)
+                       f.ConfigButton.PerformClick()
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.Equal({"No IC Family Selected"}, Messages)
+        Assert.Equal("Error!", status)
+        Assert.False(File.Exists(Path.Combine(Exe, "board_slp.bin")))
+    End Sub
+
+End Class
