@@ -62,14 +62,15 @@ EXPORT uint8_t extract_byte_from_integer(int16_t value, int16_t option)
  * them. 10, 11 and 13 write 30 bytes to des: byte 3*(port-1) is 1 for a port programmed
  * or matching. 9: des = 10 records of 6 bytes, model, version and checksum of each
  * port's chip (bytes 0..5 of its image, high byte first there), low byte first; FF for
- * a port without a chip.
+ * a port without a chip; then the ten trim words (bytes 6..7 of each image, as they are
+ * there), except under the customer-info logic (XilinxPROM of 0x00000880): 60 bytes.
  */
 static uint32_t slp(int item, const char *src, const char *des)
 {
     char *s = to_path(src), *d = to_path(des), name[32];
     long n, bn, cn, i;
     unsigned char *in = load(s, &n), *board = load_state("board_slp.bin", &bn), *chip;
-    unsigned char out[60];
+    unsigned char out[80];
     uint32_t r = 0;
     int p;
 
@@ -115,7 +116,7 @@ static uint32_t slp(int item, const char *src, const char *des)
             r = save(d, out, 30);
         break;
     case 9:
-        memset(out, 0xFF, 60);
+        memset(out, 0xFF, 80);
         for (p = 0; p < PORTS; p++) {
             sprintf(name, "board_slp_chip%02d.bin", p + 1);
             chip = load_state(name, &cn);
@@ -123,9 +124,15 @@ static uint32_t slp(int item, const char *src, const char *des)
                 out[6 * p + i] = chip[i + 1];
                 out[6 * p + i + 1] = chip[i];
             }
+            if (cn > 7)
+                memcpy(out + 60 + 2 * p, chip + 6, 2);
             free(chip);
         }
-        r = save(d, out, 60);
+        /* The customer-info logic (SettingFile 0x00000880, Run_CustInfo) answers the 60 bytes
+         * of the records; a device's own logic (the auto flow, /SLPC) adds the ten trim words. */
+        chip = load_state("board_slp_logic.txt", &cn);
+        r = save(d, out, chip && strstr((char *)chip, "0x00000880") ? 60 : 80);
+        free(chip);
         break;
     default:
         r = 1;

@@ -6,6 +6,7 @@
  */
 #include <stdio.h>
 #include <stdlib.h>
+#include <string.h>
 #include "board.h"
 
 EXPORT int16_t DirectoryPROM(const char *path)
@@ -23,5 +24,9 @@ EXPORT int32_t XilinxPROM(const char *file, int32_t channel)
     if (!f)
         return 1;
     fclose(f);
+    /* the board now runs this logic (the SLP board's item 9 answers by it) */
+    p = state("board_slp_logic.txt");
+    save(p, file, strlen(file) + 1);
+    free(p);
     return 0;
 }

@@ -422,11 +422,14 @@ Module ISP_Board
         NowDV = Profile.eSelectWhichDevice
         NowP2 = Profile.eSelectWhichPartNo2
         NowMS = Profile.eMSG_ISPBoard
-        ' A special programmer ID with a filled-in description takes precedence. The table lookup
-        ' is skipped, and B_Description and B_Serial keep their previous values. An empty
+        ' A special programmer ID with a filled-in description (/SLPPI, /SLPPV) takes precedence:
+        ' B_Description and B_Serial are taken from it instead of the table. An empty
         ' description means the values come from the board name.
         If SpecialProgrID.eDescription = "" Then
             Board_ID_LKT(Profile.eMSG_ISPBoard)
+        Else
+            B_Description = SpecialProgrID.eDescription
+            B_Serial = SpecialProgrID.eSerial
         End If
         ' Each branch runs the SPI sizing call first and then picks the buffer layout from the
         ' board name. If the board name matches no inner branch, the sizing still happens but
@@ -630,6 +633,9 @@ Module ISP_Board
         NowMS = MSG_ISPBoard
         If SpecialProgrID.eDescription = "" Then
             Board_ID_LKT(MSG_ISPBoard)
+        Else
+            B_Description = SpecialProgrID.eDescription
+            B_Serial = SpecialProgrID.eSerial
         End If
         If NowPF = "DC6288" Then
             SPIProg_DownloadSize1(ProgSize, DataSize)

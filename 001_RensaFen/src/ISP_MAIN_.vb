@@ -115,6 +115,9 @@ Module ISP_MAIN_
                 UI_Mode(i) = Arg.Substring("/ID".Length + 1)
                 i += 1
             ElseIf Arg.StartsWith("/HEX:") Then
+                ' The program file of /P is slot 3 (LoadP2_Rev5_x), after the /ID slot that
+                ' Overwrite_Settings reads, also when no /ID comes first.
+                If i < 3 Then i = 3
                 UI_Mode(i) = Arg.Substring("/HEX".Length + 1)
                 i += 1
             ElseIf Arg.StartsWith("/TM:") Then
@@ -183,6 +186,12 @@ Module ISP_MAIN_
         ' configuration dialog.
         Select Case UI_Mode(0)
             Case "/APR"
+                ' A project file that is not there ends with the program's own code and message.
+                If Not FileManage.FExists(UI_Mode(1)) Then
+                    DisplayErrMessage(ShowMsgMode, " Project File not found !! ", sFile_SYS, ErrLineNo, 48, " Error ")
+                    DN_Result = EC_UNCFileNotExist
+                    Exit Select
+                End If
                 LoadP2_Setting3(UI_Mode(1))
                 DN_Result = Chk_Part_No_Exist(DcmSelectWhichFamily, DcmSelectWhichDevice, DcmSelectWhichPartNo2)
                 ' The message box is shown only for result 64.

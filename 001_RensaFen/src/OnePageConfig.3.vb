@@ -146,13 +146,29 @@ Partial Public Class OnePageConfig
         EnableReadOM = False
 
         If UI_Mode(0) <> "" Then
+            ' The modes that run by themselves report their messages as ERRORn lines of the
+            ' /SLPR result file (slot 2), numbered with the AppendTxt reports. In /P and /EMT slot 2
+            ' is no result file and the message boxes stay.
+            If UI_Mode(0) <> DN_cmd And UI_Mode(0) <> EMT_cmd And UI_Mode(2) <> "" Then
+                ShowMsgMode = 1
+                sFile_SYS = UI_Mode(2)
+            End If
+            ' A project file that is not there ends the run, as an old driver does in Load1. /EMT
+            ' saves its project under UI_Mode(1), so there the file may still be new. The exit waits
+            ' for the window's message loop: Mono disposes a dialog that exits during its Load.
+            If UI_Mode(0) <> EMT_cmd And Not FileManage.FExists(UI_Mode(1)) Then
+                DisplayErrMessage(ShowMsgMode, " Project File not found !! ", sFile_SYS, ErrLineNo, 48, " Error ")
+                DN_Result = EC_UNCFileNotExist
+                BeginInvoke(New MethodInvoker(AddressOf Application.Exit))
+                Exit Sub
+            End If
             ImportPrjStatus = LoadProjectB(UI_Mode(1))
             Call Misc_B()
             Call SLPX_RstTrimmingOption(FactTrimRadio, OnSiteTrimRadio)
             Call LoadProgQty_Cmd()
-            ' Only these modes have a job in Action1, and only a full load (40, as LoadProject
-            ' counts it) is run; otherwise the window waits for the user.
-            If (UI_Mode(0) = SLPA_cmd Or UI_Mode(0) = SLPV_cmd) And ImportPrjStatus = 40 Then
+            ' Every mode but the two window modes has a job in Action1, and only a full load (40,
+            ' as LoadProject counts it) is run; otherwise the window waits for the user.
+            If UI_Mode(0) <> DN_cmd And UI_Mode(0) <> EMT_cmd And ImportPrjStatus = 40 Then
                 Timer1.Enabled = True
             End If
         Else

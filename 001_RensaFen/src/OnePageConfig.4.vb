@@ -158,6 +158,13 @@ L1:
         Dim SWD, SWP As String
         Dim ProgIC As Boolean = ProgramICCheckBox.Checked
         Dim item As Short = USB_AutoFn
+        ' /SLPC reads the checksums of the programmed devices (item 9) after the download; a
+        ' customer image (/SLPU) programs through AUTO v2 (item 13), which sends it.
+        If UI_Mode(0) = SLPC_cmd Then
+            item = USB_ChecksumFn
+        ElseIf SLPU_Custom2 <> "" Then
+            item = USB_AutoFn2
+        End If
 
         SWD = Public1.SelectWhichDevice
         SWP = Public1.SelectWhichPartNo2

@@ -1345,12 +1345,68 @@ ErrHand:
 
     ''' <summary>
     ''' The job of ConfigButton ("Download to SLP"), also run by Timer1 in the command-line modes.
-    ''' It shares the Action5 frame, which picks the worker by the button caption.
+    ''' It shares the Action5 frame, which picks the worker by the button caption and, for that
+    ''' button, by the mode; a command-line mode then writes its result file.
     ''' </summary>
     Private Sub Action1(ByVal WhichAction As Button)
+        Dim SLP_ID As Board_USB_ID
+
         ' A run stopped by Check_SettingsA never sets DN_Result, and Timer1_Tick exits on 0.
         DN_Result = EC_Unkown
-        Action5(WhichAction)
+        ' /SLPX downloads to the SLP board found on the USB (B_SLP), whatever board the project
+        ' names, and programs no IC.
+        If UI_Mode(0) = SLPX_cmd Then
+            ProgramICCheckBox.Checked = False
+            If Chk_DC6688SLP_Ver2(SLP_ID) = EC_OK Then
+                B_SLP = SLP_ID.eSLP
+            Else
+                DN_Result = EC_No_SLP_Board_NG
+            End If
+        End If
+        If DN_Result = EC_Unkown Then Action5(WhichAction)
+
+        ' The command-line modes report to the result file of /SLPR, which must exist already.
+        ' read.tmp holds the board's answer to the last command: the port flags of items 10 and
+        ' 11, the records of item 9.
+        Select Case UI_Mode(0)
+            Case SLPA_cmd, SLPV_cmd, SLPC_cmd, SLPDI_cmd
+                AppendTxt2(AutoRichTextBox1, File_T, UI_Mode(2), DN_Result)
+            Case SLPL_cmd
+                AppendTxt3(File_T, UI_Mode(2), DN_Result, SLP_Block)
+            Case SLPX_cmd, SLPA2R_cmd
+                AppendTxt4(AutoRichTextBox1, UI_Mode(2), DN_Result)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' /SLPL: reads the 128-byte settings block of the SLP board into SLP_Block. Its bytes 48 to 79
+    ''' hold the two LCD lines.
+    ''' </summary>
+    Private Sub readSLP_Block()
+        AutoResult = EC_OK
+        Read_AT29LV_128byte(0, AutoRichTextBox1, SLP_Block)
+        DN_Result = AutoResult
+    End Sub
+
+    ''' <summary>
+    ''' /SLPA2R: the slave-mode read after an AUTO v2 run, of the same 128 bytes.
+    ''' </summary>
+    Private Sub readSLP_Auto2()
+        AutoResult = EC_OK
+        Auto2_Read_CmdA(0, AutoRichTextBox1, SLP_Block, 128)
+        DN_Result = AutoResult
+    End Sub
+
+    ''' <summary>
+    ''' /SLDI: writes the programmer ID given after the result file (/SLPK or /ID, slot 3) into byte
+    ''' 31 of the block of the SLP board found on the USB.
+    ''' </summary>
+    Private Sub writeSLP_UserID()
+        Dim SLP_ID As Board_USB_ID
+
+        AutoResult = Chk_DC6688SLP_Ver2(SLP_ID)
+        If AutoResult = EC_OK Then Write_UserID(0, CByte(UI_Mode(3)), AutoRichTextBox1, SLP_ID)
+        DN_Result = AutoResult
     End Sub
 
     ''' <summary>
@@ -1421,12 +1477,22 @@ ErrHand:
 
                     Action_Verify2()
                 Case "Download to SLP"
-                    ' /SLPV runs the Download button's job as a verify.
-                    If UI_Mode(0) = SLPV_cmd Then
-                        Action_Verify2()
-                    Else
-                        Action_Run(AddressOf writeISP)
-                    End If
+                    ' A command-line mode runs its own job; a plain start, /SLPA, /SLPC and /SLPX
+                    ' run the download, which takes the board item of the mode.
+                    Select Case UI_Mode(0)
+                        Case SLPV_cmd
+                            Action_Verify2()
+                        Case SLPS_cmd
+                            Action_Run(AddressOf readSLP_Setting)
+                        Case SLPL_cmd
+                            Action_Run(AddressOf readSLP_Block)
+                        Case SLPA2R_cmd
+                            Action_Run(AddressOf readSLP_Auto2)
+                        Case SLPDI_cmd
+                            Action_Run(AddressOf writeSLP_UserID)
+                        Case Else
+                            Action_Run(AddressOf writeISP)
+                    End Select
                 Case "Read"
                     Action_Run(AddressOf readSLP_Setting)
                 Case "Erase"

@@ -53,4 +53,9 @@ Partial Public Class OnePageConfig
     Dim WizardNextButton As New Button
     Dim WizardFreqLabel2 As New Label
 
+    ''' <summary>
+    ''' The block /SLPL and /SLPA2R read from the SLP board, for the result file.
+    ''' </summary>
+    Dim SLP_Block(127) As Byte
+
 End Class
