@@ -247,13 +247,13 @@ L3:     AutoResult = 102
 
         ' The size of write.tmp is taken before the transfer and is used for both the read-back
         ' length and the verify range.
-        lTargetFileSize = FileLen(B_Description & "write.tmp")
+        lTargetFileSize = FileLen("write.tmp")
         DllResult = OpenDevice(B_Description, B_Serial, OW_SL_Version)
 
 
         If DllResult = 0 Then
 
-            ErrThis = hardware_settings_usb_02(7, "", 0, 0, B_Description & "write.tmp", B_Description & "read.tmp", 0) '  myTimeout BufferDataSize
+            ErrThis = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0) '  myTimeout BufferDataSize
 
             If ErrThis <> 0 Then
                 tempStr = "Failed !!"
@@ -275,7 +275,7 @@ L3:     AutoResult = 102
         ResetXilinx(20, 1300)
         CloseDevice()
         ' -----------------------------------------------
-        myByte = ReadBinaryToBuffer(Profile.eFile.eFillNotUsedByteProgram, lTargetFileSize, B_Description & "read.tmp", B_Description)
+        myByte = ReadBinaryToBuffer(Profile.eFile.eFillNotUsedByteProgram, lTargetFileSize, "read.tmp", B_Description)
         lread = lTargetFileSize
         ' The element at index lTargetFileSize, one past the data read back, is treated as a
         ' status flag. Nonzero fails the step.
@@ -283,7 +283,7 @@ L3:     AutoResult = 102
             AutoResult = 1
             Exit Function
         End If
-        ErrThis = DC_Verify(lTargetFileSize / BufferUA_DataLen, B_Description & "write.tmp", B_Description & "read.tmp", 0, lTargetFileSize - 1, 1)
+        ErrThis = DC_Verify(lTargetFileSize / BufferUA_DataLen, "write.tmp", "read.tmp", 0, lTargetFileSize - 1, 1)
 
         tempStr = vbCrLf & vbCrLf & "Verifying Image File. . ."
         lCurPos = InsertTextInRTB(RTB, lCurPos, tempStr, Color.Black)

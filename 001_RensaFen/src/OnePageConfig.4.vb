@@ -548,7 +548,7 @@ L0:
             If Not (SaveFolderDialog.SelectedPath = "") Then
                 ' "C:\Work\Demo" gives "Demo" and the file "C:\Work\Demo\Demo.dcx". A path ending
                 ' in "\", such as a drive root, gives an empty name and "D:\.dcx".
-                FileNameFolder = Mid(SaveFolderDialog.SelectedPath, InStrRev(SaveFolderDialog.SelectedPath, "\") + 1)
+                FileNameFolder = GetFilename(SaveFolderDialog.SelectedPath)
 
 
                 Public1.SelectedFileNameProject = Path.Combine(SaveFolderDialog.SelectedPath, FileNameFolder & ".dcx")

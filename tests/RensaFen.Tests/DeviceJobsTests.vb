@@ -179,6 +179,21 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub DownloadToSlpOfAnFl96PartSendsTheImageFileItWrote()
+        Dim prog = Program("prog.bin", 4096, 3)
+        Dim log = "", status = ""
+        WithWindow(Sub(f)
+                       Choose(f, Slp, prog, device:="DC6688FLT", part:="DC6688FL96TT/TH", size:="32")
+                       f.ConfigButton.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.DoesNotContain("Failed", log)
+        Assert.Equal("OK!", status)
+        Assert.Equal(Board("board_slp.bin"), Board("board_slp_chip01.bin"))
+    End Sub
+
+    <Fact>
     Public Sub DownloadToSlpOnTheEdpBoardProgramsTheChipDirectly()
         Dim prog = Program("prog.bin", 4096, 1)
         Dim log = "", status = ""
