@@ -36,6 +36,8 @@ Public Class DeviceJobsTests
         If IO.Directory.Exists(Work) Then IO.Directory.Delete(Work, True)
         IO.Directory.CreateDirectory(Work)
         DialogError = Nothing
+        ' A fresh process has no production file open; an earlier test in this one may have.
+        Public1.ProjectNameA = ""
     End Sub
 
     ''' <summary>A program image of n bytes; the seed makes another program.</summary>
