@@ -71,32 +71,20 @@ Public Class CommandLineTests
         Dim settings = Path.Combine(ExeDir, "SETTINGS.TXT")
         File.Delete(settings)
         Ui.Run(Sub()
-                   Dim err As Exception = Nothing
-                   Dim tm As New Timer With {.Interval = 100}
-                   AddHandler tm.Tick, Sub()
-                                           Dim f = Application.OpenForms.OfType(Of OnePageConfig).FirstOrDefault()
-                                           If f Is Nothing OrElse Not f.Visible Then Return
-                                           tm.Stop()
-                                           Try
-                                               Pick(f.SelectFamilyCombo, family)
-                                               Pick(f.SelectDeviceCombo, device)
-                                               If f.SelectPartNoCombo.Enabled Then Pick(f.SelectPartNoCombo, part)
-                                               Pick(f.SelectSLBoardCombo, board)
-                                               If f.SelectProgSizeCombo.Enabled Then Pick(f.SelectProgSizeCombo, size)
-                                               f.OpenFileDialog1.FileName = hex
-                                               f.ProgBrowseButton.PerformClick()
-                                               Application.DoEvents()
-                                               f.SaveFolderDialog.SelectedPath = folder
-                                               f.ProjectFileToolStripMenuItem.PerformClick()
-                                               Application.DoEvents()
-                                           Catch ex As Exception
-                                               err = ex
-                                           End Try
-                                           f.Close()
-                                       End Sub
-                   tm.Start()
+                   WhenShown(Of OnePageConfig)(Sub(f)
+                                                    Pick(f.SelectFamilyCombo, family)
+                                                    Pick(f.SelectDeviceCombo, device)
+                                                    If f.SelectPartNoCombo.Enabled Then Pick(f.SelectPartNoCombo, part)
+                                                    Pick(f.SelectSLBoardCombo, board)
+                                                    If f.SelectProgSizeCombo.Enabled Then Pick(f.SelectProgSizeCombo, size)
+                                                    f.OpenFileDialog1.FileName = hex
+                                                    f.ProgBrowseButton.PerformClick()
+                                                    Application.DoEvents()
+                                                    f.SaveFolderDialog.SelectedPath = folder
+                                                    f.ProjectFileToolStripMenuItem.PerformClick()
+                                                    Application.DoEvents()
+                                                End Sub)
                    ISP_MAIN_.Main()
-                   If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
                End Sub)
         File.Delete(settings)
         Assert.Empty(Messages)

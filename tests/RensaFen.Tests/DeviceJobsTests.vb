@@ -24,7 +24,6 @@ Public Class DeviceJobsTests
 
     Private Shared ReadOnly Exe As String = AppDomain.CurrentDomain.BaseDirectory
     Private Shared ReadOnly Work As String = Path.Combine(Path.GetTempPath(), "rensafen-devicejobs-" & Process.GetCurrentProcess().Id)
-    Private Shared DialogError As Exception
 
     Public Sub New()
         ' A blank board, no last session, no files of an earlier test.
@@ -35,7 +34,6 @@ Public Class DeviceJobsTests
         File.Delete(Path.Combine(Exe, "read.tmp"))
         If IO.Directory.Exists(Work) Then IO.Directory.Delete(Work, True)
         IO.Directory.CreateDirectory(Work)
-        DialogError = Nothing
         ' A fresh process has no production file open; an earlier test in this one may have.
         Public1.ProjectNameA = ""
     End Sub
@@ -81,42 +79,12 @@ Public Class DeviceJobsTests
 
     ''' <summary>Starts the program as Main does, runs the job once the window shows, closes it.</summary>
     Private Shared Sub WithWindow(job As Action(Of OnePageConfig))
-        Dim err As Exception = Nothing
         Ui.Run(Sub()
-                   Dim tm As New Timer With {.Interval = 100}
-                   AddHandler tm.Tick, Sub()
-                                           Dim f = Application.OpenForms.OfType(Of OnePageConfig).FirstOrDefault()
-                                           If f Is Nothing OrElse Not f.Visible Then Return
-                                           tm.Stop()
-                                           Try
-                                               job(f)
-                                           Catch ex As Exception
-                                               err = ex
-                                           End Try
-                                           f.Close()
-                                       End Sub
-                   tm.Start()
+                   WhenShown(Of OnePageConfig)(Sub(f)
+                                                    job(f)
+                                                End Sub)
                    ISP_MAIN_.Main()
                End Sub)
-        If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
-        If DialogError IsNot Nothing Then Throw New Exception(DialogError.ToString(), DialogError)
-    End Sub
-
-    ''' <summary>Once the program shows a dialog of type T, runs act on it and closes it.</summary>
-    Private Shared Sub OnDialog(Of T As Form)(act As Action(Of T))
-        Dim tm As New Timer With {.Interval = 50}
-        AddHandler tm.Tick, Sub()
-                                Dim d = Application.OpenForms.OfType(Of T).FirstOrDefault()
-                                If d Is Nothing OrElse Not d.Visible Then Return
-                                tm.Stop()
-                                Try
-                                    act(d)
-                                Catch ex As Exception
-                                    DialogError = ex
-                                End Try
-                                d.Close()
-                            End Sub
-        tm.Start()
     End Sub
 
     ''' <summary>Types the name into the save dialog the program opens next and presses Save.</summary>
@@ -309,7 +277,7 @@ Public Class DeviceJobsTests
                        Dim info = Board("board_edp_chip.info")
                        info(1) = &H88 : info(2) = &H66 : info(3) = &H95
                        File.WriteAllBytes(Path.Combine(Exe, "board_edp_chip.info"), info)
-                       OnDialog(Of ProductInfoDialog)(Sub(d)
+                       WhenShown(Of ProductInfoDialog)(Sub(d)
                                                           Dim t = Diagnostics.Stopwatch.StartNew()
                                                           Do While d.PDInfo1.Nodes.Count = 0 OrElse d.PDInfo1.Nodes(0).Nodes.Count = 0
                                                               If t.ElapsedMilliseconds > 5000 Then Exit Do
@@ -336,7 +304,7 @@ Public Class DeviceJobsTests
         Dim tree = "", code = -1
         WithWindow(Sub(f)
                        Choose(f, Edp, prog)
-                       OnDialog(Of ProductInfoDialog)(Sub(d)
+                       WhenShown(Of ProductInfoDialog)(Sub(d)
                                                           Dim t = Diagnostics.Stopwatch.StartNew()
                                                           Do While Public1.DN_Result <> 25 AndAlso t.ElapsedMilliseconds < 3000
                                                               Application.DoEvents()
@@ -360,7 +328,7 @@ Public Class DeviceJobsTests
         WithWindow(Sub(f)
                        Choose(f, Slp, prog, cust)
                        f.ConfigButton.PerformClick()
-                       OnDialog(Of CustomInfoDialog)(Sub(d)
+                       WhenShown(Of CustomInfoDialog)(Sub(d)
                                                          d.RunButton.PerformClick()
                                                          text = d.CustomInfoRichTextBox1.Text
                                                      End Sub)

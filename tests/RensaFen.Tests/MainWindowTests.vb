@@ -19,24 +19,12 @@ Public Class MainWindowTests
         File.Delete(settings)
         Try
             Ui.Run(Sub()
-                       Dim err As Exception = Nothing
                        Dim shown = False
-                       Dim tm As New Timer With {.Interval = 100}
-                       AddHandler tm.Tick, Sub()
-                                               Dim f = Application.OpenForms.OfType(Of OnePageConfig).FirstOrDefault()
-                                               If f Is Nothing OrElse Not f.Visible Then Return
-                                               tm.Stop()
-                                               shown = True
-                                               Try
-                                                   body(f)
-                                               Catch ex As Exception
-                                                   err = ex
-                                               End Try
-                                               f.Close()
-                                           End Sub
-                       tm.Start()
+                       WhenShown(Of OnePageConfig)(Sub(f)
+                                                        shown = True
+                                                        body(f)
+                                                    End Sub)
                        ISP_MAIN_.Main()
-                       If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
                        Assert.True(shown, "The main window did not open.")
                    End Sub)
         Finally

@@ -26,47 +26,15 @@ Public Class MenuTests
         Public1.MainTitle = "SLP.exe"
         Try
             Ui.Run(Sub()
-                       Dim err As Exception = Nothing
-                       Dim tm As New Timer With {.Interval = 100}
-                       AddHandler tm.Tick, Sub()
-                                               Dim f = Application.OpenForms.OfType(Of OnePageConfig).FirstOrDefault()
-                                               If f Is Nothing OrElse Not f.Visible Then Return
-                                               tm.Stop()
-                                               Try
-                                                   body(f)
-                                               Catch ex As Exception
-                                                   err = ex
-                                               End Try
-                                               f.Close()
-                                           End Sub
-                       tm.Start()
+                       WhenShown(Of OnePageConfig)(Sub(f)
+                                                        body(f)
+                                                    End Sub)
                        ISP_MAIN_.Main()
-                       If err Is Nothing Then err = DialogError
-                       If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
                    End Sub)
         Finally
             File.Delete(settings)
             File.Delete(marker)
         End Try
-    End Sub
-
-    Private DialogError As Exception
-
-    ''' <summary>When the program's own dialog T shows, act gets it; the dialog is closed after.</summary>
-    Private Sub WhenShown(Of T As Form)(act As Action(Of T))
-        Dim tm As New Timer With {.Interval = 50}
-        AddHandler tm.Tick, Sub()
-                                Dim d = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible)
-                                If d Is Nothing Then Return
-                                tm.Stop()
-                                Try
-                                    act(d)
-                                Catch ex As Exception
-                                    DialogError = ex
-                                End Try
-                                d.Close()
-                            End Sub
-        tm.Start()
     End Sub
 
     ''' <summary>Types the name into the file dialog the program opens next and presses its button.</summary>

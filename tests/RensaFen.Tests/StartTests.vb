@@ -8,15 +8,7 @@ Public Class StartTests
         Dim families As String() = Nothing
         Dim code As Integer = -1
         Ui.Run(Sub()
-                   Dim tm As New Timer With {.Interval = 200}
-                   AddHandler tm.Tick, Sub()
-                                           Dim f = Application.OpenForms.OfType(Of OnePageConfig).FirstOrDefault()
-                                           If f Is Nothing OrElse Not f.Visible Then Return
-                                           tm.Stop()
-                                           families = Entries(f.SelectFamilyCombo)
-                                           f.Close()
-                                       End Sub
-                   tm.Start()
+                   WhenShown(Of OnePageConfig)(Sub(f) families = Entries(f.SelectFamilyCombo))
                    code = ISP_MAIN_.Main()
                End Sub)
         Assert.Empty(Messages)

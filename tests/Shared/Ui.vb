@@ -10,11 +10,13 @@ Public Module Ui
 
     Public Messages As New List(Of String)
     Public Answer As DialogResult = DialogResult.OK
+    Private ShownError As Exception
 
     Public Sub Run(body As Action)
         Dim err As Exception = Nothing
         Messages.Clear()
         Answer = DialogResult.OK
+        ShownError = Nothing
         Dim t As New Thread(Sub()
                                 Dim tm As New Windows.Forms.Timer With {.Interval = 50}
                                 AddHandler tm.Tick, AddressOf AnswerModal
@@ -32,6 +34,7 @@ Public Module Ui
         t.SetApartmentState(ApartmentState.STA)
         t.Start()
         t.Join()
+        If err Is Nothing Then err = ShownError
         If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
     End Sub
 
@@ -43,6 +46,26 @@ Public Module Ui
                 f.DialogResult = Answer
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Once a window of type T shows, act drives it and the window is closed, as a user would;
+    ''' what act throws, Run throws again.
+    ''' </summary>
+    Public Sub WhenShown(Of T As Form)(act As Action(Of T))
+        Dim tm As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                Dim f = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible)
+                                If f Is Nothing Then Return
+                                tm.Stop()
+                                Try
+                                    act(f)
+                                Catch ex As Exception
+                                    If ShownError Is Nothing Then ShownError = ex
+                                End Try
+                                f.Close()
+                            End Sub
+        tm.Start()
     End Sub
 
     ''' <summary>Selects the entry as a user's pick would, and lets the window catch up.</summary>
