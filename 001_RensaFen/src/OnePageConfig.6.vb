@@ -971,15 +971,25 @@ ErrHand:
 
     ''' <summary>
     ''' The SL board options (ports, buzzer, IC programming) apply to the SLP boards only. The run
-    ''' frames disable them during a run and call this instead of re-enabling them.
+    ''' frames disable them during a run and call this instead of re-enabling them. In the Test
+    ''' layout Option 2 shows the jobs of the chosen board: the SLP image jobs (set 1) and Custom
+    ''' Info on an SLP board, Device Info and Erase on an EDP board, Debug (set 5) on the EDP3 one.
     ''' </summary>
     Private Sub RstMiscBox()
         Select Case NowMSG_ISPBoard
             Case "DCT-SLP Rev3.3", "DC6688SLP-USB Rev3.2", "DC6688SLP-USB Rev3.1", "DC6688SLP-USB Rev3.0", "DC6688SLP-USB Rev2.0"
                 SLBoardOption.Enabled = True
+                If TestLayout Then CtrlSet_1()
+            Case "DCT-EDP Rev3.0"
+                SLBoardOption.Enabled = False
+                If TestLayout Then CtrlSet_5()
             Case Else
                 SLBoardOption.Enabled = False
+                If TestLayout Then CtrlSet_4()
         End Select
+        CustomerInfoButton.Visible = TestLayout And InStr(NowMSG_ISPBoard, "SLP") > 0
+        ProductInfoButton.Visible = TestLayout And InStr(NowMSG_ISPBoard, "EDP") > 0
+        EraseButton.Visible = TestLayout And InStr(NowMSG_ISPBoard, "EDP") > 0
     End Sub
 
     Private Sub LoadProgQty_Cmd()
@@ -997,8 +1007,12 @@ ErrHand:
         Dim Account As String = frm_login.SelectAccountName()
 
         ' OnePageConfig_Load2 runs before the title and layout are set, so the account-specific
-        ' settings below come after it.
+        ' settings below come after it; the Test layout's board jobs go until Environment_DC.
+        ' "OK" saves the project named by /EMT; the other modes show "Download to SLP" beneath it.
+        TestLayout = False
+        RstMiscBox()
         OnePageConfig_Load2()
+        Config2_Button.Visible = (UI_Mode(0) = EMT_cmd)
 
         ' /P ignores the account. /EMT only appends it to the title. Other modes pick the layout
         ' from the account, and unknown names get the default layout.
@@ -1078,6 +1092,7 @@ ErrHand:
         Product_Additional_OptionB()
 
 
+        TestLayout = True
         RstMiscBox()
 
     End Sub

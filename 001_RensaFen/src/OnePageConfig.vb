@@ -58,4 +58,10 @@ Partial Public Class OnePageConfig
     ''' </summary>
     Dim SLP_Block(127) As Byte
 
+    ''' <summary>
+    ''' Set while the Test layout (Environment_DC) is in place: there Option 2 offers the jobs of
+    ''' the chosen board (RstMiscBox).
+    ''' </summary>
+    Dim TestLayout As Boolean
+
 End Class

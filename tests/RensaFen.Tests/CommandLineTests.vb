@@ -415,7 +415,8 @@ Public Class CommandLineTests
                               Pick(f.SelectPartNoCombo, "DC6688FL32TT")
                               Pick(f.SelectSLBoardCombo, "DCT-SLP Rev3.3")
                               Pick(f.SelectProgSizeCombo, "16")
-                              f.Config2_Button.PerformClick()
+                              ' The big button a user clicks is "OK" here.
+                              CType(f.GetChildAtPoint(f.ConfigButton.Location + New Drawing.Size(5, 5), GetChildAtPointSkip.Invisible), Button).PerformClick()
                           End Sub)
         Assert.Empty(Messages)
         Assert.Equal("Programming Settings", title)

@@ -5,9 +5,9 @@ Imports RensaFen
 
 ''' <summary>
 ''' The device jobs of the main window (Download to SLP, Verify, Read, Erase, Device Info, Custom
-''' Info, Erase + Program, File), each run through its button against the board stand-in of
-''' stubs/, whose state files lie beside the exe. A button that only some accounts see is made
-''' visible first, as that account's layout would.
+''' Info, Erase + Program, File, Verify Progr, Debug), each run through its button against the
+''' board stand-in of stubs/, whose state files lie beside the exe. The window opens in the Test
+''' layout (develop.tmp beside the exe), which offers the jobs of the chosen board.
 ''' </summary>
 Public Class DeviceJobsTests
 
@@ -77,14 +77,24 @@ Public Class DeviceJobsTests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Starts the program as Main does, runs the job once the window shows, closes it.</summary>
+    ''' <summary>
+    ''' Starts the program as Main does in the Test layout, runs the job once the window shows,
+    ''' closes it and removes the session SETTINGS.TXT keeps.
+    ''' </summary>
     Private Shared Sub WithWindow(job As Action(Of OnePageConfig))
-        Ui.Run(Sub()
-                   WhenShown(Of OnePageConfig)(Sub(f)
-                                                    job(f)
-                                                End Sub)
-                   ISP_MAIN_.Main()
-               End Sub)
+        Dim marker = Path.Combine(Exe, "develop.tmp")
+        File.WriteAllText(marker, "")
+        Try
+            Ui.Run(Sub()
+                       WhenShown(Of OnePageConfig)(Sub(f)
+                                                        job(f)
+                                                    End Sub)
+                       ISP_MAIN_.Main()
+                   End Sub)
+        Finally
+            File.Delete(marker)
+            File.Delete(Path.Combine(Exe, "SETTINGS.TXT"))
+        End Try
     End Sub
 
     ''' <summary>Types the name into the save dialog the program opens next and presses Save.</summary>
@@ -194,7 +204,6 @@ Public Class DeviceJobsTests
         WithWindow(Sub(f)
                        Choose(f, Edp, prog)
                        f.ConfigButton.PerformClick()
-                       f.VerifyButton.Visible = True
                        f.VerifyButton.PerformClick()
                        same = f.AutoRichTextBox1.Text
                        sameStatus = f.StatusLabel.Text
@@ -221,11 +230,9 @@ Public Class DeviceJobsTests
         WithWindow(Sub(f)
                        Choose(f, Edp, prog)
                        f.ConfigButton.PerformClick()
-                       f.EraseButton.Visible = True
                        f.EraseButton.PerformClick()
                        erased = f.AutoRichTextBox1.Text
                        erasedStatus = f.StatusLabel.Text
-                       f.VerifyButton.Visible = True
                        f.VerifyButton.PerformClick()
                        verified = f.AutoRichTextBox1.Text
                        verifiedStatus = f.StatusLabel.Text
@@ -247,7 +254,6 @@ Public Class DeviceJobsTests
         WithWindow(Sub(f)
                        Choose(f, Slp, prog)
                        f.ConfigButton.PerformClick()
-                       f.ReadButton.Visible = True
                        f.ReadButton.PerformClick()
                        plain = f.StatusLabel.Text
                        idCode = Public1.DN_Result
@@ -285,7 +291,6 @@ Public Class DeviceJobsTests
                                                           Loop
                                                           tree = TreeText(d.PDInfo1.Nodes)
                                                       End Sub)
-                       f.ProductInfoButton.Visible = True
                        f.ProductInfoButton.PerformClick()
                        code = Public1.DN_Result
                    End Sub)
@@ -311,7 +316,6 @@ Public Class DeviceJobsTests
                                                           Loop
                                                           tree = TreeText(d.PDInfo1.Nodes)
                                                       End Sub)
-                       f.ProductInfoButton.Visible = True
                        f.ProductInfoButton.PerformClick()
                        code = Public1.DN_Result
                    End Sub)
@@ -332,7 +336,6 @@ Public Class DeviceJobsTests
                                                          d.RunButton.PerformClick()
                                                          text = d.CustomInfoRichTextBox1.Text
                                                      End Sub)
-                       f.CustomerInfoButton.Visible = True
                        f.CustomerInfoButton.PerformClick()
                    End Sub)
         Assert.Contains("a) Driver v00000880. . .(1min 20s)Done !!", text)
@@ -349,6 +352,7 @@ Public Class DeviceJobsTests
         WithWindow(Sub(f)
                        ' The button's own part and board: DC6688FL32TT on the EDP2 board.
                        Choose(f, Edp, prog, device:="DC6688FLT", part:="DC6688FL32TT", size:="31")
+                       ' Only the button's own log-in shows it, which no account here can give.
                        f.Button3.Visible = True
                        f.Button3.PerformClick()
                        log = f.AutoRichTextBox1.Text
@@ -368,7 +372,6 @@ Public Class DeviceJobsTests
         WithWindow(Sub(f)
                        Choose(f, Slp, prog)
                        SaveAs(f.SaveFileDialog1, out)
-                       f.OutFileButton.Visible = True
                        f.OutFileButton.PerformClick()
                    End Sub)
         Assert.Empty(Messages)
@@ -399,7 +402,6 @@ Public Class DeviceJobsTests
                        f.ConfigButton.PerformClick()
                        log = f.AutoRichTextBox1.Text
                        status = f.StatusLabel.Text
-                       f.VerifyButton.Visible = True
                        f.VerifyButton.PerformClick()
                        verified = f.AutoRichTextBox1.Text
                    End Sub)
@@ -409,6 +411,55 @@ Public Class DeviceJobsTests
         Assert.Equal(File.ReadAllBytes(prog), Board("board_edp3_chip.bin").Take(1024).ToArray())
         ' Locked, the chip no longer gives its program back.
         Assert.Contains("Checking Program Flash Memory Lock Status. . ." & vbCrLf & "No Readback Access", verified)
+    End Sub
+
+    <Fact>
+    Public Sub TheTestLayoutOffersTheJobsOfTheChosenBoardAndDownloadWhereTheBigButtonStands()
+        Dim prog = Program("prog.bin", 1024, 1)
+        Dim offered As New List(Of String)
+        WithWindow(Sub(f)
+                       Dim jobs As Control() = {f.OutFileButton, f.VerifyProgImage, f.QtyCheck, f.IDCheck, f.CustomerInfoButton, f.ProductInfoButton, f.EraseButton, f.DebugButton}
+                       Dim look = Sub() offered.Add(String.Join(", ", jobs.Where(Function(c) c.Visible).Select(Function(c) c.Text)))
+                       Choose(f, Slp, prog)
+                       look()
+                       Pick(f.SelectSLBoardCombo, Edp)
+                       look()
+                       Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688F2SCN", part:="")
+                       look()
+                       Assert.Same(f.ConfigButton, f.GetChildAtPoint(f.ConfigButton.Location + New Drawing.Size(5, 5), GetChildAtPointSkip.Invisible))
+                   End Sub)
+        Assert.Equal({"File, Verify Progr, Prog.Qty:, Check Customer ID -> Mask:, Custom Info", "Device Info, Erase", "Device Info, Erase, Debug"}, offered)
+    End Sub
+
+    <Fact>
+    Public Sub VerifyProgrReadsTheImageBackFromTheSlpBoard()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim status = ""
+        WithWindow(Sub(f)
+                       Choose(f, Slp, prog)
+                       f.ConfigButton.PerformClick()
+                       f.VerifyProgImage.PerformClick()
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.Empty(Messages)
+        Assert.Equal("OK!", status)
+    End Sub
+
+    <Fact>
+    Public Sub DebugProgramsTheTestBlockThroughTheEdp3ControllerAndReadsItBack()
+        Dim prog = Program("prog.bin", 1024, 1)
+        Dim log = "", status = ""
+        WithWindow(Sub(f)
+                       Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688F2SCN", part:="")
+                       f.ConfigButton.PerformClick()
+                       f.DebugButton.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.Equal("OK!", status)
+        Assert.EndsWith("Erasing," & vbCrLf & "Programming," & vbCrLf & "Verifying. . ." & vbCrLf & "Done !!(write6-test.tmp)", log)
+        ' The block takes the place of the program the download left there.
+        Assert.Equal(File.ReadAllBytes(Path.Combine(Exe, "write6-test.tmp")), Board("board_edp3_chip.bin").Take(128).ToArray())
     End Sub
 
     <Fact>
