@@ -166,9 +166,10 @@ Partial Public Class OnePageConfig
             Call Misc_B()
             Call SLPX_RstTrimmingOption(FactTrimRadio, OnSiteTrimRadio)
             Call LoadProgQty_Cmd()
-            ' Every mode but the two window modes has a job in Action1, and only a full load (40,
-            ' as LoadProject counts it) is run; otherwise the window waits for the user.
-            If UI_Mode(0) <> DN_cmd And UI_Mode(0) <> EMT_cmd And ImportPrjStatus = 40 Then
+            ' Every mode but /EMT, the settings window, has a job in Action1 (/P the download),
+            ' and only a full load (40, as LoadProject counts it) is run; otherwise the window
+            ' waits for the user.
+            If UI_Mode(0) <> EMT_cmd And ImportPrjStatus = 40 Then
                 Timer1.Enabled = True
             End If
         Else

@@ -1000,13 +1000,15 @@ ErrHand:
         ' settings below come after it.
         OnePageConfig_Load2()
 
-        ' /P ignores the account. /EMT only appends it to the title. Other modes pick the layout
-        ' from the account, and unknown names get the default layout.
+        ' /P ignores the account and shows only the progress of its download. /EMT only appends
+        ' it to the title. Other modes pick the layout from the account, and unknown names get
+        ' the default layout.
         If UI_Mode(0) = "/P" Then
             MainTitle = ""
             Title_OperatingMode = ""
             SubTitle = "Download to Emulator"
             Me.Text = MainTitle & Title_OperatingMode & SubTitle
+            Environment_DN()
         ElseIf UI_Mode(0) = "/EMT" Then
             MainTitle = ""
             Title_OperatingMode = ""

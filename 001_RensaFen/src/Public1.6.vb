@@ -517,9 +517,10 @@ Partial Module Public1
             BufferLock(3) = extract_byte_from_integer(CShort(DataToDisplay), 1)
 
         ElseIf (item = 10) Then
-            ' CShort throws OverflowException when UI_Mode(3) is outside -32768 to 32767. Item 14
-            ' also takes its payload from UI_Mode(3) here.
-            DataToDisplay = CInt(UI_Mode(3))
+            ' The /SLPK key (slot 3 of /SLPA and /SLPV; 0 in other modes, where /P holds its
+            ' program file there). CShort throws OverflowException when it is outside -32768 to
+            ' 32767. Item 14 takes its payload from UI_Mode(3) here.
+            Get_SLPK_value(DataToDisplay)
             BufferLock(2) = extract_byte_from_integer(CShort(DataToDisplay), 2)
             BufferLock(3) = extract_byte_from_integer(CShort(DataToDisplay), 1)
 

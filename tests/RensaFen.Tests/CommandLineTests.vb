@@ -6,7 +6,7 @@ Imports RensaFen
 ''' <summary>
 ''' The command-line modes, run from a shell as a user runs them: RensaFen.exe as a child process
 ''' on a project file (.dcx) the program saved itself, with the device stand-in beside it. The
-''' two window modes (/P, /EMT) are driven in the window Main opens for them.
+''' window mode /EMT is driven in the window Main opens for it.
 ''' </summary>
 Public Class CommandLineTests
     Implements IDisposable, IClassFixture(Of CommandLineTests.SavedProjects)
@@ -386,21 +386,18 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
-    Public Sub PLoadsTheProjectWithTheProgramFileOfHex()
-        Dim dcx = SlpProject()
+    Public Sub PDownloadsTheHexProgramByItselfAsFL64XForAnFlbProjectWithId144AndEndsWith0()
+        Dim dcx = SaveProject("DC6688", "DC6688FLB", "DC6688FL32B", "DCT-SLP Rev3.3", "")
         Dim hex = WriteHex(NewFolder(), &H41)
-        Dim title = "", program = "", shown = ""
-        InMode({"/P", dcx, Nothing, hex}, "tooluser",
-               Sub(f)
-                   title = f.Text
-                   program = Launch_Wizard.NowSelectedFileNameProgram
-                   shown = f.SelectProgFileCombo.Text
-                   f.Close()
-               End Sub)
-        Assert.Empty(Messages)
-        Assert.Equal("Download to Emulator", title)
-        Assert.Equal(hex, program)
-        Assert.Equal(hex, shown)
+        BlankBoard()
+        Assert.Equal(0, RunExe("/P:" & dcx & " /ID:144 /HEX:" & hex))
+        ' The program of /HEX, not the project's, is in the image the board holds from &H4000,
+        ' and the chip on the port got it.
+        Dim image = Board("board_slp.bin")
+        Assert.Equal(Enumerable.Range(&H41, 16).Select(Function(i) CByte(i)), image.Skip(&H4000).Take(16))
+        Assert.Equal(image, Board("board_slp_chip01.bin"))
+        ' The first LCD line (bytes 48 on) names the part /ID 144 made of the FLB project.
+        Assert.StartsWith("DC6688FL64X ", Encoding.ASCII.GetString(image, 48, 16))
     End Sub
 
     <Fact>
