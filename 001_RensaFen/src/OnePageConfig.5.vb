@@ -540,6 +540,7 @@ Final_Step:
     ''' <summary>
     ''' Loads the custom info file through CheckFile3, which also shows model, version and checksum
     ''' in Text2 to Text4. Returns 0 when loaded; an empty name clears the selection and returns 0.
+    ''' A refused name is cleared, and CheckFile5 gives the empty name's model and version, FFFF.
     ''' </summary>
     Private Function OpenCustFile(ByVal FileName As String) As Integer
         Dim Result As Integer
@@ -554,6 +555,7 @@ Final_Step:
         Result = CheckFile3(SelectCustInfoCombo, RecentCustomFileBuffer, RecentCustomFileIndex, FileName, Text2, Text3, Text4, iOperatingMode = 1)
         If Result <> 0 Then
             NowSelectedFileNameCustom = ""
+            CheckFile5(NowSelectedFileNameCustom, "Customer Information", 0, 0)
         End If
         Call RstChecksumLabel()
         Return Result

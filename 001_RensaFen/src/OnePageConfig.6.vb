@@ -413,6 +413,7 @@ ErrHand:
     Private Sub RstBelowSLBoard()
         Call RstFreqBox()
         Call RstMiscBox()
+        Set_Trimming_UI(Me.FactTrimRadio, Me.OnSiteTrimRadio, Me.TrimOWCheck, 1)
     End Sub
 
     ''' <summary>
@@ -553,15 +554,24 @@ ErrHand:
     ''' <summary>
     ''' Shows the firmware ID, model:version:checksum, for the files now chosen. InitialChecksum
     ''' gives the sums of the areas no file fills; the program and data files are then summed as
-    ''' the run sums them (CheckFile4, CheckFile6).
+    ''' the run sums them (CheckFile4, CheckFile6). A file they refuse (larger than a new size) is
+    ''' dropped as the empty name drops it, and the sums start again without it.
     ''' </summary>
     Private Sub RstChecksumLabel()
         Call InitialChecksum()
         If NowSelectedFileNameProgram <> "" Then
-            CheckFile4(NowSelectedFileNameProgram, "Program", NowProgSize, NowFillNotUsedByteProgram, NowCheckSum(1))
+            If CheckFile4(NowSelectedFileNameProgram, "Program", NowProgSize, NowFillNotUsedByteProgram, NowCheckSum(1)) <> 0 Then
+                NowSelectedFileNameProgram = ""
+                Call OpenProgFile("")
+                Exit Sub
+            End If
         End If
         If NowSelectedFileNameData <> "" Then
-            CheckFile6(NowSelectedFileNameData, "Data", NowDataSize, NowFillNotUsedByteData, NowCheckSum(3))
+            If CheckFile6(NowSelectedFileNameData, "Data", NowDataSize, NowFillNotUsedByteData, NowCheckSum(3)) <> 0 Then
+                NowSelectedFileNameData = ""
+                Call OpenDataFile("")
+                Exit Sub
+            End If
         End If
 
         ' The plain display first, for the devices that have no display routine of their own

@@ -152,6 +152,22 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub TrimOptionsFollowThePartAndBoard()
+        InWindow(Sub(f)
+                     ' On an SLP board DC6288FT shows them greyed, DC6288FO32 lets either be chosen.
+                     PickPart(f, "DC6288", "DC6288FT", "DC6288FT16")
+                     Pick(f.SelectSLBoardCombo, "DC6688SLP-USB Rev3.1")
+                     Assert.True(f.FactTrimRadio.Visible And f.OnSiteTrimRadio.Visible)
+                     Assert.False(f.FactTrimRadio.Enabled Or f.OnSiteTrimRadio.Enabled)
+
+                     PickPart(f, "DC6288", "DC6288FO", "DC6288FO32(TC_12)")
+                     Pick(f.SelectSLBoardCombo, "DC6688SLP-USB Rev3.2")
+                     Assert.True(f.FactTrimRadio.Visible And f.OnSiteTrimRadio.Visible)
+                     Assert.True(f.FactTrimRadio.Enabled And f.OnSiteTrimRadio.Enabled)
+                 End Sub)
+    End Sub
+
+    <Fact>
     Public Sub TypedFrequencyOutsideThePartsRangeIsRefused()
         InWindow(Sub(f)
                      PickPart(f, "DC6088", "DC6088F5", "DC6088F5 (32KB)")
@@ -344,10 +360,12 @@ Public Class MainWindowTests
                      Assert.Equal({&HA5, &H5A}, Launch_Wizard.NowTriming.Take(2).Select(Function(x) CInt(x)).ToArray())
                      Assert.Empty(Messages)
 
-                     ' A typed path that is not there is refused with its message.
+                     ' A typed path that is not there is refused with its message, and the model
+                     ' and version go back to those of no file.
                      TypeEnter(f.SelectCustInfoCombo, Path.Combine(folder, "none.bin"))
                      Assert.Equal({" Custom Info File not found !! "}, Messages)
                      Assert.Equal("", Launch_Wizard.NowSelectedFileNameCustom)
+                     Assert.Equal("FFFF:FFFF:" & withData, f.ChecksumLabel.Text)
                  End Sub)
     End Sub
 
@@ -401,9 +419,12 @@ Public Class MainWindowTests
         Dim folder = NewFolder()
         Dim prog = Path.Combine(folder, "prog.bin")
         File.WriteAllBytes(prog, Bytes(0, 2561))
+        Dim data = Path.Combine(folder, "data.bin")
+        File.WriteAllBytes(data, Bytes(0, 28 * 1024))
         InWindow(Sub(f)
                      PickPart(f, "DC6688", "DC6688FLT", "DC6688FL32TT")
                      Pick(f.SelectProgSizeCombo, "2.5")
+                     Dim blank = f.ChecksumLabel.Text
                      Assert.True(f.DataFilePanel.Enabled)
                      TypeEnter(f.SelectProgFileCombo, prog)
                      Assert.Equal({"Program File larger than memory size !! "}, Messages)
@@ -411,8 +432,21 @@ Public Class MainWindowTests
                      Messages.Clear()
                      Pick(f.SelectProgSizeCombo, "3")
                      TypeEnter(f.SelectProgFileCombo, prog)
+                     TypeEnter(f.SelectDataFileCombo, data)
                      Assert.Empty(Messages)
                      Assert.Equal(prog, Launch_Wizard.NowSelectedFileNameProgram)
+
+                     ' A size the chosen files no longer fit drops them, data and program alike.
+                     Pick(f.SelectProgSizeCombo, "3.5")
+                     Assert.Equal({"Data File larger than memory size !! "}, Messages)
+                     Assert.Equal("", Launch_Wizard.NowSelectedFileNameData)
+                     Assert.Equal("", f.SelectDataFileCombo.Text)
+                     Messages.Clear()
+                     Pick(f.SelectProgSizeCombo, "2.5")
+                     Assert.Equal({"Program File larger than memory size !! "}, Messages)
+                     Assert.Equal("", Launch_Wizard.NowSelectedFileNameProgram)
+                     Assert.Equal("", f.SelectProgFileCombo.Text)
+                     Assert.Equal(blank, f.ChecksumLabel.Text)
 
                      ' The whole flash for the program leaves no data flash.
                      Pick(f.SelectProgSizeCombo, "31")
