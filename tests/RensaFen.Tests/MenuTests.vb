@@ -116,17 +116,18 @@ Public Class MenuTests
 
     ''' <summary>
     ''' Puts recording stand-ins first on PATH: explorer.exe, and the browser under the names Mono
-    ''' runs for the addresses the program opens. Returns the log each call appends "$0 $*" to.
+    ''' runs for the addresses the program opens. Returns the log explorer.exe appends "$0 $*" to,
+    ''' and the browser what stubs/path/xdg-open prints for its name.
     ''' </summary>
     Private Function RecordCalls() As String
         Dim bin = Path.Combine(Path.GetTempPath(), "rensafen-menu-path")
         Dim log = Path.Combine(bin, "calls.log")
+        Dim browser = Path.GetFullPath(Path.Combine(ExeDir, "../../../../../stubs/path/xdg-open"))
         For Each name In {"explorer.exe", "https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual.htm",
                           "https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual_Supplementary.htm", "https://downloads.example/TechDoc/RedirectLink/SLP.htm"}
             Dim script = bin & "/" & name
-            If File.Exists(script) Then Continue For
             IO.Directory.CreateDirectory(Path.GetDirectoryName(script))
-            File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo ""$0 $*"" >> """ & log & """" & vbLf)
+            File.WriteAllText(script, "#!/bin/sh" & vbLf & If(name = "explorer.exe", "echo ""$0 $*""", ". """ & browser & """") & " >> """ & log & """" & vbLf)
             Process.Start("chmod", "+x """ & script & """").WaitForExit()
         Next
         Dim pathVar = Environment.GetEnvironmentVariable("PATH")
@@ -223,7 +224,7 @@ Public Class MenuTests
                      Assert.Empty(ImportList(f))
                  End Sub)
         Assert.Equal({"Checking Config...", "Existing software SLP version do not support new parts in this production file!" & vbCrLf & "Please download Evririx latest software SLP", "Click here to open the download website"}, box)
-        Assert.Equal({"https://downloads.example/TechDoc/RedirectLink/SLP.htm "}, Calls(log, 1))
+        Assert.Equal({"browser: open https://downloads.example/TechDoc/RedirectLink/SLP.htm"}, Calls(log, 1))
         Assert.Empty(Messages)
     End Sub
 
@@ -318,9 +319,9 @@ Public Class MenuTests
                      f.FirmwareFileInformationTS.PerformClick()
                  End Sub)
         Assert.Empty(Messages)
-        Assert.Equal({"explorer.exe /select," & Path.Combine(Docs, "Log", CStr(Date.Today.Year)),
-                      "https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual.htm ",
-                      "https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual_Supplementary.htm "}, Calls(log, 3).OrderBy(Function(x) x, StringComparer.Ordinal))
+        Assert.Equal({"browser: open https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual.htm",
+                      "browser: open https://www.evririx.example/TechDoc/RedirectLink/SLP_Manual_Supplementary.htm",
+                      "explorer.exe /select," & Path.Combine(Docs, "Log", CStr(Date.Today.Year))}, Calls(log, 3).OrderBy(Function(x) x, StringComparer.Ordinal))
         Dim lines As New List(Of String)
         For Each kind In {"Program File:|prog.hex", "Data File:|data.hex", "Custom Info:|cust.bin"}
             Dim file = Path.Combine(src, kind.Split("|"c)(1))
