@@ -430,8 +430,9 @@ Public Class Form1
             ' The target is wrapped in quotes so paths with spaces stay one argument. For example,
             ' C:\My Work gives: -s -d"C:\My Work".
             Run_Process(sTemplatePath & "\" & sTP_Type, "-s -d""" & (targetPath) & """", True)
-            ' Explorer's /select opens the parent folder with SourceCode highlighted.
-            Run_Process("explorer.exe", " /select," & targetPath & "\SourceCode", False)
+            ' Explorer's /select opens the parent folder with SourceCode highlighted; the path is
+            ' quoted as the target above is.
+            Run_Process("explorer.exe", " /select,""" & targetPath & "\SourceCode""", False)
 
             ReadyStatusLabel.Visible = False
             OK_StatusLabel.Visible = True

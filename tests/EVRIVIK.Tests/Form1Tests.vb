@@ -135,7 +135,7 @@ Public Class Form1Tests
     <Fact>
     Public Sub KeilTemplateCreatesSourceCodeThroughTheExtractor()
         Dim log = RecordExplorer()
-        Dim target = NewFolder()
+        Dim target = Directory.CreateDirectory(Path.Combine(NewFolder(), "My Work")).FullName
         Ui.Run(Sub()
                    Dim f = OpenAtPart("DC6688", "DC6688FLT", "DC6688FL96TT/TH")
                    f.CRadio.Checked = True
@@ -148,7 +148,7 @@ Public Class Form1Tests
                End Sub)
         Assert.True(File.Exists(Path.Combine(target, "SourceCode", "main.c")))
         Threading.Thread.Sleep(300)
-        Assert.Contains(target, File.ReadAllText(log))
+        Assert.Equal({"/select," & target & "\SourceCode"}, File.ReadAllLines(log))
     End Sub
 
     <Fact>
