@@ -219,10 +219,10 @@ Partial Module Public1
             Profile.eFile.eBufferLock(3) = byteArrayA(0)
 
         ElseIf (item = 10) Then
-            ' Only the low 16 bits of UI_Mode(3) are sent, high byte first. For example, 300 =
-            ' &H012C gives byte 2 = &H01 and byte 3 = &H2C. UI_Mode(3) must parse as a
+            ' Only the low 16 bits of the /SLPK key (Get_SLPK_value) are sent, high byte first. For
+            ' example, 300 = &H012C gives byte 2 = &H01 and byte 3 = &H2C. The key must be a
             ' non-negative whole number.
-            dataA = CUInt(CInt(UI_Mode(3)))
+            Get_SLPK_value(dataA)
             byteArrayA = System.BitConverter.GetBytes(dataA)
             Profile.eFile.eBufferLock(2) = byteArrayA(1)
             Profile.eFile.eBufferLock(3) = byteArrayA(0)
@@ -640,7 +640,7 @@ Partial Module Public1
             BufferLock(3) = extract_byte_from_integer(CShort(DataToDisplay), 1)
 
         ElseIf (item = &HA) Then 'DownoadSN
-            DataToDisplay = CInt(UI_Mode(3))
+            Get_SLPK_value(DataToDisplay)
             BufferLock(2) = extract_byte_from_integer(CShort(DataToDisplay), 2)
             BufferLock(3) = extract_byte_from_integer(CShort(DataToDisplay), 1)
 

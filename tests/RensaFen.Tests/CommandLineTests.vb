@@ -398,6 +398,11 @@ Public Class CommandLineTests
         Assert.Equal(image, Board("board_slp_chip01.bin"))
         ' The first LCD line (bytes 48 on) names the part /ID 144 made of the FLB project.
         Assert.StartsWith("DC6688FL64X ", Encoding.ASCII.GetString(image, 48, 16))
+        ' A part whose download takes the key through the other command table does the same.
+        dcx = SaveProject("DC6688", "DC6688FSE", "DC6688F30SE/SET/SEE", "DC6688SLP-USB Rev3.2", "")
+        BlankBoard()
+        Assert.Equal(0, RunExe("/P:" & dcx & " /HEX:" & hex))
+        Assert.Equal(Enumerable.Range(&H41, 16).Select(Function(i) CByte(i)), Board("board_slp_chip01.bin").Skip(&H4000).Take(16))
     End Sub
 
     <Fact>

@@ -422,6 +422,12 @@ Public Class DeviceJobsTests
                        Dim look = Sub() offered.Add(String.Join(", ", jobs.Where(Function(c) c.Visible).Select(Function(c) c.Text)))
                        Choose(f, Slp, prog)
                        look()
+                       ' Qty and ID open their boxes.
+                       f.QtyCheck.Checked = True
+                       f.IDCheck.Checked = True
+                       Assert.True(f.QtyText.Enabled And f.MaskText.Enabled)
+                       f.QtyCheck.Checked = False
+                       Assert.False(f.QtyText.Enabled)
                        Pick(f.SelectSLBoardCombo, Edp)
                        look()
                        Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688F2SCN", part:="")

@@ -389,7 +389,7 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub LockQtyAndIDChecksChangeWhatTheNextRunUses()
+    Public Sub LockChecksChangeWhatTheNextRunUses()
         InWindow(Sub(f)
                      ' DC6688FST has a data flash that can be locked.
                      PickPart(f, "DC6688", "DC6688FST", "DC6688F30ST/STT/STE")
@@ -401,16 +401,6 @@ Public Class MainWindowTests
                      Assert.Equal("True", Launch_Wizard.NowSelectDataLock)
                      f.DataLockCheckBox.Checked = False
                      Assert.Equal("False", Launch_Wizard.NowSelectDataLock)
-
-                     Assert.False(f.QtyText.Enabled)
-                     f.QtyCheck.Checked = True
-                     Assert.True(f.QtyText.Enabled)
-                     f.QtyCheck.Checked = False
-                     Assert.False(f.QtyText.Enabled)
-
-                     Assert.False(f.MaskText.Enabled)
-                     f.IDCheck.Checked = True
-                     Assert.True(f.MaskText.Enabled)
                  End Sub)
     End Sub
 
