@@ -968,7 +968,7 @@ L3:
         ' TrimByte2Int32 is called again after each change to them.
         TrimByte2Int32(ProjectProfileTarget)
 
-        If Not Trim_Method Then
+        If Trim_Method = False Then
             PowerOffOnIC(RTB, lCurPos, 20, 7, ProjectProfileController)   'Set Vcc on and prog pin off
             If AutoResult Then GoTo L1
 

@@ -9,7 +9,7 @@ Friend Class CustomInfoDialog
 	End Sub
 	
 	Private Sub CloseButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CloseButton.Click
-		Form_Close()
+		Me.Close()
 	End Sub
 	
 	Private Sub CustomInfoDialog_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

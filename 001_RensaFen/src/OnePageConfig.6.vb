@@ -990,7 +990,7 @@ ErrHand:
             Case "DCT-SLP Rev3.3", "DC6688SLP-USB Rev3.2", "DC6688SLP-USB Rev3.1", "DC6688SLP-USB Rev3.0", "DC6688SLP-USB Rev2.0"
                 SLBoardOption.Enabled = True
                 If TestLayout Then CtrlSet_1()
-            Case "DCT-EDP Rev3.0"
+            Case "DCT-EDP Rev3.0", "FT2232D TEST Rev1.0"
                 SLBoardOption.Enabled = False
                 If TestLayout Then CtrlSet_5()
             Case Else
@@ -998,8 +998,8 @@ ErrHand:
                 If TestLayout Then CtrlSet_4()
         End Select
         CustomerInfoButton.Visible = TestLayout And InStr(NowMSG_ISPBoard, "SLP") > 0
-        ProductInfoButton.Visible = TestLayout And InStr(NowMSG_ISPBoard, "EDP") > 0
-        EraseButton.Visible = TestLayout And InStr(NowMSG_ISPBoard, "EDP") > 0
+        ProductInfoButton.Visible = TestLayout And (InStr(NowMSG_ISPBoard, "EDP") > 0 Or NowMSG_ISPBoard = "FT2232D TEST Rev1.0")
+        EraseButton.Visible = TestLayout And (InStr(NowMSG_ISPBoard, "EDP") > 0 Or NowMSG_ISPBoard = "FT2232D TEST Rev1.0")
     End Sub
 
     Private Sub LoadProgQty_Cmd()

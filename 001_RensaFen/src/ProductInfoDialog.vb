@@ -50,14 +50,13 @@ Friend Class ProductInfoDialog
     Dim SelectLock As Boolean
 
     ''' <summary>
-    ''' Disposing the form also closes it. FormClosed calls this again when the dialog is closed
-    ''' another way.
+    ''' FormClosed calls this once the dialog has closed; Close, not Dispose, ends ShowDialog.
     ''' </summary>
     Private Sub Form_Close()
         MyBase.Dispose()
     End Sub
     Private Sub CloseButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CloseButton.Click
-		Form_Close()
+		Me.Close()
 	End Sub
     ''' <summary>
     ''' Picks the read path by board name and copies its AutoResult to DN_Result. AutoResult is

@@ -50,9 +50,9 @@ Public Class DeviceJobsTests
     End Function
 
     ''' <summary>The 16-bit sum of the part's program flash, unused bytes FF, as the chip reports it.</summary>
-    Private Shared Function Checksum(prog As String) As String
+    Private Shared Function Checksum(prog As String, Optional flash As Integer = ProgFlash) As String
         Dim b = File.ReadAllBytes(prog)
-        Return (b.Sum(Function(x) CInt(x)) + (ProgFlash - b.Length) * 255 And &HFFFF).ToString("X4")
+        Return (b.Sum(Function(x) CInt(x)) + (flash - b.Length) * 255 And &HFFFF).ToString("X4")
     End Function
 
     ''' <summary>
@@ -127,6 +127,25 @@ Public Class DeviceJobsTests
             s &= n.Text & vbLf & TreeText(n.Nodes)
         Next
         Return s
+    End Function
+
+    ''' <summary>
+    ''' Clicks Device Info, waits for the chip's fields in the dialog and closes it through its
+    ''' Close button, as a user would; gives the tree's text.
+    ''' </summary>
+    Private Shared Function DeviceInfo(f As OnePageConfig) As String
+        Dim tree = ""
+        WhenShown(Of ProductInfoDialog)(Sub(d)
+                                           Dim t = Diagnostics.Stopwatch.StartNew()
+                                           Do While d.PDInfo1.Nodes.Count = 0 OrElse d.PDInfo1.Nodes(0).Nodes.Count = 0
+                                               If t.ElapsedMilliseconds > 5000 Then Exit Do
+                                               Application.DoEvents()
+                                           Loop
+                                           tree = TreeText(d.PDInfo1.Nodes)
+                                           d.CloseButton.PerformClick()
+                                       End Sub)
+        f.ProductInfoButton.PerformClick()
+        Return tree
     End Function
 
     <Fact>
@@ -273,9 +292,9 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
-    Public Sub DeviceInfoShowsTheFamilyRevisionAndSizesOfTheChip()
+    Public Sub DeviceInfoShowsTheFamilyRevisionAndSizesOfTheChipAndClosesBackToTheWindow()
         Dim prog = Program("prog.bin", 4096, 1)
-        Dim tree = "", code = -1
+        Dim tree = "", code = -1, enabled = False, again = ""
         WithWindow(Sub(f)
                        Choose(f, Edp, prog)
                        f.ConfigButton.PerformClick()
@@ -283,18 +302,16 @@ Public Class DeviceJobsTests
                        Dim info = Board("board_edp_chip.info")
                        info(1) = &H88 : info(2) = &H66 : info(3) = &H95
                        File.WriteAllBytes(Path.Combine(Exe, "board_edp_chip.info"), info)
-                       WhenShown(Of ProductInfoDialog)(Sub(d)
-                                                          Dim t = Diagnostics.Stopwatch.StartNew()
-                                                          Do While d.PDInfo1.Nodes.Count = 0 OrElse d.PDInfo1.Nodes(0).Nodes.Count = 0
-                                                              If t.ElapsedMilliseconds > 5000 Then Exit Do
-                                                              Application.DoEvents()
-                                                          Loop
-                                                          tree = TreeText(d.PDInfo1.Nodes)
-                                                      End Sub)
-                       f.ProductInfoButton.PerformClick()
+                       tree = DeviceInfo(f)
                        code = Public1.DN_Result
+                       ' Closed, the dialog gives the window back: it downloads again.
+                       enabled = f.Enabled
+                       f.ConfigButton.PerformClick()
+                       again = f.StatusLabel.Text
                    End Sub)
         Assert.Equal(0, code)
+        Assert.True(enabled)
+        Assert.Equal("OK!", again)
         Assert.Contains("Device Type: " & vbLf & "DC6688FSE", tree)
         Assert.Contains("Revision: " & vbLf & "0x95", tree)
         Assert.Contains("Program Flash Memory Lock Status: " & vbLf & "Normal Access", tree)
@@ -324,20 +341,26 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
-    Public Sub CustomInfoListsModelVersionAndChecksumOfEachDevice()
+    Public Sub CustomInfoListsModelVersionAndChecksumOfEachDeviceAndClosesBackToTheWindow()
         Dim prog = Program("prog.bin", 4096, 1)
         Dim cust = Path.Combine(Work, "cust.bin")
         File.WriteAllBytes(cust, New Byte() {&H12, &H34, &H56, &H78, 0, 0})
-        Dim text = ""
+        Dim text = "", enabled = False, again = ""
         WithWindow(Sub(f)
                        Choose(f, Slp, prog, cust)
                        f.ConfigButton.PerformClick()
                        WhenShown(Of CustomInfoDialog)(Sub(d)
                                                          d.RunButton.PerformClick()
                                                          text = d.CustomInfoRichTextBox1.Text
+                                                         d.CloseButton.PerformClick()
                                                      End Sub)
                        f.CustomerInfoButton.PerformClick()
+                       enabled = f.Enabled
+                       f.ConfigButton.PerformClick()
+                       again = f.StatusLabel.Text
                    End Sub)
+        Assert.True(enabled)
+        Assert.Equal("OK!", again)
         Assert.Contains("a) Driver v00000880. . .(1min 20s)Done !!", text)
         Assert.Contains("Device 1:" & vbCrLf & "Model: 1234" & vbCrLf & "Version: 5678" & vbCrLf & "Checksum: " & Checksum(prog), text)
         ' Ports 2 to 10 are not in use: no chip answers there.
@@ -435,6 +458,35 @@ Public Class DeviceJobsTests
                        Assert.Same(f.ConfigButton, f.GetChildAtPoint(f.ConfigButton.Location + New Drawing.Size(5, 5), GetChildAtPointSkip.Invisible))
                    End Sub)
         Assert.Equal({"File, Verify Progr, Prog.Qty:, Check Customer ID -> Mask:, Custom Info", "Device Info, Erase", "Device Info, Erase, Debug"}, offered)
+    End Sub
+
+    <Fact>
+    Public Sub TheFt2232dTestBoardDownloadsAndRunsDeviceInfoAndEraseAsTheEdp3BoardDoes()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim offered = "", tree = "", log = "", status = "", erased = ""
+        ' The chip in the socket: a DC6688FST (product code &HAA), unlocked.
+        Dim info(71) As Byte
+        info(1) = &H88 : info(2) = &H66 : info(3) = &HAA : info(4) = &H33
+        File.WriteAllBytes(Path.Combine(Exe, "board_edp3_chip.info"), info)
+        WithWindow(Sub(f)
+                       Choose(f, "FT2232D TEST Rev1.0", prog, device:="DC6688FST", part:="DC6688F16ST/STT")
+                       offered = String.Join(", ", {f.ProductInfoButton, f.EraseButton, f.DebugButton}.Where(Function(c) c.Visible).Select(Function(c) c.Text))
+                       ' The chip keeps its factory trim: the stand-in gives no on-site trim.
+                       f.FactTrimRadio.PerformClick()
+                       f.ConfigButton.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                       tree = DeviceInfo(f)
+                       f.EraseButton.PerformClick()
+                       erased = f.StatusLabel.Text
+                   End Sub)
+        Assert.Equal("Device Info, Erase, Debug", offered)
+        Assert.Equal("OK!", status)
+        Assert.Contains("Keep IC Trim Value(Factory)", log)
+        Assert.Contains("Device Type: " & vbLf & "DC6688FST", tree)
+        Assert.Contains("Check Sum for Program Flash Memory: " & vbLf & "0x" & Checksum(prog, 16 * 1024), tree)
+        Assert.Equal("OK!", erased)
+        Assert.All(Board("board_edp3_chip.bin"), Sub(b) Assert.Equal(CByte(&HFF), b))
     End Sub
 
     <Fact>

@@ -32,8 +32,10 @@ Public Module Ui
                                 Next
                             End Sub)
         t.SetApartmentState(ApartmentState.STA)
+        t.IsBackground = True
         t.Start()
-        t.Join()
+        ' A window that never gives control back fails the test rather than stopping the run.
+        If Not t.Join(TimeSpan.FromMinutes(2)) Then Throw New TimeoutException("The window still waits after 2 minutes.")
         If err Is Nothing Then err = ShownError
         If err IsNot Nothing Then Throw New Exception(err.ToString(), err)
     End Sub
