@@ -998,8 +998,9 @@ ErrHand:
                 If TestLayout Then CtrlSet_4()
         End Select
         CustomerInfoButton.Visible = TestLayout And InStr(NowMSG_ISPBoard, "SLP") > 0
-        ProductInfoButton.Visible = TestLayout And (InStr(NowMSG_ISPBoard, "EDP") > 0 Or NowMSG_ISPBoard = "FT2232D TEST Rev1.0")
-        EraseButton.Visible = TestLayout And (InStr(NowMSG_ISPBoard, "EDP") > 0 Or NowMSG_ISPBoard = "FT2232D TEST Rev1.0")
+        Dim EdpJobs As Boolean = TestLayout And (InStr(NowMSG_ISPBoard, "EDP") > 0 Or NowMSG_ISPBoard = "FT2232D TEST Rev1.0")
+        ProductInfoButton.Visible = EdpJobs
+        EraseButton.Visible = EdpJobs
     End Sub
 
     Private Sub LoadProgQty_Cmd()
