@@ -241,11 +241,33 @@ static uint32_t usb2(int item, const char *src, const char *des, int unlocked)
     return edp("board_edp_chip", item, src, des, unlocked, 0);
 }
 
+static uint32_t trim(const char *des)
+{
+    char *d = to_path(des);
+    long n, cn;
+    unsigned char *out = load(d, &n), *info = load_state("board_edp3_chip.info", &cn);
+    uint32_t r;
+
+    if (n < 3)
+        out = realloc(out, n = 3);
+    out[0] = 0xAA;
+    out[1] = cn > 15 ? info[14] : 0xFF;
+    out[2] = cn > 15 ? info[15] : 0xFF;
+    r = save(d, out, n);
+    free(d);
+    free(out);
+    free(info);
+    return r;
+}
+
 /*
  * EDP3 board. 21..26 as 1..6 above on its target chip; 33 writes and 34 reads the slave
  * chip; 28, 29, 31, 32, 35 (power, channel, voltage, busy, I2C write) keep what they
- * send; 27, 30, 36 (controller status, trimming, I2C read) leave des as the caller sized
- * it: there is nothing behind them to read.
+ * send; 27, 36 (controller status, I2C read) leave des as the caller sized it: there is
+ * nothing behind them to read. 30 (on-site trimming) answers as a board whose trim
+ * succeeded: des[0] = 0xAA, des[1..2] = the trim the target chip holds (info bytes 14 and
+ * 15, where the program's customer info puts trimmed value and temperature coefficient;
+ * FF FF on a blank chip), the rest as sized.
  */
 EXPORT uint32_t hardware_settings_usb3_01(int16_t item, const char *board, int16_t timeout,
                                            int16_t flash_chip, const char *src, const char *des)
@@ -257,8 +279,10 @@ EXPORT uint32_t hardware_settings_usb3_01(int16_t item, const char *board, int16
 
     if (item >= 21 && item <= 26)
         return edp("board_edp3_chip", item - 20, src, des, 0x33, 1);
-    if (item == 27 || item == 30 || item == 36)
+    if (item == 27 || item == 36)
         return 0;
+    if (item == 30)
+        return trim(des);
     if (item != 28 && item != 29 && item != 31 && item != 32 && item != 33 && item != 34 && item != 35)
         return 1;
     s = to_path(src);

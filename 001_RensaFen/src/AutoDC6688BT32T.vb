@@ -66,8 +66,8 @@ Module AutoDC6688BT32T
 
 #Region "  F2: Run2_DC6688BT32T() proj direction"
     ''' <summary>
-    ''' GenTmp picks the mode. 0 reads the board, builds write.tmp and programs it with retries. Any
-    ''' other value only builds write.tmp.
+    ''' GenTmp picks the mode. "False" reads the board, builds write.tmp and programs it with
+    ''' retries. "True" only builds write.tmp.
     ''' </summary>
     Sub Run2_DC6688BT32T(ByRef RTB As RichTextBox, TB As TextBox, PLK_CKB As CheckBox, CBB As ComboBox,
                                            QTY_TB As TextBox, MSK_TB As TextBox, ID_CKB As CheckBox, QTY_CKB As CheckBox, BUZ_CKB As CheckBox,
@@ -77,7 +77,7 @@ Module AutoDC6688BT32T
         Err_ShowEn = True
 
 
-        If GenTmp = 0 Then
+        If GenTmp = False Then
             Err_ShowEn = False
             ' Three attempts at most, with 3000 ms between them and no wait after the last.
             ' Display_Retry gets the attempt index 0, 1 or 2 as 3 - retry.
@@ -121,7 +121,7 @@ Module AutoDC6688BT32T
             Loop While retry <> 0 And AutoResult <> 0
 
         Else
-            ' A nonzero GenTmp only builds write.tmp and never touches the board, so the user ID
+            ' GenTmp "True" only builds write.tmp and never touches the board, so the user ID
             ' that P4 would read is replaced by &HFF.
             ProgUserID = &HFF
 

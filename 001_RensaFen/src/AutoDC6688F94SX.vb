@@ -25,7 +25,7 @@ Module AutoDC6688F94SX
     Public Sub Run2_DC6688F94SX(ByRef RTB As RichTextBox, TB As TextBox, PLK_CKB As CheckBox, DLK_CKB As CheckBox, CBB As ComboBox, QTY_TB As TextBox, MSK_TB As TextBox, ID_CKB As CheckBox, QTY_CKB As CheckBox, BUZ_CKB As CheckBox, ProgIC As Boolean, item As Short)
         AutolCurPos = 0
         Err_ShowEn = True
-        If Not GenTmp Then
+        If GenTmp = False Then
             ' Reads the chip's current info block first, so its byte 31 (ProgUserID) carries into
             ' the new image. The image buffer is cleared only after this read.
             AutolCurPos = Run2_DC6688F94SX_P4(AutolCurPos, RTB)

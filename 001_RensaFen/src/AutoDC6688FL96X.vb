@@ -55,7 +55,7 @@ Module AutoDC6688FL96X
         Err_ShowEn = True
 
         'No Gen tmp
-        If Not GenTmp Then
+        If GenTmp = False Then
             Err_ShowEn = False
             Dim RetryCount As Integer = 3
             Do

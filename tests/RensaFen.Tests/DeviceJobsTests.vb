@@ -471,7 +471,6 @@ Public Class DeviceJobsTests
         WithWindow(Sub(f)
                        Choose(f, "FT2232D TEST Rev1.0", prog, device:="DC6688FST", part:="DC6688F16ST/STT")
                        offered = String.Join(", ", {f.ProductInfoButton, f.EraseButton, f.DebugButton}.Where(Function(c) c.Visible).Select(Function(c) c.Text))
-                       ' The chip keeps its factory trim: the stand-in gives no on-site trim.
                        f.FactTrimRadio.PerformClick()
                        f.ConfigButton.PerformClick()
                        log = f.AutoRichTextBox1.Text
@@ -487,6 +486,62 @@ Public Class DeviceJobsTests
         Assert.Contains("Check Sum for Program Flash Memory: " & vbLf & "0x" & Checksum(prog, 16 * 1024), tree)
         Assert.Equal("OK!", erased)
         Assert.All(Board("board_edp3_chip.bin"), Sub(b) Assert.Equal(CByte(&HFF), b))
+    End Sub
+
+    <Fact>
+    Public Sub ThePartsWhoseModulesTestGenTmpDownloadOnAnSlpBoardAndTheWindowStays()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim results As New List(Of String)
+        WithWindow(Sub(f)
+                       For Each p In {({"DC6688BT", "DC6688BT32UL", "31"}), ({"DC6688FSE", "DC6688F62SE/SER/SEE", ""}), ({"DC6688FLE", "DC6688FL96E/ET", "95"}), ({"DC6688FLE", "DC6688FL64E/ET/EE/EET", "63.5"})}
+                           Choose(f, Slp, prog, device:=p(0), part:=p(1), size:=p(2))
+                           f.ConfigButton.PerformClick()
+                           results.Add(p(1) & " " & f.StatusLabel.Text)
+                           Assert.Equal(Board("board_slp.bin"), Board("board_slp_chip01.bin"))
+                       Next
+                   End Sub)
+        Assert.Equal({"DC6688BT32UL OK!", "DC6688F62SE/SER/SEE OK!", "DC6688FL96E/ET OK!", "DC6688FL64E/ET/EE/EET OK!"}, results)
+    End Sub
+
+    <Fact>
+    Public Sub OnSiteAndFactoryTrimThroughTheEdp3BoardKeepTheTrimTheChipHolds()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim logs As New List(Of String), results As New List(Of String)
+        Dim before = "", after = ""
+        ' A DC6688FST (product code &HAA) that holds trim 1B 04 in its info block.
+        Dim info(71) As Byte
+        info(1) = &H88 : info(2) = &H66 : info(3) = &HAA : info(4) = &H33
+        For i = 8 To 22
+            info(i) = &HFF
+        Next
+        info(14) = &H1B : info(15) = &H4
+        File.WriteAllBytes(Path.Combine(Exe, "board_edp3_chip.info"), info)
+        WithWindow(Sub(f)
+                       Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688FST", part:="DC6688F16ST/STT")
+                       before = DeviceInfo(f)
+                       ' On-site trim is the board's default.
+                       f.ConfigButton.PerformClick()
+                       logs.Add(f.AutoRichTextBox1.Text)
+                       results.Add(f.StatusLabel.Text)
+                       after = DeviceInfo(f)
+                       Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688BT", part:="DC6688BT32UL", size:="31")
+                       f.ConfigButton.PerformClick()
+                       logs.Add(f.AutoRichTextBox1.Text)
+                       results.Add(f.StatusLabel.Text)
+                       f.FactTrimRadio.PerformClick()
+                       f.ConfigButton.PerformClick()
+                       logs.Add(f.AutoRichTextBox1.Text)
+                       results.Add(f.StatusLabel.Text)
+                   End Sub)
+        Assert.Equal({"OK!", "OK!", "OK!"}, results)
+        Assert.Contains("On-board Trim(On-site). . .Done !!", logs(0))
+        Assert.Contains("On-board Trim(On-site). . .Done !!", logs(1))
+        Assert.Contains("Keep IC Trim Value(Factory)", logs(2))
+        Assert.All(logs, Sub(l) Assert.DoesNotContain("Failed", l))
+        ' Device Info reads the same trim before and after the on-site download.
+        Assert.Contains("Trim Value:" & vbLf & "0x1B04", before)
+        Assert.Contains("Trim Value:" & vbLf & "0x1B04", after)
+        Assert.Equal(File.ReadAllBytes(prog), Board("board_edp3_chip.bin").Take(4096).ToArray())
     End Sub
 
     <Fact>
