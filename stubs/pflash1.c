@@ -144,6 +144,21 @@ static uint32_t slp(int item, const char *src, const char *des)
     return r;
 }
 
+/* The 72-byte info block kept in the state file inf; a blank chip where the file is missing
+ * or short: lock = unlocked, FF from byte 8 to 22. */
+static unsigned char *load_info(const char *inf, int unlocked)
+{
+    long cn;
+    unsigned char *c = load_state(inf, &cn), *info = calloc(1, INFO);
+
+    info[4] = unlocked;
+    memset(info + 8, 0xFF, 15);
+    if (c)
+        memcpy(info, c, cn < INFO ? cn : INFO);
+    free(c);
+    return info;
+}
+
 /*
  * Chip behind an EDP board: <chip>.bin is its memory, <chip>.info its 72-byte info
  * block: [1..2] family, [3] product, [5..7] size (never set by a command: 0 unless
@@ -168,13 +183,7 @@ static uint32_t edp(const char *chip, int op, const char *src, const char *des,
     snprintf(mem, sizeof mem, "%s.bin", chip);
     snprintf(inf, sizeof inf, "%s.info", chip);
     cmd = load_state("command.tmp", &k);
-    c = load_state(inf, &cn);
-    info = calloc(1, INFO);
-    info[4] = unlocked;
-    memset(info + 8, 0xFF, 15);
-    if (c)
-        memcpy(info, c, cn < INFO ? cn : INFO);
-    free(c);
+    info = load_info(inf, unlocked);
     /* The chip's product code (byte 3) tells its locks: F2SCN (0x87) and F2SEN (0x9A) have
      * program flash only and one lock, which reads 0x03 unlocked and 0x00 locked. */
     if (info[3] == 0x87 || info[3] == 0x9A)
@@ -244,15 +253,15 @@ static uint32_t usb2(int item, const char *src, const char *des, int unlocked)
 static uint32_t trim(const char *des)
 {
     char *d = to_path(des);
-    long n, cn;
-    unsigned char *out = load(d, &n), *info = load_state("board_edp3_chip.info", &cn);
+    long n;
+    unsigned char *out = load(d, &n), *info = load_info("board_edp3_chip.info", 0x33);
     uint32_t r;
 
     if (n < 3)
         out = realloc(out, n = 3);
     out[0] = 0xAA;
-    out[1] = cn > 15 ? info[14] : 0xFF;
-    out[2] = cn > 15 ? info[15] : 0xFF;
+    out[1] = info[14];
+    out[2] = info[15];
     r = save(d, out, n);
     free(d);
     free(out);

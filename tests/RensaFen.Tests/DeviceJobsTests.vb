@@ -113,6 +113,21 @@ Public Class DeviceJobsTests
         tm.Start()
     End Sub
 
+    ''' <summary>
+    ''' Puts a DC6688 family chip (88 66) with the product code and lock status in the EDP3
+    ''' board's socket, blank from byte 8 on but for its trim (bytes 14 and 15, as Device Info
+    ''' shows it).
+    ''' </summary>
+    Private Shared Sub InEdp3Socket(product As Byte, lock As Byte, Optional trim As Integer = &HFFFF)
+        Dim info(71) As Byte
+        info(1) = &H88 : info(2) = &H66 : info(3) = product : info(4) = lock
+        For i = 8 To 22
+            info(i) = &HFF
+        Next
+        info(14) = CByte(trim >> 8) : info(15) = CByte(trim And &HFF)
+        File.WriteAllBytes(Path.Combine(Exe, "board_edp3_chip.info"), info)
+    End Sub
+
     Private Shared Function Board(name As String) As Byte()
         Return File.ReadAllBytes(Path.Combine(Exe, name))
     End Function
@@ -413,12 +428,7 @@ Public Class DeviceJobsTests
         Dim prog = Program("prog.bin", 1024, 1)
         Dim log = "", status = "", verified = ""
         ' The chip in the socket: a DC6688F2SCN (product code &H87), which has one lock.
-        Dim info(71) As Byte
-        info(1) = &H88 : info(2) = &H66 : info(3) = &H87 : info(4) = &H3
-        For i = 8 To 22
-            info(i) = &HFF
-        Next
-        File.WriteAllBytes(Path.Combine(Exe, "board_edp3_chip.info"), info)
+        InEdp3Socket(&H87, &H3)
         WithWindow(Sub(f)
                        Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688F2SCN", part:="")
                        f.ProgLockCheckBox.Checked = True
@@ -465,9 +475,7 @@ Public Class DeviceJobsTests
         Dim prog = Program("prog.bin", 4096, 1)
         Dim offered = "", tree = "", log = "", status = "", erased = ""
         ' The chip in the socket: a DC6688FST (product code &HAA), unlocked.
-        Dim info(71) As Byte
-        info(1) = &H88 : info(2) = &H66 : info(3) = &HAA : info(4) = &H33
-        File.WriteAllBytes(Path.Combine(Exe, "board_edp3_chip.info"), info)
+        InEdp3Socket(&HAA, &H33)
         WithWindow(Sub(f)
                        Choose(f, "FT2232D TEST Rev1.0", prog, device:="DC6688FST", part:="DC6688F16ST/STT")
                        offered = String.Join(", ", {f.ProductInfoButton, f.EraseButton, f.DebugButton}.Where(Function(c) c.Visible).Select(Function(c) c.Text))
@@ -509,13 +517,7 @@ Public Class DeviceJobsTests
         Dim logs As New List(Of String), results As New List(Of String)
         Dim before = "", after = ""
         ' A DC6688FST (product code &HAA) that holds trim 1B 04 in its info block.
-        Dim info(71) As Byte
-        info(1) = &H88 : info(2) = &H66 : info(3) = &HAA : info(4) = &H33
-        For i = 8 To 22
-            info(i) = &HFF
-        Next
-        info(14) = &H1B : info(15) = &H4
-        File.WriteAllBytes(Path.Combine(Exe, "board_edp3_chip.info"), info)
+        InEdp3Socket(&HAA, &H33, trim:=&H1B04)
         WithWindow(Sub(f)
                        Choose(f, "DCT-EDP Rev3.0", prog, device:="DC6688FST", part:="DC6688F16ST/STT")
                        before = DeviceInfo(f)
