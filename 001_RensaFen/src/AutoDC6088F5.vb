@@ -59,6 +59,7 @@ Module AutoDC6088F5
                 FPtrTmp = InsertTextInRTB(RTB, FPtrTmp, ErrMsg, System.Drawing.Color.Red)
                 RTB.Refresh()
 
+                Call CloseDevice()
                 AutoResult = 2
 
                 Exit Sub
@@ -89,6 +90,7 @@ Module AutoDC6088F5
                 FPtrTmp = InsertTextInRTB(RTB, FPtrTmp, ErrMsg, System.Drawing.Color.Red)
                 RTB.Refresh()
 
+                Call CloseDevice()
                 AutoResult = 2
 
                 Exit Sub
@@ -153,15 +155,18 @@ Module AutoDC6088F5
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
                 Status = hardware_settings_usb2_DC6088F5(4, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
-                CommandCalBufferLock(3)
-                SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-                Status = hardware_settings_usb2_DC6088F5(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+                If Status = 0 Then
+                    CommandCalBufferLock(3)
+                    SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
+                    Status = hardware_settings_usb2_DC6088F5(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+                End If
 
                 If Status <> 0 Then
                     ErrMsg = "Failed !!"
                     FPtrTmp = InsertTextInRTB(RTB, FPtrTmp, ErrMsg, System.Drawing.Color.Red)
                     RTB.Refresh()
 
+                    Call CloseDevice()
                     AutoResult = 2
 
                     Exit Sub
