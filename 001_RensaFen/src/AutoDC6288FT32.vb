@@ -286,6 +286,7 @@ L1:
         If j = 0 Then
             k = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0)
             If k Then
+                CloseDevice()
                 Msg = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Msg, Color.Red)
                 RTB.Refresh()
@@ -819,7 +820,7 @@ L1:
         ' index minus 1.
         ErrorCount1 = DC_Verify(ProjectProfileTarget.eFlashSize.eProgSize + ProjectProfileTarget.eFlashSize.eDataSize, "write.tmp", "read.tmp", 0, CalBufferSize(ProjectProfileTarget.eFlashSize.eProgSize, 2) - 1, 1)
         ErrorCount2 = DC_Verify(ProjectProfileTarget.eFlashSize.eProgSize + ProjectProfileTarget.eFlashSize.eDataSize, "write.tmp", "read.tmp", CalBufferSize(ProjectProfileTarget.eFlashSize.eProgSize, 2), ProjectProfileTarget.eFile.eLastBufferProgramIndex + ProjectProfileTarget.eFile.eLastBufferDataIndex - 1, 1)
-        AutoDC6688FL32T.DisplayResult_DC6688FL32T(RTB, lCurPos, ErrorCount1, ErrorCount2, ProjectProfileTarget)
+        DisplayResult_DC6288FT32(RTB, lCurPos, ErrorCount1, ErrorCount2, ProjectProfileTarget)
 
         PowerOffOnIC(RTB, lCurPos, 20, 3, ProjectProfileController)
         If AutoResult Then GoTo EndSub
@@ -863,9 +864,9 @@ EndSub:
                            ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog, ByVal TMPCO_TB As TextBox)
         Dim EnMark As Long = 0
 
-        ReloadFile2_DC6288FT32(ProjectProfileTarget)
+        If ReloadFile2_DC6288FT32(ProjectProfileTarget) Then Exit Sub
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, &HFF)
-        Run2_DC6288FT32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget)
+        If Not Run2_DC6288FT32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget) Then Exit Sub
         LoadProgQty2(ProjectProfileTarget.eFile.eBufferWholeBodyTx)
 
         SaveFile("write2.tmp", ProgramDirectoryPath, ProjectProfileTarget.eFile.eBufferWholeBodyTx)
@@ -875,11 +876,11 @@ EndSub:
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
 
         ' Rename looks for write2.tmp in the application directory, so this works only while
         ' ProgramDirectoryPath names that folder. The file is renamed there, copied to the chosen
-        ' folder, and the local copy deleted. Any error jumps to L0 and the sub ends without a
+        ' folder, and the local copy deleted. Any error jumps to L0, which shows an error
         ' message.
         With My.Application.Info
             If Save_DB.FileName <> "" Then
@@ -890,7 +891,9 @@ EndSub:
                 DeleteFile(.DirectoryPath & "\" & "write2.tmp")
             End If
         End With
+        Exit Sub
 L0:
+        DisplayErrMessage(ShowMsgMode, "Output File Save Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
     Private _
