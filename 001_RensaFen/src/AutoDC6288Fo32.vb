@@ -62,13 +62,13 @@ Module AutoDC6288Fo32
                         SaveFile("write.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
 
                         ' An OwTmpF failure leaves the Sub at once, with no retry and no
-                        ' programming, and AutoResult is still 0 from the check above.
+                        ' programming, and AutoResult is the 4 that OwTmpF set.
                         If OwTmpF() <> True Then
                             Exit Sub
                         End If
 
                         '-------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------
-                        AutolCurPos = Run2_DC6288Fo32_P2(AutolCurPos, RTB)
+                        Run2_DC6288Fo32_P2(AutolCurPos, RTB)
                         ' P3 runs only when the image step left AutoResult at 0.
                         If AutoResult = 0 And ProgIC = True Then
                             AutolCurPos = Run2_DC6288Fo32_P3(AutolCurPos, RTB, item)
@@ -221,8 +221,8 @@ L1:
     End Function
     ''' <summary>
     ''' Result codes are 3 when the board does not open, 2 when the transfer fails, 1 on a bad read
-    ''' status or a verify mismatch, and 28 on any runtime error. Every early exit returns 0, and
-    ''' the caller stores that over the ByRef position it passed in.
+    ''' status or a verify mismatch, and 28 on any runtime error. Every early exit returns 0, so
+    ''' the caller keeps the position from the ByRef argument instead.
     ''' </summary>
     Private Function Run2_DC6288Fo32_P2(ByRef lCurPos As Long, ByRef RTB As RichTextBox) As Long
 
@@ -264,6 +264,7 @@ L1:
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Red)
                 RTB.Refresh()
+                CloseDevice()
                 AutoResult = 2
                 '==================================================
                 Exit Function
@@ -490,6 +491,7 @@ L0:
                     StrA = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Red)
                     RTB.Refresh()
+                    CloseDevice()
 
                     AutoResult = 2
                     Exit Sub
@@ -556,6 +558,7 @@ L0:
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Red)
                 RTB.Refresh()
+                CloseDevice()
                 AutoResult = 2
                 Exit Sub
             End If
@@ -577,6 +580,7 @@ L0:
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Red)
                 RTB.Refresh()
+                CloseDevice()
                 AutoResult = 2
                 Exit Sub
             End If
@@ -680,6 +684,7 @@ L0:
                     StrA = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Red)
                     RTB.Refresh()
+                    CloseDevice()
 
                     AutoResult = 2
                     Exit Sub
@@ -743,6 +748,7 @@ L0:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Red)
                 RTB.Refresh()
 
+                CloseDevice()
                 AutoResult = 2
                 Exit Sub
             End If
@@ -794,10 +800,10 @@ L0:
 
         Dim lCurPos As Long = 0
 
-        ReloadFile2_DC6288Fo32()
+        If ReloadFile2_DC6288Fo32() <> 0 Then Exit Sub
 
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
-        Run2_DC6288Fo32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB)
+        If Run2_DC6288Fo32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB) = False Then Exit Sub
 
         ' The export marks byte 97 as 0x80, unlike the 0 or 0xFF from LoadProgQty, and blanks the
         ' count and checksum. It runs after P1, so it overrides what LoadProgQty wrote.
@@ -817,7 +823,7 @@ L0:
             .OverwritePrompt = False
             .RestoreDirectory = False
             .FileName = "Output1"
-            .ShowDialog()
+            If .ShowDialog() <> DialogResult.OK Then .FileName = ""
             s = .FileName
 
             If s <> "" Then
@@ -1129,6 +1135,7 @@ L0:
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Red)
                 RTB.Refresh()
+                CloseDevice()
                 AutoResult = 2
                 Exit Sub
             End If
