@@ -176,6 +176,7 @@ Module AutoDC6388F30
         If ReturnCodeC = 0 Then
             ReturnCode = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0)
             If ReturnCode <> 0 Then
+                CloseDevice()
                 strings = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strings, Color.Red)
                 RTB.Refresh()
@@ -250,6 +251,7 @@ Module AutoDC6388F30
             ReturnCode = hardware_settings_usb_02(item, "", Timeout_Value, 0, "write.tmp", "read.tmp", 0)
             If ReturnCode <> 0 Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
                 strings = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strings, Color.Red)
                 RTB.Refresh()
@@ -318,6 +320,7 @@ Module AutoDC6388F30
         If ReturnCodeC = 0 Then
             ReturnCode = hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If ReturnCode <> 0 Then
+                CloseDevice()
                 strings = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strings, Color.Red)
                 RTB.Refresh()
@@ -338,6 +341,7 @@ Module AutoDC6388F30
         If ReturnCodeC = 0 Then
             ReturnCode = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If ReturnCode <> 0 Then
+                CloseDevice()
                 strings = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strings, Color.Red)
                 RTB.Refresh()
@@ -423,6 +427,7 @@ Module AutoDC6388F30
                 ReturnCode = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
                 If ReturnCode <> 0 Then
+                    CloseDevice()
                     strings = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, strings, Color.Red)
                     RTB.Refresh()
@@ -451,8 +456,8 @@ Module AutoDC6388F30
             ' Integer division by 16 takes the high nibble. With a1(4) = &H30, PLK_Value = 0 and
             ' DLK_Value = 3.
             DLK_Value = a1(4) \ 16
-            ' The step passes when any requested lock reads back as zero.
-            If (PLK_CKB.CheckState = 1 And PLK_Value = 0) Or (DLK_CKB.CheckState = 1 And DLK_Value = 0) Then
+            ' The step passes when every requested lock reads back as zero.
+            If (PLK_CKB.CheckState <> 1 Or PLK_Value = 0) And (DLK_CKB.CheckState <> 1 Or DLK_Value = 0) Then
                 strings = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strings, Color.Blue)
             Else
@@ -483,6 +488,7 @@ Module AutoDC6388F30
             ReturnCode = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
             If ReturnCode <> 0 Then
+                CloseDevice()
                 strings = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strings, Color.Red)
                 RTB.Refresh()
@@ -542,6 +548,7 @@ Module AutoDC6388F30
         lCurPos = 0
 
         ReturnCode = ReloadFile2_DC6388F30()
+        If ReturnCode <> 0 Then Exit Sub
 
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
         If Run2_DC6388F30_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = True Then
@@ -551,7 +558,7 @@ Module AutoDC6388F30
             LoadProgQty2()
             Call SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
 
-            ' Any error from here to the end leaves the Sub without a message.
+            ' Any error from here to the end is shown in a message and leaves the Sub.
             On Error GoTo 20
             Save_DB.Filter = "Binary File (*.bin)|*.bin"
             Save_DB.Title = "Output File As"
@@ -560,7 +567,7 @@ Module AutoDC6388F30
             Save_DB.FileName = "Output1"
 
             Dim exe_path As String
-            Save_DB.ShowDialog()
+            If Save_DB.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Save_DB.FileName = ""
             If Save_DB.FileName <> "" Then
                 exe_path = My.Application.Info.DirectoryPath
                 ' The rename looks for write2.tmp in the executable's folder. It therefore relies
@@ -573,7 +580,9 @@ Module AutoDC6388F30
             End If
         End If
 
+        Exit Sub
 20:
+        DisplayErrMessage(ShowMsgMode, "Output File Save Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
     Public Sub UPdateCustomerInfo_DC6388F30()
         ' Adding 65536 and keeping four hex digits zero-pads each value. For example, 18 gives
