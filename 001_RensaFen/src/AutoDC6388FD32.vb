@@ -199,8 +199,8 @@ L11:
         With BufferWholeBodyTx
             'clr info2 to checksum
             ClrSLInfoB(BufferWholeBodyTx, &H7B8, &HBFF)
-            If BMDS.offset_24_set(&H7F8, BufferWholeBodyTx, &H17C0000) <> 0 Then Return 0
-            If BMDS.offset_24_set(&H2000 - &H10, BufferWholeBodyTx, &H17A0000) <> 0 Then Return 0
+            If BMDS.offset_24_set(&H7F8, BufferWholeBodyTx, &H17C0000) <> 0 Then AutoResult = 28 : Return 0
+            If BMDS.offset_24_set(&H2000 - &H10, BufferWholeBodyTx, &H17A0000) <> 0 Then AutoResult = 28 : Return 0
             'Calculate Checksum Value
             CalculateCheckSum3V2_0(1, BufferWholeBodyTx, &H1000, &H7FFF, 0)
         End With
@@ -233,6 +233,7 @@ L11:
 
             ClearTDUCheckSum = hardware_settings_usb_02(&H7, "", &H0, &H0, "write.tmp", "read.tmp")
             If ClearTDUCheckSum <> EDP_def.no_error Then
+                CloseDevice()
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
@@ -474,6 +475,7 @@ L0:
         If OpenDev_Status = EDP_def.no_error Then
             VerifyMachineFlash = hardware_settings_usb2_02(&H1, MSG_ISPBoard, &H0, &H2, "write.tmp", "read.tmp")
             If VerifyMachineFlash <> EDP_def.no_error Then
+                CloseDevice()
                 ECC_Char = "Failed !!"
                 CurrentPos = InsertTextInRTB(RTB, CurrentPos, ECC_Char, Color.Red)
                 RTB.Refresh()
@@ -494,6 +496,7 @@ L0:
         If OpenDev_Status = EDP_def.no_error Then
             VerifyMachineFlash = hardware_settings_usb2_02(&H5, MSG_ISPBoard, &H0, &H2, "write.tmp", "read.tmp")
             If VerifyMachineFlash <> EDP_def.no_error Then
+                CloseDevice()
                 ECC_Char = "Failed !!"
                 CurrentPos = InsertTextInRTB(RTB, CurrentPos, ECC_Char, Color.Red)
                 RTB.Refresh()
@@ -651,6 +654,7 @@ L0:
                 ECC_Check_lock = hardware_settings_usb2_02(&H3, MSG_ISPBoard, &H0, &H2, "write.tmp", "read.tmp")
 
                 If ECC_Check_lock <> EDP_def.no_error Then
+                    CloseDevice()
                     ECC_Char = "Failed !!"
                     CurrentPos = InsertTextInRTB(RTB, CurrentPos, ECC_Char, Color.Red)
                     RTB.Refresh()
@@ -711,6 +715,7 @@ L0:
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             ECC_Check_lock = hardware_settings_usb2_02(&H3, MSG_ISPBoard, &H0, &H2, "write.tmp", "read.tmp")
             If ECC_Check_lock <> EDP_def.no_error Then
+                CloseDevice()
                 ECC_Char = "Failed !!"
                 CurrentPos = InsertTextInRTB(RTB, CurrentPos, ECC_Char, Color.Red)
                 RTB.Refresh()
@@ -762,15 +767,16 @@ L0:
 #Region "----------OutFile Button"
     ''' <summary>
     ''' Builds the image as P1 does and saves it as a .bin file the user chooses. A reload failure
-    ''' does not stop the export.
+    ''' stops the export.
     ''' </summary>
     Public Sub OutFile_DC6388FD32(ByVal VOLT_TB As System.Windows.Forms.TextBox, ByVal PLK_CKB As System.Windows.Forms.CheckBox, ByVal DEV_CBB As System.Windows.Forms.ComboBox, ByVal QTY_TB As System.Windows.Forms.TextBox, ByVal MSK_TB As System.Windows.Forms.TextBox, ByVal ID_CKB As System.Windows.Forms.CheckBox, ByVal QTY_CKB As System.Windows.Forms.CheckBox, ByVal BUZ_CKB As System.Windows.Forms.CheckBox, ByVal Save_DB As System.Windows.Forms.SaveFileDialog)
         Dim CheckSum_Status As Long = 0
         Dim Reload_File_Status As Integer = 0
         Reload_File_Status = ReloadFile2_DC6388FD32()
+        If Reload_File_Status <> 0 Then Exit Sub
         ClrSLInfoB(BufferWholeBodyTx, 0, &H3FF)
        
-        Run2_DC6388FD32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Not Run2_DC6388FD32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) Then Exit Sub
         ' This overrides the quantity fields P1 may have set. The exported file carries 0x80 at
         ' 0x61 and 0xFF in the count and checksum bytes, mirrored to 0x100-0x17F.
         LoadProgQty2()
@@ -778,7 +784,7 @@ L0:
         Dim FullPathFilename As String
         Dim path As String
 
-        ' From here, a runtime error jumps to the end of the sub with no message.
+        ' From here, a runtime error jumps to the end of the sub, which shows a message.
         On Error GoTo L0
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
@@ -788,8 +794,7 @@ L0:
 
         '------Return default file name.
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
-        If Save_DB.FileName <> "" Then
+        If Save_DB.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso Save_DB.FileName <> "" Then
 
             FullPathFilename = Save_DB.FileName
             path = My.Application.Info.DirectoryPath
@@ -804,7 +809,9 @@ L0:
         Else
             DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 L0:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
 
     End Sub
 #End Region
