@@ -155,6 +155,7 @@ Module AutoDC6388FL32
 
         End Select
         If RetVal <> 0 Then
+            CloseDevice()
             Temp2 = "Failed !!"
             lCurPos = InsertTextInRTB(RTB, lCurPos, Temp2, Color.Red)
             RTB.Refresh()
@@ -238,6 +239,7 @@ Module AutoDC6388FL32
         RetVal = hardware_settings_usb_02(item, "", Timeout, 0, "write.tmp", "read.tmp", 0)
         If RetVal <> 0 Then
             ResetXilinx(20, 1300)
+            CloseDevice()
             Temp2 = "Failed !!"
             lCurPos = InsertTextInRTB(RTB, lCurPos, Temp2, Color.Red)
             RTB.Refresh()
@@ -309,6 +311,7 @@ Module AutoDC6388FL32
         If Temp = 0 Then
             Temp = hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Temp <> 0 Then
+                CloseDevice()
                 Temp2 = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp2, Color.Red)
                 RTB.Refresh()
@@ -330,6 +333,7 @@ Module AutoDC6388FL32
         If Temp = 0 Then
             Temp = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Temp <> 0 Then
+                CloseDevice()
                 Temp2 = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp2, Color.Red)
                 RTB.Refresh()
@@ -434,6 +438,7 @@ Module AutoDC6388FL32
                 Temp = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
                 If Temp <> 0 Then
+                    CloseDevice()
                     Temp2 = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, Temp2, Color.Red)
                     RTB.Refresh()
@@ -496,6 +501,7 @@ Module AutoDC6388FL32
             Temp = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
             If Temp <> 0 Then
+                CloseDevice()
                 Temp2 = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp2, Color.Red)
                 RTB.Refresh()
@@ -547,23 +553,23 @@ Module AutoDC6388FL32
     Public Sub OutFile_DC6388FL32(ByVal VOLT_TB As System.Windows.Forms.TextBox, ByVal PLK_CKB As System.Windows.Forms.CheckBox, ByVal DEV_CBB As System.Windows.Forms.ComboBox, ByVal QTY_TB As System.Windows.Forms.TextBox, ByVal MSK_TB As System.Windows.Forms.TextBox, ByVal ID_CKB As System.Windows.Forms.CheckBox, ByVal QTY_CKB As System.Windows.Forms.CheckBox, ByVal BUZ_CKB As System.Windows.Forms.CheckBox, ByVal Save_DB As System.Windows.Forms.SaveFileDialog)
 
         Dim lCheckSum As Long = 0
-        ' Its return code is not checked, so the export uses whatever files loaded.
-        ReloadFile2_DC6388FL32()
+        ' A reload failure or a rejected voltage ends the export before any file is written.
+        If ReloadFile2_DC6388FL32() <> 0 Then Exit Sub
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
 
-        Call Run2_DC6388FL32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Not Run2_DC6388FL32_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) Then Exit Sub
         Call LoadProgQty2()
         SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
 
-        ' Any error from here on jumps to L0 and ends the export without a message. write2.tmp may
-        ' then remain.
+        ' Any error from here on jumps to L0, which reports the failure and removes the temporary
+        ' file.
         On Error GoTo L0
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         ' A chosen name moves write2.tmp to the application folder under that name, copies it to
         ' the chosen folder, and then deletes the local copy. An empty name just deletes
         ' write2.tmp.
@@ -575,7 +581,14 @@ Module AutoDC6388FL32
         Else
             FileManage.DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 L0:
+        DisplayErrMessage(ShowMsgMode, "Output File Save Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
+        If System.IO.File.Exists(My.Application.Info.DirectoryPath & "\write2.tmp") Then
+            FileManage.DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
+        ElseIf Save_DB.FileName <> "" Then
+            FileManage.DeleteFile(My.Application.Info.DirectoryPath & "\" & System.IO.Path.GetFileName(Save_DB.FileName))
+        End If
 
 
     End Sub
