@@ -332,6 +332,7 @@ L1:
 
             hw_set_flag = CInt(DLL.hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0))
             If hw_set_flag <> 0 Then 'Failed!
+                DLL.CloseDevice()
                 sTemp = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sTemp, Color.Red)
                 RTB.Refresh()
@@ -556,6 +557,7 @@ L0:
             hw_set_flag = CInt(DLL.hardware_settings_usb_02(item, "", TimeOut, 0, "write.tmp", "read.tmp", 0))
             If hw_set_flag <> 0 Then 'Failed !!
                 DLL.ResetXilinx(20, 1300)
+                DLL.CloseDevice()
 
                 sTemp = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sTemp, Color.Red)
@@ -641,9 +643,9 @@ L0:
             ' eTrim_Txt is set from f before AutoResult is checked, so a failed EEPROM read still
             ' overwrites it.
             ProjectProfileTarget.eMVC.eTrim_Txt = f.Trim(ControlChars.Quote)
+            If temp_usb_result = FT_OK Then DLL.CloseDevice()
             If AutoResult <> 0 Then Exit Sub
 
-            DLL.CloseDevice()
             Thread.Sleep(10)
         Else
             Hw_SettingsB(3, ProjectProfileTarget.eMSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
@@ -1068,7 +1070,7 @@ L0:
                                           QTY_TB As TextBox, MSK_TB As TextBox, ID_CKB As CheckBox, QTY_CKB As CheckBox, BUZ_CKB As CheckBox, Save_DB As SaveFileDialog, TMPCO_TB As TextBox)
         Dim lCurPos As Long
         lCurPos = 0
-        ReloadFile2_DC6688BT32T(ProjectProfileTarget)
+        If ReloadFile2_DC6688BT32T(ProjectProfileTarget) <> 0 Then Exit Sub
 
         'Updata 1024 bytes buffer memory user data as default value
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, &HFF)
@@ -1077,7 +1079,7 @@ L0:
         'Store Secured Code,Password,after IC binary code
 
         'Store sl command(voltage,clock,length of image)Program code,lock code signature ,
-        Run2_DC6688BT32T_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget)
+        If Run2_DC6688BT32T_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget) = False Then Exit Sub
 
 
         'Store variable parameter(,QTY,CK,QTY_CK,BUZZER to buffer memory "WholwBodyTx"
@@ -1094,9 +1096,9 @@ L0:
             .OverwritePrompt = False
             .RestoreDirectory = False
             .FileName = "Output1"
-            .ShowDialog()
-            ' The dialog result is not read. Only an empty FileName takes the delete branch.
-            If .FileName <> "" Then
+            Dim DlgResult As DialogResult = .ShowDialog()
+            ' A cancelled dialog or an empty FileName takes the delete branch.
+            If DlgResult = DialogResult.OK And .FileName <> "" Then
                 ' The file is renamed to the chosen name inside the program folder, copied to the
                 ' chosen folder, then removed locally. Any error jumps to L0, which ends the Sub
                 ' without a message.
