@@ -70,11 +70,11 @@ Module AutoDC6688BT96U
 						If OwTmpF() = False Then
 							Exit Sub
 						End If
-						AutolCurPos = Run2_DC6688BT96U_P2(AutolCurPos, RTB, ProjectProfileTarget)
+						Run2_DC6688BT96U_P2(AutolCurPos, RTB, ProjectProfileTarget)
 						' Chip programming runs only when ProgIC is set and the image stage
 						' succeeded.
 						If AutoResult = 0 And ProgIC = True Then
-							AutolCurPos = Run2_DC6688BT96U_P3(AutolCurPos, RTB, item)
+							Run2_DC6688BT96U_P3(AutolCurPos, RTB, item)
 						End If
 					End If
 				End If
@@ -256,6 +256,7 @@ L1:		AutoResult = &H1B '27
 		If intResult1 = 0 Then
 			intResult2 = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0)
 			If intResult2 <> 0 Then
+				CloseDevice()
 				Str1 = "Failed !!"
 				lCurPos = InsertTextInRTB(RTB, lCurPos, Str1, Color.Red)
 				RTB.Refresh()
@@ -440,6 +441,7 @@ L0:
 			intResult1 = hardware_settings_usb_02(item, "", Timeout2, 0, "write.tmp", "read.tmp", 0)
 			If intResult1 <> 0 Then
 				ResetXilinx(20, 1300)
+				CloseDevice()
 				Str1 = "Failed !!"
 				lCurPos = InsertTextInRTB(RTB, lCurPos, Str1, Color.Red)
 				RTB.Refresh()
@@ -512,10 +514,10 @@ L0:
 			Read_FTDI_EEPROM_TRIM(intResult1, Blank128byte, MVC_Trim1, lCurPos, RTB, AutoResult, True, ProjectProfileTarget)
 			' Quotes are stripped so the text can be compared with bytes 14 and 15 at the end.
 			ProjectProfileTarget.eMVC.eTrim_Txt = MVC_Trim1.Trim(""""c)
+			If intResult1 = 0 Then CloseDevice()
 			If AutoResult <> 0 Then
 				Exit Sub
 			End If
-			CloseDevice()
 			System.Threading.Thread.Sleep(10)
 		Else
 			'
@@ -918,10 +920,10 @@ L0:
 													 ByVal MSK_TB As TextBox, ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, _
 													 ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog, ByVal TMPCO_TB As TextBox)
 		Dim lCurPos2 As Long = 0
-		ReloadFile2_DC6688BT96U(ProjectProfileTarget)
+		If ReloadFile2_DC6688BT96U(ProjectProfileTarget) <> 0 Then Exit Sub
 		'------------------------------------------------------------------------------------
 		ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, &HFF)
-		Run2_DC6688BT96U_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget)
+		If Run2_DC6688BT96U_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget) = False Then Exit Sub
 		LoadProgQty2(ProjectProfileTarget.eFile.eBufferWholeBodyTx)
 		SaveFile("write2.tmp", ProgramDirectoryPath, ProjectProfileTarget.eFile.eBufferWholeBodyTx)
 		'-----------------------------------------------------------------------------------
@@ -933,7 +935,7 @@ L0:
 		Save_DB.OverwritePrompt = False
 		Save_DB.RestoreDirectory = False
 		Save_DB.FileName = "Output1"
-		Save_DB.ShowDialog()
+		If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
 		If Save_DB.FileName <> "" Then
 			Filename2 = My.Application.Info.DirectoryPath
 			' write2.tmp is saved under ProgramDirectoryPath but renamed from the application
