@@ -144,6 +144,7 @@ Module AutoDC6688F05S
         If dev_ret = 0 Then
             EraseResult = hardware_settings_usb_DC6688F05S(7, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
             If EraseResult Then
+                CloseDevice()
                 MsgStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MsgStr, Color.Red)
                 RTB.Refresh()
@@ -291,6 +292,7 @@ Module AutoDC6688F05S
             ProgResult = hardware_settings_usb_DC6688F05S(item, MSG_ISPBoard, CShort(TimeOutVar), 0, "write.tmp", "read.tmp")
             If ProgResult Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
 
                 MsgStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MsgStr, Color.Red)
@@ -349,6 +351,7 @@ Module AutoDC6688F05S
             Dim ProgResult As Integer
             ProgResult = hardware_settings_usb_DC6688F05S(12, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
             If ProgResult <> 0 Then
+                CloseDevice()
                 MsgStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MsgStr, Color.Red)
                 RTB.Refresh()
