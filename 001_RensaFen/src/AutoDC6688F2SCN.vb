@@ -175,6 +175,7 @@ ErrorHandler1:
         If ErrNo = 0 Then
             ErrNo = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0)
             If ErrNo <> 0 Then
+                CloseDevice()
                 stmpA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, stmpA, Color.Red)
                 RTB.Refresh()
@@ -566,12 +567,11 @@ ErrHandler:
 
         j = 0
 
-        ReloadFile2_DC6688F2SCN(ProjectProfileTarget)
+        If ReloadFile2_DC6688F2SCN(ProjectProfileTarget) <> 0 Then Exit Sub
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, 255)
 
-        ' The result of P1 is not checked here. A failed build still reaches the save step with
-        ' whatever the buffer holds.
-        Run2_DC6688F2SCN_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget)
+        ' A failed reload or build stops here, before the save step.
+        If Not Run2_DC6688F2SCN_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget) Then Exit Sub
         LoadProgQty2(ProjectProfileTarget.eFile.eBufferWholeBodyTx)
         SaveFile("write2.tmp", ProgramDirectoryPath, ProjectProfileTarget.eFile.eBufferWholeBodyTx)
 
@@ -582,7 +582,7 @@ ErrHandler:
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         If Save_DB.FileName <> "" Then
             Dim tmpB As String = My.Application.Info.DirectoryPath
             ' The file is renamed into the program folder under the chosen name, copied to the
@@ -593,8 +593,8 @@ ErrHandler:
         Else
             DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
         End If
-
-115:    Exit Sub
+        Exit Sub
+115:    DisplayErrMessage(ShowMsgMode, "Output File Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
     Private Sub UPdateCustomerInfo_DC6688F2SCN(ByRef Profile As ProjectProfile)
