@@ -201,6 +201,7 @@ L0:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TMPSTR, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                DLL.CloseDevice()
                 GoTo L0
             End If
         Else
@@ -287,6 +288,7 @@ L0:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TMPSTR, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                DLL.CloseDevice()
                 GoTo L0
             Else
                 TMPSTR = "Done !!" + vbNewLine + vbNewLine
@@ -549,10 +551,10 @@ L3:
         Dim ValueH As Long
         ValueH = 0
 
-        ReloadFile2_DC6688F2SEN(ProjectProfileTarget)
+        If ReloadFile2_DC6688F2SEN(ProjectProfileTarget) <> 0 Then Exit Sub
 
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, 255)
-        Run2_DC6688F2SEN_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget)
+        If Run2_DC6688F2SEN_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget) = False Then Exit Sub
 
         ' This overwrites the count area after P1. Byte 97 becomes 0x80, and the count and
         ' checksum bytes become 0xFF, copied again to 0x100. A saved file therefore never carries
@@ -581,7 +583,9 @@ L3:
         Else
             DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
         End If
+        Exit Sub
 L0:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
     Public Sub UPdateCustomerInfo_DC6688F2SEN(ByRef Profile As ProjectProfile)
