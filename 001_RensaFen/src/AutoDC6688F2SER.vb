@@ -54,14 +54,14 @@ Module AutoDC6688F2SER
 
                         'Step 2 is to erase, program, verify program data.
                         If OwTmpF() = False Then Exit Sub
-                        AutolCurPos = Run2_DC6688F2SER_P2(AutolCurPos, RTB)
+                        Call Run2_DC6688F2SER_P2(AutolCurPos, RTB)
                         'Step 2 ended.
 
                         'Step 3 is to Program ID, Qty value.
                         '1.51 modify for issue RLINK-55 (Implement new fearture to auto ISP Tool)
                         If AutoResult = 0 And ProgIC = True Then
                             ' Step 3 runs only when step 2 left AutoResult at 0 and ProgIC is set.
-                            AutolCurPos = Run2_DC6688F2SER_P3(AutolCurPos, RTB, item)
+                            Call Run2_DC6688F2SER_P3(AutolCurPos, RTB, item)
                         End If
                         'Step 3 ended.
                     End If
@@ -212,6 +212,7 @@ Error_Handler2:
         If result = ISP_SUCCESS Then
             result = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0)
             If result <> ISP_SUCCESS Then
+                CloseDevice()
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Color.Red)
                 RTB.Refresh()
@@ -280,6 +281,7 @@ Error_Handler:
         Dim StrA As String
         Dim iTimeout As Integer
         Dim result As Integer, status As Integer
+        Dim bOpened As Boolean
         'Write PID data include, Device PID, Qty .....
         'Burn cmd = &H02.
         StrA = vbCrLf & vbCrLf & "2) Programming IC" & vbCrLf & "Erasing," & vbCrLf & "Programming," & vbCrLf & "Verifying. . ."
@@ -302,12 +304,14 @@ Error_Handler:
         '1.42 modify from (hrd_settings_usb_2 to hardware_settings_usb_02).
         '1.42 added utilize nodule to control hrd_settings_usb_02 in 1M from xilinx.
         If status = ISP_SUCCESS Then
+            bOpened = True
             '1.51 modify for issue RLINK-55 (Implement new fearture to auto ISP Tool)
             result = hardware_settings_usb_02(item, "", iTimeout, 0, "write.tmp", "read.tmp", 0)
             '1.52 read value from file no other use, need magic to active power board.
             If result <> ISP_SUCCESS Then
                 ' Only the failure branch resets the board before reporting.
                 ResetXilinx(20, 1300)
+                CloseDevice()
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Color.Red)
                 RTB.Refresh()
@@ -328,6 +332,7 @@ Error_Handler:
             Exit Function
         End If
         CloseDevice()
+        bOpened = False
 
         RTB.SelectionStart = lCurPos
         RTB.Refresh()
@@ -336,6 +341,7 @@ Error_Handler:
         Exit Function
 ' Runtime errors end step 3 with result 29 and a return value of 0.
 Error_Handler:
+        If bOpened Then CloseDevice()
         AutoResult = 29
         Exit Function
     End Function
@@ -391,6 +397,7 @@ Error_Handler:
             '2 represent 0.01 sec
             '0 use ce2, 1 use ce3
             If result <> ISP_SUCCESS Then
+                CloseDevice()
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Color.Red)
                 RTB.Refresh()
@@ -417,6 +424,7 @@ Error_Handler:
             '2 represent 0.01 sec
             '0 use ce2, 1 use ce3
             If result <> ISP_SUCCESS Then
+                CloseDevice()
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Color.Red)
                 RTB.Refresh()
@@ -508,6 +516,7 @@ Error_Handler:
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
                 result = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If result <> ISP_SUCCESS Then
+                    CloseDevice()
                     StrA = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Color.Red)
                     RTB.Refresh()
@@ -533,12 +542,12 @@ Error_Handler:
                 Exit Sub
             End If
             ' The read-back holds PLK in the low nibble and DLK in the high nibble of byte 4. For
-            ' example, 0xF0 gives PLK 0 and DLK 15. Success needs only one checked lock to read
+            ' example, 0xF0 gives PLK 0 and DLK 15. Success needs every checked lock to read
             ' back as 0.
             PLK = WriteBuffer(4) And CByte(&HF)
             DLK = WriteBuffer(4) \ 16
 
-            If (PLK_CKB.CheckState = CheckState.Checked And PLK = 0) Or (DLK_CKB.CheckState = CheckState.Checked And DLK = 0) Then
+            If (PLK_CKB.CheckState <> CheckState.Checked Or PLK = 0) And (DLK_CKB.CheckState <> CheckState.Checked Or DLK = 0) Then
                 StrA = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Color.Blue)
             Else
@@ -569,6 +578,7 @@ Error_Handler:
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             result = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If result <> ISP_SUCCESS Then
+                CloseDevice()
                 StrA = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrA, Color.Red)
                 RTB.Refresh()
@@ -621,10 +631,10 @@ Error_Handler:
         i = 0
 
         'Verify file cehck sum
-        Call ReloadFile2_DC6688F2SER()
+        If ReloadFile2_DC6688F2SER() <> 0 Then Exit Sub
 
         Call ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
-        Call Run2_DC6688F2SER_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Not Run2_DC6688F2SER_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) Then Exit Sub
         ' LoadProgQty2 runs after P1, so the exported image always has byte 97 = 0x80 and blank
         ' quantity bytes, whatever the quantity box or account.
         Call LoadProgQty2()
@@ -639,9 +649,8 @@ Error_Handler:
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
         '1024 update
-        If Save_DB.FileName <> "" Then
+        If Save_DB.ShowDialog() = DialogResult.OK AndAlso Save_DB.FileName <> "" Then
             ' write2.tmp is taken from the application folder, so this relies on
             ' ProgramDirectoryPath naming that folder. The file is renamed there, copied to the
             ' chosen folder, then the local copy is deleted.
@@ -653,9 +662,11 @@ Error_Handler:
         Else
             Call DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 
-' Errors after the On Error line end the sub here without a message.
+' Errors after the On Error line end the sub here with a message.
 Error_Handler:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail! " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
     Public Sub UPdateCustomerInfo_DC6688F2SER()
         'Update cust info.
