@@ -261,6 +261,7 @@ Err_:
             lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Red)
             RTB.Refresh()
             AutoResult = 2
+            CloseDevice()
             Exit Function
         End If
         Threading.Thread.Sleep(1300)
@@ -339,6 +340,7 @@ Err_:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Function
             Else
                 strA = "Done !!" + vbNewLine + vbNewLine
@@ -439,6 +441,7 @@ Err_:
                     lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    CloseDevice()
                     Exit Sub
                 End If
             Else
@@ -492,6 +495,7 @@ Err_:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -515,6 +519,7 @@ Err_:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -608,6 +613,7 @@ Err_:
                     lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    CloseDevice()
                     Exit Sub
                 End If
             Else
@@ -632,8 +638,8 @@ Err_:
             P_Lock_Status = Buf(4) And &HF
             D_Lock_Status = Buf(4) \ &H10
 
-            ' Passes when at least one checked lock reads back as 0.
-            If (PLK_CKB.CheckState = System.Windows.Forms.CheckState.Checked And P_Lock_Status = 0) Or (DLK_CKB.CheckState = System.Windows.Forms.CheckState.Checked And D_Lock_Status = 0) Then
+            ' Passes only when every checked lock reads back as 0.
+            If (PLK_CKB.CheckState <> System.Windows.Forms.CheckState.Checked Or P_Lock_Status = 0) And (DLK_CKB.CheckState <> System.Windows.Forms.CheckState.Checked Or D_Lock_Status = 0) Then
                 strA = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Blue)
             Else
@@ -671,6 +677,7 @@ Err_:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strA, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -746,28 +753,26 @@ Err_:
 
         Dim iFlag As Long
         iFlag = 0
-        ReloadFile2_DC6688F2SP()
+        If ReloadFile2_DC6688F2SP() <> 0 Then Exit Sub
 
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
 
-        ' The results of the reload and the build are not checked here, so the export goes ahead
-        ' with whatever the buffer holds.
-        Run2_DC6688F2SP_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB)
+        ' A failed reload or build stops here, before the save step.
+        If Not Run2_DC6688F2SP_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB) Then Exit Sub
 
         Call LoadProgQty2()
 
         SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
-        ' Errors from here on end the sub through Err_ with no message; errors above this line
-        ' reach the caller.
+        ' Errors from here on end the sub through Err_, which shows a message; errors above this
+        ' line reach the caller.
         On Error GoTo Err_
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
 
-        If Save_DB.FileName <> "" Then
+        If Save_DB.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso Save_DB.FileName <> "" Then
             Dim appPath As String = My.Application.Info.DirectoryPath
 
             ' write2.tmp is looked for in the application directory, so ProgramDirectoryPath must
@@ -779,8 +784,9 @@ Err_:
         Else
             DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
         End If
+        Exit Sub
 Err_:
-
+        DisplayErrMessage(ShowMsgMode, "Output File Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
     Public Sub UPdateCustomerInfo_DC6688F2SP()
