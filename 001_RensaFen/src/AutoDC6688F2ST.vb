@@ -251,6 +251,7 @@ L0:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Return 0
             End If
         Else
@@ -336,6 +337,7 @@ L0: AutoResult = 28
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Return 0
             Else
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Done !!" & vbNewLine & vbNewLine, Color.Blue)
@@ -439,6 +441,7 @@ L0: AutoResult = 29
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sStatusMsg, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
 
@@ -485,6 +488,7 @@ L0: AutoResult = 29
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sStatusMsg, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -507,6 +511,7 @@ L0: AutoResult = 29
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sStatusMsg, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -602,6 +607,7 @@ L0: AutoResult = 29
                     lCurPos = InsertTextInRTB(RTB, lCurPos, sStatusMsg, Color.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    CloseDevice()
                     Exit Sub
                 End If
             Else
@@ -627,8 +633,8 @@ L0: AutoResult = 29
             LockCodeB = Temp(&H4) And &HF
             LockCodeC = Temp(&H4) \ &H10
 
-            ' "Done" is shown when any checked lock reads back as 0.
-            If (PLK_CKB.CheckState = CheckState.Checked And LockCodeB = 0) Or (DLK_CKB.CheckState = CheckState.Checked And LockCodeC = 0) Then
+            ' "Done" is shown only when every checked lock reads back as 0.
+            If (PLK_CKB.CheckState <> CheckState.Checked Or LockCodeB = 0) And (DLK_CKB.CheckState <> CheckState.Checked Or LockCodeC = 0) Then
                 sStatusMsg = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sStatusMsg, Color.Blue)
             Else
@@ -669,6 +675,7 @@ L0: AutoResult = 29
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sStatusMsg, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -736,15 +743,15 @@ L0: AutoResult = 29
     Public Sub OutFile_DC6688F2ST(ByVal VOLT_TB As System.Windows.Forms.TextBox, ByVal PLK_CKB As CheckBox, ByVal DLK_CKB As CheckBox, ByVal DEV_CBB As ComboBox, ByVal QTY_TB As TextBox, ByVal MSK_TB As TextBox, ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog, ByVal TMPCO_TB As TextBox)
         Dim lResult As Long = 0
 
-        ReloadFile2_DC6688F2ST()
+        If ReloadFile2_DC6688F2ST() <> 0 Then Exit Sub
         '20170811
         Call ClrSLInfoB(BufferWholeBodyTx, 0, 1024, &HFF)   '20170809 Clear whole content
-        Call Run2_DC6688F2ST_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB)
+        If Not Run2_DC6688F2ST_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB) Then Exit Sub
         ' Runs after P1, so it replaces any quantity P1 wrote.
         LoadProgQty2() '20191106
         SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
 
-        ' Any error from here jumps to L0 and ends without a message.
+        ' Any error from here jumps to L0, which shows a message and ends.
         On Error GoTo L0
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
@@ -767,7 +774,9 @@ L0: AutoResult = 29
         Else
             Call DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 L0:
+        DisplayErrMessage(ShowMsgMode, "Output File Save Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 #End Region
 
