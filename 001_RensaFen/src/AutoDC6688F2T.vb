@@ -178,6 +178,7 @@ Module AutoDC6688F2T
             lCurPos = InsertTextInRTB(RTB, lCurPos, StrTemp, Color.Red)
             RTB.Refresh()
             AutoResult = 2
+            CloseDevice()
             Exit Function
         End If
         Thread.Sleep(1300)
@@ -266,6 +267,7 @@ Module AutoDC6688F2T
             lCurPos = InsertTextInRTB(RTB, lCurPos, StrTemp, Color.Red)
             RTB.Refresh()
             AutoResult = 2
+            CloseDevice()
             Exit Function
         Else
             StrTemp = "Done !!" & vbcrlf & vbcrlf
@@ -346,6 +348,7 @@ Module AutoDC6688F2T
             lCurPos = InsertTextInRTB(RTB, lCurPos, StrTemp, Color.Red)
             RTB.Refresh()
             AutoResult = 2
+            CloseDevice()
             Exit Sub
         End If
 
@@ -369,6 +372,7 @@ Module AutoDC6688F2T
             lCurPos = InsertTextInRTB(RTB, lCurPos, StrTemp, Color.Red)
             RTB.Refresh()
             AutoResult = 2
+            CloseDevice()
             Exit Sub
         End If
 
@@ -437,6 +441,7 @@ Module AutoDC6688F2T
                     lCurPos = InsertTextInRTB(RTB, lCurPos, StrTemp, Color.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    CloseDevice()
                     Exit Sub
                 End If
             Else
@@ -499,6 +504,7 @@ Module AutoDC6688F2T
                 lCurPos = InsertTextInRTB(RTB, lCurPos, StrTemp, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -544,10 +550,14 @@ Module AutoDC6688F2T
 
     Sub OutFile_DC6688F2T(ByVal VOLT_TB As TextBox, ByVal PLK_CKB As CheckBox, ByVal DEV_CBB As ComboBox, ByVal QTY_TB As TextBox, ByVal MSK_TB As TextBox, ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog)
         Dim lCurPos As Long = 0
-        ReloadFile2_DC6688F2T()
+        If ReloadFile2_DC6688F2T() <> 0 Then
+            Exit Sub
+        End If
 
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
-        Call Run2_DC6688F2T_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Run2_DC6688F2T_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = False Then
+            Exit Sub
+        End If
         LoadProgQty2()
         SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
         ' Errors raised before this line, in P1 or SaveFile, are not caught by this handler.
@@ -570,15 +580,16 @@ Module AutoDC6688F2T
             ' The file is renamed in the application folder, copied to the chosen folder, and the
             ' local copy is then deleted. SaveFile wrote it under ProgramDirectoryPath, so that
             ' must be the application folder. Rename throws if a file of that name already exists
-            ' there, and On Error then jumps to L0.
+            ' there, and On Error then jumps to L0, which shows a message.
             Rename(TmpAA + "\write2.tmp", TmpAA + "\" + Path.GetFileName(Save_DB.FileName))
             FileCopy_Renamed(TmpAA + "\" + Path.GetFileName(Save_DB.FileName), GetFilepath(Save_DB.FileName))
             DeleteFile(TmpAA + "\" + Path.GetFileName(Save_DB.FileName))
         Else
             DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
         End If
+        Exit Sub
 L0:
-
+        DisplayErrMessage(ShowMsgMode, "Output File Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
     Sub UPdateCustomerInfo_DC6688F2T()
