@@ -147,6 +147,7 @@ Module AutoDC6688F94SX
         If DLLErrorCode = 0 Then
             Result2 = hardware_settings_usb_01(7, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp", 0)
             If Result2 <> 0 Then
+                CloseDevice()
                 Temp_String = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp_String, Color.Red)
                 RTB.Refresh()
@@ -219,6 +220,7 @@ Module AutoDC6688F94SX
             Result = hardware_settings_usb_01(item, MSG_ISPBoard, Timeout, 0, "write.tmp", "read.tmp", 0)
             If Result <> 0 Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
                 Temp_String = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp_String, Color.Red)
                 RTB.Refresh()
@@ -271,6 +273,7 @@ Module AutoDC6688F94SX
         If DLLErrorCode = 0 Then
             Result = hardware_settings_usb_01(&HC, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp", 0)
             If Result <> 0 Then
+                CloseDevice()
                 Temp_String = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp_String, Color.Red)
                 RTB.Refresh()
@@ -322,6 +325,7 @@ Module AutoDC6688F94SX
         If DLLErrorCode = 0 Then
             Result = hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Result <> 0 Then
+                CloseDevice()
                 Temp_String = "Failed !!"
                 ilCurPos = InsertTextInRTB(RTB, ilCurPos, Temp_String, Color.Red)
                 RTB.Refresh()
@@ -343,6 +347,7 @@ Module AutoDC6688F94SX
             'item=&H5   Program FLASH
             Result = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Result <> 0 Then
+                CloseDevice()
                 Temp_String = "Failed !!"
                 ilCurPos = InsertTextInRTB(RTB, ilCurPos, Temp_String, Color.Red)
                 RTB.Refresh()
@@ -434,6 +439,7 @@ Module AutoDC6688F94SX
                     Result3 = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
                     If Result3 <> 0 Then
+                        CloseDevice()
                         Temp_String = "Failed !!"
                         ilCurPos = InsertTextInRTB(RTB, ilCurPos, Temp_String, Color.Red)
                         RTB.Refresh()
@@ -462,11 +468,9 @@ Module AutoDC6688F94SX
                 Else
                     ' K is the low nibble of the read-back lock byte and L the high nibble.
                     K = Buffer(4) And &HF
-                    L = Buffer(4) / 16
-                    ' And binds tighter than Or, so this passes when (program lock requested and K
-                    ' = 0) or (data lock requested and L = 0). With both boxes checked, one
-                    ' cleared nibble is enough to report Done.
-                    If PLK_CKB.CheckState = CheckState.Checked And K = 0 Or DLK_CKB.CheckState = CheckState.Checked And L = 0 Then
+                    L = Buffer(4) \ 16
+                    ' Done only when every requested lock reads back as 0.
+                    If (PLK_CKB.CheckState <> CheckState.Checked Or K = 0) And (DLK_CKB.CheckState <> CheckState.Checked Or L = 0) Then
                         Temp_String = "Done !!"
                         ilCurPos = InsertTextInRTB(RTB, ilCurPos, Temp_String, Color.Blue)
                     Else
@@ -497,6 +501,7 @@ Module AutoDC6688F94SX
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
                 Result3 = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If Result3 <> 0 Then
+                    CloseDevice()
                     Temp_String = "Failed !!"
                     ilCurPos = InsertTextInRTB(RTB, ilCurPos, Temp_String, Color.Red)
                     RTB.Refresh()
@@ -551,13 +556,13 @@ Module AutoDC6688F94SX
 #Region "Output File"
     Public Sub OutFile_DC6688F94SX(VOLT_TB As TextBox, PLK_CKB As CheckBox, DLK_CKB As CheckBox, DEV_CBB As ComboBox, QTY_TB As TextBox, MSK_TB As TextBox, ID_CKB As CheckBox, QTY_CKB As CheckBox, BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog)
         Dim AutolCurPos As Long = 0
-        ReloadFile2_DC6688F94SX()
+        If ReloadFile2_DC6688F94SX() <> 0 Then Exit Sub
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255) 'Filled 1024 255
-        ' Its result is not checked, so a rejected voltage still produces an output file.
-        Run2_DC6688F94SX_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        ' A rejected voltage or failed build stops here, before the save step.
+        If Not Run2_DC6688F94SX_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) Then Exit Sub
         LoadProgQty2()
         SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
-        ' Any error from here on ends the Sub silently at Err_lbl.
+        ' Any error from here on ends the Sub at Err_lbl, which shows a message.
         On Error GoTo Err_lbl
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
@@ -565,7 +570,7 @@ Module AutoDC6688F94SX
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         Dim StrA As String
         If Save_DB.FileName <> "" Then
             StrA = My.Application.Info.DirectoryPath
@@ -578,7 +583,9 @@ Module AutoDC6688F94SX
             ' Removes the temp image when no file name is left in the dialog.
             DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 Err_lbl:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 #End Region
 
