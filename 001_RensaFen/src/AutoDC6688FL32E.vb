@@ -165,6 +165,7 @@ Module AutoDC6688FL32E
 
 
                 If ProgResult <> 0 Then
+                    DLL.CloseDevice()
                     Temp = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, Temp, Color.Red)
                     RTB.Refresh()
@@ -247,6 +248,7 @@ Module AutoDC6688FL32E
             ProgResult = DLL.hardware_settings_usb_02(item, "", temp1, 0, "write.tmp", "read.tmp", 0)
             If ProgResult <> 0 Then
                 DLL.ResetXilinx(20, 1300)
+                DLL.CloseDevice()
                 Temp = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp, Color.Red)
 
@@ -317,6 +319,7 @@ Module AutoDC6688FL32E
             ProgResult = _
             DLL.hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If ProgResult <> 0 Then
+                DLL.CloseDevice()
                 Temp = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp, Color.Red)
 
@@ -343,6 +346,7 @@ Module AutoDC6688FL32E
             ProgResult = _
             DLL.hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If ProgResult <> 0 Then
+                DLL.CloseDevice()
                 Temp = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Temp, Color.Red)
 
@@ -467,6 +471,7 @@ Module AutoDC6688FL32E
                     ProgResult = _
                     DLL.hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                     If ProgResult <> 0 Then
+                        DLL.CloseDevice()
                         Temp = "Failed !!"
                         lCurPos = InsertTextInRTB(RTB, lCurPos, Temp, Color.Red)
 
@@ -529,6 +534,7 @@ Module AutoDC6688FL32E
                 ProgResult = _
                 DLL.hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If ProgResult <> 0 Then
+                    DLL.CloseDevice()
                     Temp = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, Temp, Color.Red)
                     RTB.Refresh()
@@ -591,14 +597,14 @@ Module AutoDC6688FL32E
         Dim checksum As Integer
         Dim RegPath, filepath, directory As String
 
-        Call ReloadFile2_DC6688FL32E()
+        If ReloadFile2_DC6688FL32E() <> 0 Then Exit Sub
         Call ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255) '--- Initial BufferWholeBodyTx
-        Call Run2_DC6688FL32E_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Run2_DC6688FL32E_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = False Then Exit Sub
         ' Replaces whatever LoadProgQty wrote. The saved file always carries 0x80 at byte 97 and
         ' no quantity, mirrored into the upper half.
         LoadProgQty2()
         Call SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
-        ' Any error from here on jumps to the end without a message. That includes Rename failing
+        ' Any error from here on jumps to err00, which shows the error message. That includes Rename failing
         ' when a file of the chosen name already exists in the application folder.
         On Error GoTo err00
 
@@ -608,8 +614,7 @@ Module AutoDC6688FL32E
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
 
-        Save_DB.ShowDialog()
-        If Save_DB.FileName <> "" Then
+        If Save_DB.ShowDialog() = DialogResult.OK And Save_DB.FileName <> "" Then
             directory = My.Application.Info.DirectoryPath
             Dim FilenameProgramTmp As String = "\write2.tmp"
             ' write2.tmp was saved under ProgramDirectoryPath but is renamed here in the
@@ -620,7 +625,9 @@ Module AutoDC6688FL32E
         Else
             DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
         End If
+        Exit Sub
 err00:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail! " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
     Public Sub UPdateCustomerInfo_DC6688FL32E()
