@@ -199,6 +199,7 @@ Error_10000:
         If Status = 0 Then
             ii = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0)
             If ii <> 0 Then
+                CloseDevice()
                 sMsg = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sMsg, Color.Red)
                 RTB.Refresh()
@@ -346,6 +347,7 @@ Error_10000:
             IIA = hardware_settings_usb_02(item, "", Timeout, 0, "write.tmp", "read.tmp", 0)
             If IIA Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
                 sMsg = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sMsg, Color.Red)
                 RTB.Refresh()
@@ -742,11 +744,11 @@ Error_100000:
         ' Builds the image as Run2 does, lets LoadProgQty2 overwrite the quantity fields, and
         ' saves write2.tmp. Only the file part of the chosen name is used: write2.tmp is renamed
         ' to it inside the application directory, copied to the chosen folder, and that copy
-        ' deleted. Errors from the dialog onward end the sub silently.
+        ' deleted. Errors from the dialog onward end the sub with a message.
         Dim Target_Index As Long = 0
-        ReloadFile2_DC6688FL32T(ProjectProfileTarget)
+        If ReloadFile2_DC6688FL32T(ProjectProfileTarget) <> 0 Then Exit Sub
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, 255)
-        Run2_DC6688FL32T_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget)
+        If Run2_DC6688FL32T_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget) = False Then Exit Sub
         ' The export puts 0x80 at offset 97 and 0xFF counts in place of any operator quantity, and
         ' refreshes the mirror at 256-383.
         LoadProgQty2(ProjectProfileTarget.eFile.eBufferWholeBodyTx)
@@ -757,18 +759,19 @@ Error_100000:
         Save_DB.OverwritePrompt = False ' if true, store input whether overwrite or rename file with sequence number
         Save_DB.RestoreDirectory = False ' restore current directory
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
-        If Save_DB.FileName <> ("") Then
+        If Save_DB.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             Dim sdirectory As String = My.Application.Info.DirectoryPath
             ' Rename fails if a file of the chosen name already exists in the application
-            ' directory; the handler then ends the sub and write2.tmp stays.
+            ' directory; the handler then shows a message and write2.tmp stays.
             Rename(sdirectory & "\write2.tmp", sdirectory & "\" & System.IO.Path.GetFileName(Save_DB.FileName))
             FileCopy_Renamed(sdirectory & "\" & System.IO.Path.GetFileName(Save_DB.FileName), GetFilepath(Save_DB.FileName))
             DeleteFile(sdirectory & "\" & System.IO.Path.GetFileName(Save_DB.FileName))
         Else
             DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 Error_10000:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
     ''' <summary>
     ''' Recomputes model, version and checksum texts after each file reload. For FL32 parts at size
@@ -1125,6 +1128,7 @@ Error_10000:
         If EStatus = 0 Then
             Status = hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Status Then
+                CloseDevice()
                 sMsg = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sMsg, Color.Red)
                 RTB.Refresh()
