@@ -48,6 +48,7 @@ Module AutoDC6688FL32TH
             ' failing and 0 once it succeeds. The loop therefore runs at most three attempts and
             ' stops at the first success.
             Do
+                AutoResult = 0
                 AutolCurPos = Display_Retry(AutolCurPos, RTB, TSL, TSPB, 3 - RetryCount)
                 AutolCurPos = Run2_DC6688FL32TH_P4(AutolCurPos, RTB)
                 If AutoResult <> 0 Then
@@ -65,7 +66,7 @@ Module AutoDC6688FL32TH
                         ' The image always goes to the board first. The chip itself is programmed
                         ' only when ProgIC is set and the image step succeeded.
                         If AutoResult = 0 And ProgIC Then
-                            AutolCurPos = Run2_DC6688FL32TH_P3(AutolCurPos, RTB, item)
+                            Call Run2_DC6688FL32TH_P3(AutolCurPos, RTB, item)
                         End If
                     End If
                 End If
@@ -228,7 +229,7 @@ L1:
         Dim lDataIndex As Long
         Dim lTemp As Long
         Call DN_mcs_A("v00001050", "SettingFile\0x00001050\SL_0x00001050-ID.tmp", "SettingFile\0x00001050\SL_0x00001050-program.tmp", AutoResult, lCurPos, RTB, B_Description, B_Serial)
-        If AutoResult <> 0 Then Exit Function
+        If AutoResult <> 0 Then Return (lCurPos)
 
         lCurPos = InsertTextInRTB(RTB, lCurPos, vbCrLf & vbCrLf & "b) Image File" & vbCrLf & "Erasing," & vbCrLf & "Programming," & vbCrLf & "Verifying. . .(25seconds)", Color.Black)
         RTB.Refresh()
@@ -249,17 +250,18 @@ L1:
             '將control和Command碼送到FPGA
             IntTmp = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0)    'EDP2
             If IntTmp <> 0 Then
+                Call CloseDevice()
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
-                Exit Function
+                Return (lCurPos)
             End If
         Else
             ShowErrA(IntTmp, MSG_ISPBoard, Err_ShowEn)
             lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
             RTB.Refresh()
             AutoResult = 3
-            Exit Function
+            Return (lCurPos)
         End If
         ' The board is given 1300 ms and reset before the handle is closed and read.tmp is read.
         Thread.Sleep(1300)
@@ -275,7 +277,7 @@ L1:
         ' the run.
         If ByteTmoAry(lDataIndex) <> &H0 Then
             AutoResult = 1
-            Exit Function
+            Return (lCurPos)
         End If
 
         ' The first argument is lTemp / 16; for example, a 1024-byte image gives 64. The compared
@@ -289,7 +291,7 @@ L1:
         End If
         If IntTmp <> 0 Then
             AutoResult = 1
-            Exit Function
+            Return (lCurPos)
         End If
 
         If AutoResult = 0 Then
@@ -301,6 +303,7 @@ L1:
         Return (lCurPos)
 L0:
         AutoResult = 28
+        Return (lCurPos)
 
     End Function
 
@@ -417,6 +420,7 @@ L0:
             ReadStatus = hardware_settings_usb_02(item, "", IntTimeout, 0, "write.tmp", "read.tmp", 0)
             If ReadStatus <> 0 Then
                 Call ResetXilinx(20, 1300)
+                CloseDevice()
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
@@ -501,7 +505,7 @@ L0:
             Call Read_FTDI_EEPROM_TRIM(ReadStatus, strTemp, strTrim, lCurPos, RTB, AutoResult, True)
             ' Surrounding double quotes are stripped before storing the trim text.
             ProjectProfileTarget.eMVC.eTrim_Txt = strTrim.Trim(Chr(34))
-            If AutoResult <> 0 Then Return
+            If AutoResult <> 0 Then CloseDevice() : Return
 
             Call CloseDevice()
             Thread.Sleep(10)
@@ -514,6 +518,7 @@ L0:
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
                 IntTempA = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If IntTempA <> 0 Then
+                    Call CloseDevice()
                     Msgstr = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, Msgstr, Color.Red)
                     RTB.Refresh()
@@ -575,6 +580,7 @@ L0:
             '將control和Command碼送到FPGA
             IntTempA = hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If IntTempA <> 0 Then
+                Call CloseDevice()
                 Msgstr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Msgstr, Color.Red)
                 RTB.Refresh()
@@ -598,6 +604,7 @@ L0:
             '將control和Command碼送到FPGA
             IntTempA = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If IntTempA <> 0 Then
+                Call CloseDevice()
                 Msgstr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Msgstr, Color.Red)
                 RTB.Refresh()
@@ -692,9 +699,10 @@ L0:
                 IntTempA = hardware_settings_usb2_01(4, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") 'EDP2
                 Call CommandCalBufferLock(3)
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-                IntTempA = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") 'EDP2
+                IntTempA = IntTempA Or hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") 'EDP2
 
                 If IntTempA <> 0 Then
+                    Call CloseDevice()
                     Msgstr = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, Msgstr, Color.Red)
                     RTB.Refresh()
@@ -752,8 +760,9 @@ L0:
             IntTempA = hardware_settings_usb2_01(6, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             Call CommandCalBufferLock(3)
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-            IntTempA = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+            IntTempA = IntTempA Or hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If IntTempA <> 0 Then
+                Call CloseDevice()
                 Msgstr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, Msgstr, Color.Red)
                 RTB.Refresh()
@@ -816,9 +825,13 @@ L0:
         Dim lTemp As Long = 0
 
         '檢查檔案是否符合原檔尺寸
-        Call ReloadFile2_DC6688FL32TH()
+        If ReloadFile2_DC6688FL32TH() <> 0 Then
+            Exit Sub
+        End If
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, &HFF)
-        Call Run2_DC6688FL32TH_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB)
+        If Run2_DC6688FL32TH_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB) = False Then
+            Exit Sub
+        End If
 
         ' This runs after P1, so an exported image always carries 80 at 97 and FF quantity bytes,
         ' whatever LoadProgQty wrote.
@@ -834,7 +847,7 @@ L0:
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
 
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
 
         If Save_DB.FileName <> "" Then '當有輸入檔名時才執行
             ' This local shadows the module-level ProgramDirectoryPath. The rename assumes
@@ -850,6 +863,7 @@ L0:
             DeleteFile(My.Application.Info.DirectoryPath & "\" & "write2.tmp")
         End If
 L0:
+        If Err.Number <> 0 Then MsgBox(Err.Description, MsgBoxStyle.Exclamation, Save_DB.Title)
     End Sub
 
 
