@@ -178,7 +178,7 @@ Module AutoDC6688FL96TE
                 Tmp = hardware_settings_usb_DC6688FLX(7, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
         End Select
 
-        If Tmp Then DropDownB = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, DropDownB, Color.Red) : RTB.Refresh() : AutoResult = 2 : Exit Function
+        If Tmp Then DropDownB = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, DropDownB, Color.Red) : RTB.Refresh() : AutoResult = 2 : CloseDevice() : Exit Function
 
         System.Threading.Thread.Sleep(1300)
         ResetXilinx(20, 1300)
@@ -244,7 +244,7 @@ Module AutoDC6688FL96TE
                 Result = hardware_settings_usb_DC6688FLX(item, MSG_ISPBoard, m3, 0, "write.tmp", "read.tmp")
         End Select
         If Result Then
-            ResetXilinx(20, 1300)
+            ResetXilinx(20, 1300) : CloseDevice()
             DropDownB = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, DropDownB, Color.Red) : RTB.Refresh() : AutoResult = 2 : Exit Function
         End If
 
@@ -299,7 +299,7 @@ Module AutoDC6688FL96TE
             Case "DC6688FL48T/TT"
                 Result = hardware_settings_usb_DC6688FLX(12, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
         End Select
-        If Result Then DropDownB = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, DropDownB, Color.Red) : RTB.Refresh() : AutoResult = 2 : Exit Function
+        If Result Then DropDownB = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, DropDownB, Color.Red) : RTB.Refresh() : AutoResult = 2 : CloseDevice() : Exit Function
 
         CloseDevice()
         CheckTag = ReadBinaryToBuffer(FillNotUsedByteProgramOld, Size, "read.tmp", "")
@@ -339,7 +339,7 @@ Module AutoDC6688FL96TE
         k = OpenDevice_EDP(B_Description, B_Serial, &H5E)    'Erase Flash(ISP)
         If k = 0 Then
             Result = hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
-            If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : Exit Sub
+            If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : CloseDevice() : Exit Sub
         Else
             ShowErrA(k, MSG_ISPBoard, True)
             StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 3 : Exit Sub
@@ -349,7 +349,7 @@ Module AutoDC6688FL96TE
         k = OpenDevice_EDP(B_Description, B_Serial, &H25)    'Program Flash(ISP)
         If k = 0 Then
             Result = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
-            If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : Exit Sub
+            If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : CloseDevice() : Exit Sub
         Else
             ShowErrA(k, MSG_ISPBoard, True)
             StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 3 : Exit Sub
@@ -441,7 +441,7 @@ Module AutoDC6688FL96TE
                     StrA = StrA & vbCrLf & vbCrLf & "Check Sum for " & "Data Flash Memory: 0x" & Right(Hex(CheckSum(4) + &H10000), 4)
                 End If
             Case "DC6688FL64TE/TET"
-                If Single.Parse(SelectFlashSize) < 63 Then
+                If Single.Parse(SelectFlashSize) < 63.5 Then
                     StrA = StrA & vbCrLf & vbCrLf & "Check Sum for " & "Data Flash Memory: 0x" & Right(Hex(CheckSum(4) + &H10000), 4)
                 End If
             Case "DC6688FL48T/TT"
@@ -468,8 +468,8 @@ Module AutoDC6688FL96TE
                 Result = hardware_settings_usb2_01(4, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 CommandCalBufferLock(3)
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-                Result = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
-                If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : Exit Sub
+                Result = Result Or hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+                If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : CloseDevice() : Exit Sub
             Else
                 ShowErrA(k, MSG_ISPBoard, True)
                 StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 3 : Exit Sub
@@ -509,8 +509,8 @@ Module AutoDC6688FL96TE
             Result = hardware_settings_usb2_01(6, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             CommandCalBufferLock(3)
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-            Result = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
-            If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : Exit Sub
+            Result = Result Or hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+            If Result Then StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 2 : CloseDevice() : Exit Sub
         Else
             ShowErrA(i, MSG_ISPBoard, True)
             StrA = "Failed !!" : CurPos = InsertTextInRTB(RTB, CurPos, StrA, Color.Red) : RTB.Refresh() : AutoResult = 3 : Exit Sub
@@ -551,11 +551,11 @@ Module AutoDC6688FL96TE
                            QTY_CKB As CheckBox, BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog)
         Dim lCurPos As Long = 0
 
-        ReloadFile2_DC6688FL96TE()
+        If ReloadFile2_DC6688FL96TE() Then Exit Sub
 
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
 
-        Run2_DC6688FL96TE_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Not Run2_DC6688FL96TE_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) Then Exit Sub
 
         LoadProgQty2()
 
@@ -573,7 +573,7 @@ Module AutoDC6688FL96TE
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
 
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
 
         If Save_DB.FileName <> "" Then
             Tmp_str = My.Application.Info.DirectoryPath
@@ -638,7 +638,7 @@ L0:
             Case "DC6688FL64TE/TET"
                 StringToCharArray("DC6688FL64TE", &H30)
             Case "DC6688FL48T/TT"
-                StringToCharArray("DC6688FL48TE", &H30)
+                StringToCharArray("DC6688FL48T", &H30)
         End Select
 
         PutProjectID_to_LCD()
