@@ -59,6 +59,7 @@ Module AutoDC6688FL96X
             Err_ShowEn = False
             Dim RetryCount As Integer = 3
             Do
+                AutoResult = 0
                 ' Display_Retry gets the attempt index 0, 1 or 2.
                 AutolCurPos = Display_Retry(AutolCurPos, RTB, TSL, TSPB, 3 - RetryCount)
                 ' P4 runs first on every attempt, so the block built below carries the user ID
@@ -82,12 +83,12 @@ Module AutoDC6688FL96X
 
                         '-------------------------------- Step 1 ----------------------------
                         'SL step 2.0 Programming Option byte
-                        AutolCurPos = Run2_DC6688FL96X_P2(AutolCurPos, RTB)
+                        Run2_DC6688FL96X_P2(AutolCurPos, RTB)
 
                         '--------------------------------------------------------------------
                         'SL Step 2.1 Programming. . .(25seconds)
                         'SL Step2.2 ISP Failed, Bring Up GENMASK Page.
-                        If (AutoResult = 0) And ProgIC Then AutolCurPos = Run2_DC6688FL96X_P3(AutolCurPos, RTB, item)
+                        If (AutoResult = 0) And ProgIC Then Run2_DC6688FL96X_P3(AutolCurPos, RTB, item)
 
 
                     Else
@@ -220,7 +221,7 @@ L2:
 
         'SL Step2.1.0.1 Verify Failed Red Bold=1-ISP_BS
         If AutoResult Then
-            Exit Function
+            Return (lCurPos)
         End If
 
         '            'SL Step2.1.0.2 Verify Success
@@ -246,14 +247,15 @@ L2:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
-                Exit Function
+                CloseDevice()
+                Return (lCurPos)
             End If
         Else
             ShowErrA(Status, MSG_ISPBoard, True)
             lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
             RTB.Refresh()
             AutoResult = 3
-            Exit Function
+            Return (lCurPos)
         End If
 
         System.Threading.Thread.Sleep(1300)
@@ -449,6 +451,7 @@ L0:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
 
@@ -469,6 +472,7 @@ L0:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
 
@@ -607,14 +611,14 @@ L0:
 
 
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-                ' Result_Signature from command 4 is overwritten here, so only command 3 decides
-                ' whether locking is reported as failed.
-                Result_Signature = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+                ' A failure of command 4 or of command 3 is reported as a failed lock.
+                Result_Signature = Result_Signature Or hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
                 If Result_Signature Then
                     lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    CloseDevice()
                     Exit Sub
                 End If
             Else
@@ -680,11 +684,12 @@ L0:
 
 
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-            Result_Signature = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+            Result_Signature = Result_Signature Or hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Result_Signature Then
                 lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -756,14 +761,14 @@ L0:
         '----------------------- Loading Buffer_Whole -------------------- by object ------------------------
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
         '----------------------- ISP Buffer ------------------------
-        Run2_DC6688FL96X_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Run2_DC6688FL96X_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = False Then Exit Sub
         'for out file special black space
         LoadProgQty2()
         SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
 
 
         ' Errors before this line are not handled here. After it, any error, including a failed
-        ' rename or copy, ends the routine silently.
+        ' rename or copy, is reported and the temporary files are removed.
         On Error GoTo L0
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
@@ -771,7 +776,7 @@ L0:
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
 
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         If Save_DB.FileName <> "" Then
             Dim dirpath As String = My.Application.Info.DirectoryPath
             ' The temp file is renamed to the chosen name in the application directory, copied to
@@ -782,8 +787,11 @@ L0:
         Else
             DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
         End If
+        Exit Sub
 
 L0:
+        MsgBox(Err.Description, MsgBoxStyle.Exclamation, Save_DB.Title)
+        DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
     End Sub
 
     Public Sub UPdateCustomerInfo_DC6688FL96X()
