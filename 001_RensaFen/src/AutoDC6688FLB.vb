@@ -181,6 +181,7 @@ Module AutoDC6688FLB
         If OpenDvReturn = NO_ERROR Then
             TmpVal = hardware_settings_usb_DC6688FLB(7, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
             If TmpVal <> NO_ERROR Then
+                CloseDevice()
                 TempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Red)
                 RTB.Refresh()
@@ -258,6 +259,7 @@ Module AutoDC6688FLB
 
             If RET <> NO_ERROR Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
 
                 TempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Red)
@@ -313,6 +315,7 @@ Module AutoDC6688FLB
         If OpenDvReturn = NO_ERROR Then
             RET = hardware_settings_usb_DC6688FLB(12, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
             If (RET <> NO_ERROR) Then
+                CloseDevice()
                 TempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Red)
                 RTB.Refresh()
@@ -375,6 +378,7 @@ Module AutoDC6688FLB
         If RET5 = NO_ERROR Then
             RET4 = hardware_settings_usb2_DC6688FLB(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If (RET4 <> NO_ERROR) Then
+                CloseDevice()
                 TempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Red)
                 RTB.Refresh()
@@ -395,6 +399,7 @@ Module AutoDC6688FLB
         If RET5 = NO_ERROR Then
             RET4 = hardware_settings_usb2_DC6688FLB(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If (RET4 <> NO_ERROR) Then
+                CloseDevice()
                 TempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Red)
                 RTB.Refresh()
@@ -471,11 +476,14 @@ Module AutoDC6688FLB
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
                 RET4 = hardware_settings_usb2_DC6688FLB(4, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") ' Lock
 
-                CommandCalBufferLock(3) ' verify Lock
-                SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-                RET4 = hardware_settings_usb2_DC6688FLB(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") ' verify Lock
+                If RET4 = NO_ERROR Then
+                    CommandCalBufferLock(3) ' verify Lock
+                    SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
+                    RET4 = hardware_settings_usb2_DC6688FLB(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") ' verify Lock
+                End If
 
                 If RET4 <> NO_ERROR Then
+                    CloseDevice()
                     TempStr = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Red)
                     RTB.Refresh()
@@ -505,8 +513,8 @@ Module AutoDC6688FLB
             ProgramLock = ReadBufferProgram(4) And &HF
             DataLock = Int(ReadBufferProgram(4) / &H10)
 
-            ' Done is shown when either checked lock reads back as 0.
-            If (PLK_CKB.CheckState = CheckState.Checked And ProgramLock = &H0) Or (DLK_CKB.CheckState = CheckState.Checked And DataLock = &H0) Then
+            ' Done is shown only when every checked lock reads back as 0.
+            If (PLK_CKB.CheckState <> CheckState.Checked Or ProgramLock = &H0) And (DLK_CKB.CheckState <> CheckState.Checked Or DataLock = &H0) Then
                 TempStr = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Blue)
             Else
@@ -531,10 +539,13 @@ Module AutoDC6688FLB
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             RET4 = hardware_settings_usb2_DC6688FLB(6, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
-            CommandCalBufferLock(3) ' verify Lock
-            SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-            RET4 = hardware_settings_usb2_DC6688FLB(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") ' verify Lock
+            If RET4 = NO_ERROR Then
+                CommandCalBufferLock(3) ' verify Lock
+                SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
+                RET4 = hardware_settings_usb2_DC6688FLB(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") ' verify Lock
+            End If
             If RET4 <> NO_ERROR Then
+                CloseDevice()
                 TempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TempStr, Color.Red)
                 RTB.Refresh()
@@ -591,7 +602,7 @@ Module AutoDC6688FLB
         ReloadFile2_DC6688FLB()
 
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, 255)
-        Run2_DC6688FLB_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Run2_DC6688FLB_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = False Then Exit Sub
 
         ' This runs after P1, so its quantity fields replace whatever LoadProgQty wrote, and byte
         ' 97 becomes &H80.
@@ -605,7 +616,7 @@ Module AutoDC6688FLB
         Save_DB.OverwritePrompt = True
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         If Save_DB.FileName <> "" Then
             ChDir(My.Application.Info.DirectoryPath)
             ' The file is renamed in the program folder, copied to the chosen folder, then
