@@ -49,10 +49,11 @@ Module AutoDC6688FLX
             Err_ShowEn = False
             Dim m% = 3
             Do
+                AutoResult = 0
                 ' The attempt index passed here is 0, 1, 2.
                 AutolCurPos = Display_Retry(AutolCurPos, RTB, TSL, TSPB, 3 - m)
                 'm = 3, 2, 1 --> m -(3-m)
-                AutolCurPos = Run2_DC6688FLX_P4(AutolCurPos, RTB) 'Read Program Differnce 
+                Run2_DC6688FLX_P4(AutolCurPos, RTB) 'Read Program Differnce 
                 ' If the read fails, P1 to P3 are skipped for this pass.
                 If AutoResult <> 0 Then
                 Else
@@ -64,10 +65,10 @@ Module AutoDC6688FLX
                         ' bytes, and P2 sends this file and takes its length from it.
                         SaveFile("write.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
                         If OwTmpF() = False Then : Return : End If
-                        AutolCurPos = Run2_DC6688FLX_P2(AutolCurPos, RTB) 'Blank Check, Emty Data Erase Avoid WDT Config Setting
+                        Run2_DC6688FLX_P2(AutolCurPos, RTB) 'Blank Check, Emty Data Erase Avoid WDT Config Setting
                         ' P3 runs only after P2 passed and only when programming was requested.
                         If AutoResult = 0 And ProgIC = True Then
-                            AutolCurPos = Run2_DC6688FLX_P3(AutolCurPos, RTB, item) 'Prog. Program by Writer(choice Prog)
+                            Run2_DC6688FLX_P3(AutolCurPos, RTB, item) 'Prog. Program by Writer(choice Prog)
                         End If
                     End If
                 End If
@@ -179,6 +180,7 @@ L0: : AutoResult = 27 : Return False : End Function
         If i = 0 Then 'Open USB Port 2 
             res = hardware_settings_usb_DC6688FLX(7, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
             If res <> 0 Then
+                CloseDevice()
                 s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh()
                 AutoResult = 2 : Return Nothing
             End If
@@ -296,7 +298,7 @@ L1:     '=================================================================
         ' With retry starting at 2, an unexpected error restarts once from L0. A second one ends
         ' the step with AutoResult 29.
         retry -= 1 : If retry > 0 Then
-            GoTo L0
+            Resume L0
         End If
         AutoResult = 29 : Return Nothing
     End Function '-- 20160412 Replace by QFP32 proc '-- 20160830 useing by LED Bin2Dec
@@ -317,6 +319,7 @@ L1:     '=================================================================
             i = hardware_settings_usb_DC6688FLX(item, MSG_ISPBoard, c, 0, "write.tmp", "read.tmp")
             If i <> 0 Then
                 ResetXilinx(20, 1300) '20160412 Stop Ehco Disorder 
+                CloseDevice()
                 s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return Nothing
             Else
                 s = "Done !!" & vbCrLf & vbCrLf : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Blue)
@@ -346,7 +349,7 @@ L0: : AutoResult = 29 : Return Nothing : End Function
         e = OpenDevice(B_Description, B_Serial, 2) 'Open USB Port 2 
         If e = 0 Then
             i = hardware_settings_usb_DC6688FLX(12, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
-            If i <> 0 Then : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return Nothing : End If
+            If i <> 0 Then : CloseDevice() : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return Nothing : End If
         Else
             ShowErrA(e, MSG_ISPBoard, True) : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 3 : Return Nothing
         End If
@@ -382,7 +385,7 @@ L0: : AutoResult = 26 : Return Nothing : End Function
         i = OpenDevice_EDP(B_Description, B_Serial, 94)  '94:USB5
         If i = 0 Then
             Result = hardware_settings_usb2_DC6688FLX(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
-            If Result <> 0 Then : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return : End If
+            If Result <> 0 Then : CloseDevice() : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return : End If
         Else
             ShowErrA(i, MSG_ISPBoard, True) : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 3 : Return
         End If
@@ -391,7 +394,7 @@ L0: : AutoResult = 26 : Return Nothing : End Function
         i = OpenDevice_EDP(B_Description, B_Serial, 37)  '37:U2
         If i = 0 Then
             Result = hardware_settings_usb2_DC6688FLX(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
-            If Result <> 0 Then : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return : End If
+            If Result <> 0 Then : CloseDevice() : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return : End If
         Else
             ShowErrA(i, MSG_ISPBoard, True) : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 3 : Return
         End If
@@ -462,8 +465,8 @@ L0: : AutoResult = 26 : Return Nothing : End Function
                 Result = hardware_settings_usb2_DC6688FLX(4, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 CommandCalBufferLock(3)
                 SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-                Result = hardware_settings_usb2_DC6688FLX(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
-                If Result <> 0 Then : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return : End If
+                Result = Result Or hardware_settings_usb2_DC6688FLX(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+                If Result <> 0 Then : CloseDevice() : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return : End If
             Else
                 ShowErrA(i, MSG_ISPBoard, True) : s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 3 : Return
             End If
@@ -495,8 +498,9 @@ L0: : AutoResult = 26 : Return Nothing : End Function
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             Result = hardware_settings_usb2_DC6688FLX(6, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             CommandCalBufferLock(3) : SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
-            Result = hardware_settings_usb2_DC6688FLX(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+            Result = Result Or hardware_settings_usb2_DC6688FLX(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Result <> 0 Then
+                CloseDevice()
                 s = "Failed !!" : lCurPos = InsertTextInRTB(RTB, lCurPos, s, Color.Red) : RTB.Refresh() : AutoResult = 2 : Return
             End If
         Else
@@ -550,7 +554,7 @@ L0: : AutoResult = 26 : Return Nothing : End Function
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         If Save_DB.FileName <> "" Then
             Dim AssemblyPath As String = My.Application.Info.DirectoryPath
             ' The rename looks in the application folder, so ProgramDirectoryPath must be that
