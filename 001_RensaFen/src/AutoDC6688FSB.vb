@@ -38,10 +38,11 @@ Public Sub Run2_DC6688FSB(ByRef RTB As RichTextBox, ByVal TB As TextBox, ByVal P
         Err_ShowEn = False
         X = 3
         Do
+            AutoResult = 0
             AutolCurPos = Display_Retry(AutolCurPos, RTB, TSL, TSPB, 3 - X)
             ' This read-back must come before the block is built, because it sets ProgUserID,
             ' which the block builder writes into byte 31.
-            AutolCurPos = Run2_DC6688FSB_P4(AutolCurPos, RTB)
+            Run2_DC6688FSB_P4(AutolCurPos, RTB)
             If AutoResult = 0 Then
                 ClrSLInfoB(BufferWholeBodyTx, 0, 1024, &HFF)
                 If Run2_DC6688FSB_P1(TB, PLK_CKB, DLK_CKB, CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = True Then
@@ -49,8 +50,8 @@ Public Sub Run2_DC6688FSB(ByRef RTB As RichTextBox, ByVal TB As TextBox, ByVal P
                     ' A False result here leaves the whole routine at once, with no further
                     ' retries.
                     If OwTmpF() = False Then Exit Sub
-                    AutolCurPos = Run2_DC6688FSB_P2(AutolCurPos, RTB)
-                    If AutoResult = 0 And ProgIC = True Then AutolCurPos = Run2_DC6688FSB_P3(AutolCurPos, RTB, item)
+                    Run2_DC6688FSB_P2(AutolCurPos, RTB)
+                    If AutoResult = 0 And ProgIC = True Then Run2_DC6688FSB_P3(AutolCurPos, RTB, item)
                 End If
             End If
             X = X - 1
@@ -210,6 +211,7 @@ Private Function Run2_DC6688FSB_P2(ByRef lCurPos As Long, ByRef RTB As RichTextB
     If Z = 0 Then
         Y = hardware_settings_usb_DC6688FSB(7, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp") 'FAST
         If Y <> 0 Then
+            CloseDevice()
             lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
             RTB.Refresh()
             AutoResult = 2
@@ -362,7 +364,7 @@ L1:
     System.Threading.Thread.Sleep(500)
     ErrRetry = ErrRetry - 1
     If ErrRetry > 0 Then
-        GoTo ComeBack
+        Resume ComeBack
     End If
     ' Reached after the one restart has also hit a runtime error.
     AutoResult = 29 :    Exit Function
@@ -392,6 +394,7 @@ Public Function Run2_DC6688FSB_P3_temp(ByRef lCurPos As Long, ByRef RTB As RichT
         Y = hardware_settings_usb_DC6688FSB(item, MSG_ISPBoard, XXXX, 0, "write.tmp", "read.tmp") 'AUTO
         If Y <> 0 Then
             ResetXilinx(20, 1300)
+            CloseDevice()
             lCurPos = InsertTextInRTB(RTB, lCurPos, "Failed !!", Color.Red)
             RTB.Refresh()
             AutoResult = 2
@@ -446,6 +449,7 @@ Private Function Run2_DC6688FSB_P4(ByRef lCurPos As Long, ByRef RTB As RichTextB
     If Z = 0 Then
         Y = hardware_settings_usb_DC6688FSB(12, MSG_ISPBoard, 0, 0, "write.tmp", "read.tmp")
         If Y <> 0 Then
+            CloseDevice()
             AppMd = "Failed !!"
             lCurPos = InsertTextInRTB(RTB, lCurPos, AppMd, Color.Red)
             RTB.Refresh()
@@ -523,6 +527,7 @@ Public Sub Run3_DC6688FSB_Opt1(ByRef RTB As RichTextBox, ByVal PLK_CKB As CheckB
     If Z = 0 Then
         Y = hardware_settings_usb2_DC6688FSB(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
         If Y <> 0 Then
+            CloseDevice()
             AppMd = "Failed !!"
             lCurPos = InsertTextInRTB(RTB, lCurPos, AppMd, Color.Red)
             RTB.Refresh()
@@ -545,6 +550,7 @@ Public Sub Run3_DC6688FSB_Opt1(ByRef RTB As RichTextBox, ByVal PLK_CKB As CheckB
         Y = hardware_settings_usb2_DC6688FSB(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
 
         If Y <> 0 Then
+            CloseDevice()
             AppMd = "Failed !!"
             lCurPos = InsertTextInRTB(RTB, lCurPos, AppMd, Color.Red)
             RTB.Refresh()
@@ -635,8 +641,9 @@ Public Sub Run3_DC6688FSB_Opt1(ByRef RTB As RichTextBox, ByVal PLK_CKB As CheckB
 
                 ' Command 3 reads the lock state back into read.tmp, and its 1024-byte reply is
                 ' checked below.
-                Y = hardware_settings_usb2_DC6688FSB(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
+                Y = Y Or hardware_settings_usb2_DC6688FSB(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If Y <> 0 Then
+                    CloseDevice()
                     AppMd = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, AppMd, Color.Red)
                     RTB.Refresh()
@@ -665,9 +672,9 @@ Public Sub Run3_DC6688FSB_Opt1(ByRef RTB As RichTextBox, ByVal PLK_CKB As CheckB
                 LK = BL(4) And &HF
                 LX = BL(4) \ 16
                 ' LK is the low nibble of byte 4 and LX is the high nibble. The result passes when
-                ' either checked lock reads back as 0.
-                If (PLK_CKB.CheckState = CheckState.Checked And LK = 0) Or _
-                   (DLK_CKB.CheckState = CheckState.Checked And LX = 0) Then
+                ' every checked lock reads back as 0.
+                If (PLK_CKB.CheckState <> CheckState.Checked Or LK = 0) And _
+                   (DLK_CKB.CheckState <> CheckState.Checked Or LX = 0) Then
                     AppMd = "Done !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, AppMd, Color.Blue)
                 Else
@@ -690,11 +697,11 @@ End Sub
 Public Sub OutFile_DC6688FSB(ByVal VOLT_TB As TextBox, ByVal PLK_CKB As CheckBox, ByVal DLK_CKB As CheckBox, ByVal DEV_CBB As ComboBox, ByVal QTY_TB As TextBox, ByVal MSK_TB As TextBox, ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog)
     Dim LineNO As Long = 0
 
-    ReloadFile2_DC6688FSB()
+    If ReloadFile2_DC6688FSB() <> 0 Then Exit Sub
 
     ClrSLInfoB(BufferWholeBodyTx, 0, 1024, &HFF)
 
-    Call Run2_DC6688FSB_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+    If Run2_DC6688FSB_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = False Then Exit Sub
     Call LoadProgQty2()
 
     SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
@@ -707,9 +714,9 @@ Public Sub OutFile_DC6688FSB(ByVal VOLT_TB As TextBox, ByVal PLK_CKB As CheckBox
     Save_DB.OverwritePrompt = False
     Save_DB.RestoreDirectory = False
     Save_DB.FileName = "Output1"
-    Save_DB.ShowDialog()
+    Dim DlgRes As System.Windows.Forms.DialogResult = Save_DB.ShowDialog()
 
-    If Save_DB.FileName <> "" Then
+    If DlgRes = System.Windows.Forms.DialogResult.OK And Save_DB.FileName <> "" Then
         'Rename To User Define the FileName
         Dim sPath As String
         sPath = My.Application.Info.DirectoryPath
