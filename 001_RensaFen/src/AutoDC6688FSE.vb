@@ -24,6 +24,7 @@ Module AutoDC6688FSE
             Err_ShowEn = False
             Dim Retry As Integer = 3
             Do
+                AutoResult = 0
                 ' 3 - Retry gives the attempt index 0, 1, 2 for the display.
                 AutolCurPos = Display_Retry(AutolCurPos, RTB, TSL, TSPB, 3 - Retry)
                 AutolCurPos = Run2_DC6688FSE_P4(AutolCurPos, RTB)
@@ -39,7 +40,7 @@ Module AutoDC6688FSE
                         AutolCurPos = Run2_DC6688FSE_P2(AutolCurPos, RTB, ProjectProfileTarget)
                         ' The chip is programmed only after the image step succeeded and only when
                         ' ProgIC is set.
-                        If AutoResult = 0 And ProgIC Then AutolCurPos = Run2_DC6688FSE_P3(AutolCurPos, RTB, item)
+                        If AutoResult = 0 And ProgIC Then Run2_DC6688FSE_P3(AutolCurPos, RTB, item)
                     End If
                 End If
                 ' Retry counts 3, 2, 1, 0. The loop test And-s Retry with a Boolean (-1 or 0), so
@@ -136,8 +137,8 @@ Err2:
     Private Function Run2_DC6688FSE_P2(ByRef lCurPos As Long, ByRef RTB As RichTextBox, ByRef Profile As ProjectProfile) As Long
         On Error GoTo Err2
         DN_mcs_A("v00001050", "SettingFile\0x00001050\SL_0x00001050-ID.tmp", "SettingFile\0x00001050\SL_0x00001050-program.tmp", AutoResult, lCurPos, RTB, B_Description, B_Serial)
-        ' Exiting here returns 0, which the caller assigns back as its text position.
-        If AutoResult <> 0 Then Exit Function
+        ' Exiting here returns the current text position, which the caller assigns back.
+        If AutoResult <> 0 Then Return lCurPos
         Dim strMsg As String
         Dim ErrCmd, UnitSel, bErr As Integer
         Dim IFF() As Byte
@@ -163,7 +164,8 @@ Err2:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strMsg, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
-                Exit Function
+                DLL.CloseDevice()
+                Return lCurPos
             End If
         Else
 
@@ -172,7 +174,7 @@ Err2:
             lCurPos = InsertTextInRTB(RTB, lCurPos, strMsg, Color.Red)
             RTB.Refresh()
             AutoResult = 3
-            Exit Function
+            Return lCurPos
         End If
         ' The pause and the reset come before the close and before read.tmp is read.
         Threading.Thread.Sleep(1300)
@@ -184,7 +186,7 @@ Err2:
         ' ends the step with AutoResult 5 before any verify.
         If IFF(i) <> 0 Then
             AutoResult = 5
-            Exit Function
+            Return lCurPos
         End If
         ' The verify works in 16-byte rows. For example, a 1024-byte file gives 64 rows, numbered
         ' 0 to 63.
@@ -200,7 +202,7 @@ Err2:
         End If
         If bErr <> 0 Then
             AutoResult = 1
-            Exit Function
+            Return lCurPos
         End If
         If AutoResult = 0 Then Add_LogFile()
         RTB.Refresh()
@@ -209,7 +211,8 @@ Err2:
         Return lCurPos
 Err2:
         AutoResult = 28
-        Return Nothing
+        DLL.CloseDevice()
+        Return lCurPos
     End Function
     Function Run2_DC6688FSE_P3(ByRef lCurPos As Long, ByRef RTB As RichTextBox, ByVal item As Short) As Long
         Dim strMsg As String
@@ -304,7 +307,7 @@ L1:
         SaveTextB("debug.txt", "Unexpected Error: DATE=" & """" & Date.Now & """" & vbCrLf, File_M_Append)
         Threading.Thread.Sleep(500)
         Retry = Retry - 1
-        If Retry > 0 Then GoTo resend1
+        If Retry > 0 Then Resume resend1
         AutoResult = 29
     End Function
     Private Function Run2_DC6688FSE_P4(ByRef lCurPos As Long, ByRef RTB As RichTextBox) As Long
@@ -371,9 +374,9 @@ L1:
             Dim LockR1, LockR2 As Byte
             LockR1 = IFF(4) And &HF
             LockR2 = IFF(4) \ 16
-            ' And binds tighter than Or, so this passes when either checked lock reads back zero
-            ' in its own nibble. For example, byte 4 = &H0F gives LockR1 15 and LockR2 0.
-            If PLK_CKB.CheckState = CheckState.Checked And LockR1 = 0 Or DLK_CKB.CheckState = CheckState.Checked And LockR2 = 0 Then
+            ' This passes only when every checked lock reads back zero in its own nibble. For
+            ' example, byte 4 = &H0F gives LockR1 15 and LockR2 0.
+            If (PLK_CKB.CheckState <> CheckState.Checked Or LockR1 = 0) And (DLK_CKB.CheckState <> CheckState.Checked Or LockR2 = 0) Then
                 strMsg = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, strMsg, Color.Blue)
             Else
@@ -456,16 +459,16 @@ L1:
     End Sub
     Sub OutFile_DC6688FSE(ByVal VOLT_TB As TextBox, ByVal PLK_CKB As CheckBox, ByVal DLK_CKB As CheckBox, ByVal DEV_CBB As ComboBox, ByVal QTY_TB As TextBox, ByVal MSK_TB As TextBox, ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog)
         Dim FileLen As Long = 0
-        ReloadFile2_DC6688FSE(ProjectProfileTarget)
+        If ReloadFile2_DC6688FSE(ProjectProfileTarget) <> 0 Then Exit Sub
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, 255)
-        Run2_DC6688FSE_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget)
+        If Run2_DC6688FSE_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget) = False Then Exit Sub
         ' Runs after P1, so the exported file always carries these cleared quantity fields,
         ' whatever P1 wrote.
         LoadProgQty2(ProjectProfileTarget.eFile.eBufferWholeBodyTx)
         SaveFile("write2.tmp", ProgramDirectoryPath, ProjectProfileTarget.eFile.eBufferWholeBodyTx)
 
-        ' From here on, any error jumps to ErrHand, which does nothing, and the routine returns
-        ' without a message.
+        ' From here on, any error jumps to ErrHand, which shows the error text, and the routine
+        ' returns.
         On Error GoTo ErrHand
         'Open temp file for save different format
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
@@ -473,8 +476,8 @@ L1:
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
-        If Save_DB.FileName <> "" Then
+        Dim SaveRes As DialogResult = Save_DB.ShowDialog()
+        If SaveRes = DialogResult.OK And Save_DB.FileName <> "" Then
             Dim Path As String = My.Application.Info.DirectoryPath
             ' The file is looked for under the application directory, so this relies on SaveFile
             ' having written write2.tmp there.
@@ -484,7 +487,9 @@ L1:
         Else
             DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 ErrHand:
+        MsgBox(Err.Description)
 
     End Sub
 
@@ -520,7 +525,7 @@ ErrHand:
                 TEMP_STR = "DC6688F8SE"
                 StringToCharArray(TEMP_STR, i, BufferA)
             Case "DC6688F16SE/SET" 'E3,E5
-                TEMP_STR = "DC6688F16SE/SEE"
+                TEMP_STR = "DC6688F16SE"
                 StringToCharArray(TEMP_STR, i, BufferA)
             Case "DC6688F16SEEE" 'E3,E5
                 TEMP_STR = "DC6688F16SEEE"
