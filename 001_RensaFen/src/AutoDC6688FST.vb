@@ -71,6 +71,7 @@ Module AutoDC6688FST
 
             i = 3
             Do
+                AutoResult = 0
                 AutolCurPos = Display_Retry(AutolCurPos, RTB, TSL, TSPB, 3 - i)
 
                 AutolCurPos = Run2_DC6688FST_P4(AutolCurPos, RTB)
@@ -89,10 +90,10 @@ Module AutoDC6688FST
                             Exit Sub
                         End If
 
-                        AutolCurPos = Run2_DC6688FST_P2(AutolCurPos, RTB, ProjectProfileTarget)
+                        Run2_DC6688FST_P2(AutolCurPos, RTB, ProjectProfileTarget)
 
                         If AutoResult = 0 And ProgIC Then
-                            AutolCurPos = Run2_DC6688FST_P3(AutolCurPos, RTB, item)
+                            Run2_DC6688FST_P3(AutolCurPos, RTB, item)
                         End If
                     End If
                 End If
@@ -330,6 +331,8 @@ L3:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, DisplayStr, Color.Red)
                 RTB.Refresh()
 
+                CloseDevice()
+
                 AutoResult = 2
                 Exit Function
             End If
@@ -541,7 +544,7 @@ L1:
         EMT_Retry_V = EMT_Retry_V - 1
 
         If EMT_Retry_V > 0 Then
-            GoTo L0
+            Resume L0
         End If
 
         AutoResult = 29
@@ -611,6 +614,7 @@ L1:
             ProjectProfileTarget.eMVC.eTrim_Txt = ProductInfoStrB.Trim(Chr(34))
 
             If AutoResult <> 0 Then
+                CloseDevice()
                 Exit Sub
             End If
 
@@ -727,14 +731,13 @@ L1:
             End If
 
             OldLock = ReadBuffer(4) And 15
-            ' "/" here is floating division, and assigning the Double to a Byte rounds to nearest
-            ' with ties to even, not truncation: &H18 gives 1.5 and becomes 2, while &H08 gives
-            ' 0.5 and becomes 0.
-            UserID = ReadBuffer(4) / 16
+            ' "\" here is integer division, so only the high nibble is kept: &H18 gives 1, while
+            ' &H08 gives 0.
+            UserID = ReadBuffer(4) \ 16
 
-            ' Passing needs only one checked lock to read back as zero. Example: with PLK checked
+            ' Passing needs every checked lock to read back as zero. Example: with only PLK checked
             ' and byte 4 = &HF0, OldLock is 0 and the step is reported as done.
-            If (PLK_CKB.CheckState = CheckState.Checked And OldLock = 0) Or (DLK_CKB.CheckState = CheckState.Checked And UserID = 0) Then
+            If (PLK_CKB.CheckState <> CheckState.Checked Or OldLock = 0) And (DLK_CKB.CheckState <> CheckState.Checked Or UserID = 0) Then
                 DisplayStr = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, DisplayStr, Color.Blue)
             Else
@@ -1110,10 +1113,14 @@ L1:
 
         FileLeng = 0
 
-        ReloadFile2_DC6688FST(ProjectProfileTarget)
+        If ReloadFile2_DC6688FST(ProjectProfileTarget) Then
+            Exit Sub
+        End If
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, 255)
 
-        Call Run2_DC6688FST_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget)
+        If Not Run2_DC6688FST_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget) Then
+            Exit Sub
+        End If
         LoadProgQty2(ProjectProfileTarget.eFile.eBufferWholeBodyTx)
 
         ' write2.tmp is saved under ProgramDirectoryPath but renamed below from
