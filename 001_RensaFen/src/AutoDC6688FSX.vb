@@ -184,6 +184,7 @@ L0:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, temp, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Function
             End If
         Else
@@ -246,6 +247,7 @@ L0:
             VP = hardware_settings_usb_DC6688FSX(item, MSG_ISPBoard, TimeOut, 0, "write.tmp", "read.tmp")
             If VP Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
                 temp = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, temp, Color.Red)
                 RTB.Refresh()
@@ -362,12 +364,12 @@ L0:
             End If
 
             ' The low nibble of byte 4 is checked for PLK_CKB and the high nibble (PLock) for
-            ' DLK_CKB, and a nibble of 0 counts as locked. With both boxes checked, either nibble
-            ' at 0 reports Done.
+            ' DLK_CKB, and a nibble of 0 counts as locked. With both boxes checked, both nibbles
+            ' must be 0 to report Done.
             UB = (ReadSID(4) And &HF)
             Dim PLock As Byte = ReadSID(4) \ &H10
 
-            If (PLK_CKB.CheckState = CheckState.Checked And UB = 0) Or (DLK_CKB.CheckState = CheckState.Checked And PLock = 0) Then
+            If (PLK_CKB.CheckState <> CheckState.Checked Or UB = 0) And (DLK_CKB.CheckState <> CheckState.Checked Or PLock = 0) Then
                 temp = "Done !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, temp, Color.Blue)
             Else
@@ -624,9 +626,9 @@ L0:
                           ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog)
         Dim DirectoryPath As String = My.Application.Info.DirectoryPath
         Dim GenProgQty As Long = 0
-        ReloadFile2_DC6688FSX(ProjectProfileTarget)
+        If ReloadFile2_DC6688FSX(ProjectProfileTarget) <> 0 Then Exit Sub
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, &HFF)
-        Run2_DC6688FSX_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget)
+        If Run2_DC6688FSX_P1(VOLT_TB, PLK_CKB, DLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, ProjectProfileTarget) = False Then Exit Sub
 
         ' This overrides the quantity area written by P1: 0x61 = 0x80, count and checksum bytes
         ' 0xFF, then 0x80-0xFF mirrored to 0x100-0x17F as in LoadProgQty.
@@ -641,7 +643,7 @@ L0:
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         If Save_DB.FileName <> "" Then
             ' The temp image is renamed in the program folder to the chosen file name, copied to
             ' the chosen folder, and then the program-folder copy is deleted. OverwritePrompt is
@@ -652,7 +654,10 @@ L0:
         Else
             DeleteFile(DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 L0:
+        DisplayErrMessage(ShowMsgMode, "Output File Save Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
+        DeleteFile(DirectoryPath & "\write2.tmp")
     End Sub
 
     Private Sub UPdateCustomerInfo_DC6688FSX(ByRef Profile As ProjectProfile)
