@@ -173,6 +173,7 @@ STEP2:
             ' Any nonzero result from the hardware call counts as failure.
             If (SPChoice <> 0) Then
                 DLL.ResetXilinx(20, 1300) 'reset Xilinx
+                DLL.CloseDevice() 'close programmer
                 Str = "Failed !!"
                 StartLen = Public1.InsertTextInRTB(RTB, StartLen, Str, Color.Red)
                 RTB.Refresh()
@@ -426,16 +427,15 @@ STEP2:
     End Sub
 
     Public Sub StoreCustomerInfo1_ISP_bySPI()
-        ' Hex is not padded here. The high byte lands in 62 and the low in 63 only when
-        ' CheckSum(1) has at least four hex digits.
-        BufferWholeBodyTx(62) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1)), 4), 1, 2))
-        BufferWholeBodyTx(63) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1)), 4), 3, 2))
+        ' Adding 65536 pads Hex to four digits, so the high byte lands in 62 and the low in 63.
+        BufferWholeBodyTx(62) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1) + 65536), 4), 1, 2))
+        BufferWholeBodyTx(63) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1) + 65536), 4), 3, 2))
     End Sub
 
     Public Sub StoreCustomerInfoA_SL_V2_0()
         ' Same split as StoreCustomerInfo1_ISP_bySPI, at bytes 1086 and 1087.
-        BufferWholeBodyTx(1086) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1)), 4), 1, 2))
-        BufferWholeBodyTx(1087) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1)), 4), 3, 2))
+        BufferWholeBodyTx(1086) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1) + 65536), 4), 1, 2))
+        BufferWholeBodyTx(1087) = Hex2Bin(Microsoft.VisualBasic.Mid(Microsoft.VisualBasic.Right(Hex(CheckSum(1) + 65536), 4), 3, 2))
     End Sub
 
     Public Sub StoreCustomerInfoB_SL_V2_0()
