@@ -310,6 +310,7 @@ Hi_exit:
 
                 AutoResult = 2
 
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -434,6 +435,7 @@ Hi_exit:
 
                     AutoResult = 2
 
+                    CloseDevice()
                     Exit Sub
                 End If
             Else
