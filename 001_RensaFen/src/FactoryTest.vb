@@ -17,24 +17,29 @@ Module FactoryTest
 
         Dim fp As IO.StreamReader
         fp = New IO.StreamReader(FileName, True)
-        Count = 0
-        Do
-            Data = fp.ReadLine        '分析內容
-            If Data = "END" Then Exit Do
-            DataSort = Split(Data, ":")
-            If DataSort(0) = "Description" Then
-                Description(Count) = DataSort(1)
-                Data = fp.ReadLine
-                ' ReadLine returns Nothing at end of file, and VB compares Nothing equal to "", so
-                ' this loop also stops there.
-                Do While Data <> ""                     '如果沒有空白行, 則不往下讀
+        Try
+            Count = 0
+            Do
+                Data = fp.ReadLine        '分析內容
+                If Data = "END" Then Exit Do
+                DataSort = Split(Data, ":")
+                If DataSort(0) = "Description" Then
+                    If Count > UBound(Description) Then ReDim Preserve Description(Count)
+                    Description(Count) = DataSort(1)
                     Data = fp.ReadLine
-                Loop
-            End If
-            ' Count advances for every top-level line, Description or not. It indexes Description,
-            ' which holds 11 entries (0 to 10).
-            Count += 1
-        Loop
+                    ' ReadLine returns Nothing at end of file, and VB compares Nothing equal to "", so
+                    ' this loop also stops there.
+                    Do While Data <> ""                     '如果沒有空白行, 則不往下讀
+                        Data = fp.ReadLine
+                    Loop
+                    ' Count advances for each Description line. It indexes Description, which grows
+                    ' as needed.
+                    Count += 1
+                End If
+            Loop
+        Finally
+            fp.Close()
+        End Try
         fp = Nothing
         MaxDescription = Count - 1
 
@@ -68,27 +73,32 @@ Module FactoryTest
 
         Dim fp As IO.StreamReader
         fp = New IO.StreamReader(FileName, True)
-        Count = 0
-        Do
-            Data = fp.ReadLine                                          '分析內容
-            DataSort = Split(Data, ":")
-            ' A line without a colon splits into one element, so DataSort(1) is read only after
-            ' this check.
-            If UBound(DataSort) > 0 Then
-                If DataSort(0) = "Description" And DataSort(1) = Text1 Then
-                    Data = fp.ReadLine                                  'Serial:XXX
-                    Count = 0
-                    Data = fp.ReadLine
-                    Do While Data <> ""
-                        ' SerialNum holds 101 entries, indexes 0 to 100.
-                        SerialNum(Count) = Data
-                        Count += 1
+        Try
+            Count = 0
+            Do
+                Data = fp.ReadLine                                          '分析內容
+                DataSort = Split(Data, ":")
+                ' A line without a colon splits into one element, so DataSort(1) is read only after
+                ' this check.
+                If UBound(DataSort) > 0 Then
+                    If DataSort(0) = "Description" And DataSort(1) = Text1 Then
+                        Data = fp.ReadLine                                  'Serial:XXX
+                        Count = 0
                         Data = fp.ReadLine
-                    Loop
-                    Exit Do
+                        Do While Data <> ""
+                            ' SerialNum starts with 101 entries, indexes 0 to 100, and grows as needed.
+                            If Count > UBound(SerialNum) Then ReDim Preserve SerialNum(Count)
+                            SerialNum(Count) = Data
+                            Count += 1
+                            Data = fp.ReadLine
+                        Loop
+                        Exit Do
+                    End If
                 End If
-            End If
-        Loop
+            Loop
+        Finally
+            fp.Close()
+        End Try
         fp = Nothing
         MaxSerialNum = Count - 1
 
