@@ -1,13 +1,11 @@
 /*
- * stand-in for the four kernel32 file calls declared in FileManage.vb (CopyFileA,
- * CopyFolderA, GetFileAttributesA, SetFileAttributesA), not kernel32 itself. The
+ * stand-in for the three kernel32 file calls declared in FileManage.vb (CopyFileA,
+ * GetFileAttributesA, SetFileAttributesA), not kernel32 itself. The
  * Declares are Ansi, so names arrive as UTF-8; "\" is taken as "/". Nonzero means
  * success, as in kernel32. Attributes map to what Linux has: directory (0x10),
  * read-only (0x01, no write bit), hidden (0x02, name starting with "."), otherwise
  * normal (0x80); INVALID_FILE_ATTRIBUTES (0xFFFFFFFF) when the name cannot be read.
  */
-#include <dirent.h>
-#include <errno.h>
 #include <fcntl.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -57,40 +55,7 @@ static int copy_file(const char *from, const char *to, int fail_if_exists)
     return close(out) == 0 && ok && n == 0;
 }
 
-static int copy_tree(const char *from, const char *to, int fail_if_exists)
-{
-    struct stat a;
-    struct dirent *e;
-    DIR *d;
-    int ok = 1;
-
-    if (stat(from, &a))
-        return 0;
-    if (!S_ISDIR(a.st_mode))
-        return copy_file(from, to, fail_if_exists);
-    if (mkdir(to, a.st_mode & 0777) && !(errno == EEXIST && !fail_if_exists))
-        return 0;
-    d = opendir(from);
-    if (!d)
-        return 0;
-    while (ok && (e = readdir(d))) {
-        char *f, *t;
-
-        if (!strcmp(e->d_name, ".") || !strcmp(e->d_name, ".."))
-            continue;
-        f = malloc(strlen(from) + strlen(e->d_name) + 2);
-        t = malloc(strlen(to) + strlen(e->d_name) + 2);
-        sprintf(f, "%s/%s", from, e->d_name);
-        sprintf(t, "%s/%s", to, e->d_name);
-        ok = copy_tree(f, t, fail_if_exists);
-        free(f);
-        free(t);
-    }
-    closedir(d);
-    return ok;
-}
-
-EXPORT int64_t CopyFileA(const char *existing, const char *new_name, int64_t fail_if_exists)
+EXPORT int32_t CopyFileA(const char *existing, const char *new_name, int32_t fail_if_exists)
 {
     char *a = local(existing), *b = local(new_name);
     int ok = copy_file(a, b, fail_if_exists != 0);
@@ -100,21 +65,11 @@ EXPORT int64_t CopyFileA(const char *existing, const char *new_name, int64_t fai
     return ok;
 }
 
-EXPORT int32_t CopyFolderA(const char *existing, const char *new_name, int32_t fail_if_exists)
-{
-    char *a = local(existing), *b = local(new_name);
-    int ok = copy_tree(a, b, fail_if_exists != 0);
-
-    free(a);
-    free(b);
-    return ok;
-}
-
-EXPORT int64_t GetFileAttributesA(const char *name)
+EXPORT int32_t GetFileAttributesA(const char *name)
 {
     char *s = local(name), *base = strrchr(s, '/');
     struct stat a;
-    int64_t r = 0;
+    int32_t r = 0;
 
     base = base ? base + 1 : s;
     if (stat(s, &a)) {
@@ -132,7 +87,7 @@ EXPORT int64_t GetFileAttributesA(const char *name)
 }
 
 /* Only read-only (0x01) maps to Linux: set, it clears the write bits; clear, it gives the owner's back. */
-EXPORT int64_t SetFileAttributesA(const char *name, int64_t attributes)
+EXPORT int32_t SetFileAttributesA(const char *name, int32_t attributes)
 {
     char *s = local(name);
     struct stat a;

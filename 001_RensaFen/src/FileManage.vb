@@ -5,17 +5,13 @@ Module FileManage
 
     Private Declare Function CopyFile Lib "kernel32" Alias "CopyFileA" (ByVal _
             lpExistingFileName As String, ByVal lpNewFileName As _
-            String, ByVal bFailIfExists As Long) As Long
-
-    Private Declare Function CopyFolder Lib "kernel32" Alias "CopyFolderA" (ByVal _
-        lpExistingFileName As String, ByVal lpNewFileName As _
-        String, ByVal bFailIfExists As Integer) As Integer
+            String, ByVal bFailIfExists As Integer) As Integer
 
     '设置文件或文件夹属性
-    Private Declare Function SetFileAttributes Lib "kernel32" Alias "SetFileAttributesA" (ByVal lpFileName As String, ByVal dwFileAttributes As Long) As Long
+    Private Declare Function SetFileAttributes Lib "kernel32" Alias "SetFileAttributesA" (ByVal lpFileName As String, ByVal dwFileAttributes As Integer) As Integer
 
     '获取文件属性
-    Private Declare Function GetFileAttributes Lib "kernel32" Alias "GetFileAttributesA" (ByVal lpFileName As String) As Long
+    Private Declare Function GetFileAttributes Lib "kernel32" Alias "GetFileAttributesA" (ByVal lpFileName As String) As Integer
 
     '------------------------------------------------------------
     '取不含后缀的文件名
@@ -66,12 +62,9 @@ Module FileManage
     '------------------------------------------------------------
 
     Public Function FolderCopy(ByVal oldpath As String, ByVal newpath As String) As Boolean
-        Dim retval As Integer
         On Error GoTo errorhandler
-        retval = CopyFolder(oldpath, newpath, 0)
-        If retval <> 0 Then
-            FolderCopy = True
-        End If
+        Microsoft.VisualBasic.FileIO.FileSystem.CopyDirectory(oldpath, newpath, True)
+        FolderCopy = True
         Exit Function
 errorhandler:
         RensaFen.DisplayErrMessage(ShowMsgMode, "Error in FolderCopy: " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
@@ -115,7 +108,7 @@ errorhandler:
     '目錄是否存在
     '-------------------------------------------------------
     Public Function DirExists(ByVal OrigFile As String) As Boolean
-        DirExists = (Dir$(OrigFile, vbNormal) <> "")
+        DirExists = System.IO.Directory.Exists(OrigFile)
     End Function
     '磁碟是否存在
     ' 0) 無此磁碟代號
@@ -145,20 +138,21 @@ errorhandler:
         Archive = False
         Hidden = False
         vReadOnly = False
+        vSystem = False
 
         y = GetFileAttributes(FileName)
 
-        If y = 0 Then Return 0
+        If y = -1 Then Return 0
 
         GetAttributes = 1
 
         ' 128 is the Win32 normal attribute, which is reported only when no other flag is set, so
         ' all outputs stay False.
         If y = 128 Then Exit Function
-        If y - 32 >= 0 Then Archive = True : y = y - 32
-        If y - 4 >= 0 Then vSystem = True : y = y - 4
-        If y - 2 >= 0 Then Hidden = True : y = y - 2
-        If y - 1 >= 0 Then vReadOnly = True : y = y - 1
+        If (y And 32) <> 0 Then Archive = True
+        If (y And 4) <> 0 Then vSystem = True
+        If (y And 2) <> 0 Then Hidden = True
+        If (y And 1) <> 0 Then vReadOnly = True
     End Function
 
     Public Function SetAttributes(ByRef FileName As String, ByRef Archive As Boolean, _
@@ -308,7 +302,7 @@ errorhandler:
         dummy = New TextBox
         g = combo.CreateGraphics
 
-        If combo.Items.Count = 0 Then Exit Sub
+        If combo.Items.Count = 0 Then g.Dispose() : Exit Sub
 
         j = combo.Items.Count - 1
 
@@ -323,6 +317,7 @@ errorhandler:
 
         ' The width is 30 pixels beyond the widest item, so a longest item of 120.4 gives 150.
         combo.DropDownWidth = CInt(maxscroll + 30)
+        g.Dispose()
 
     End Sub
 
@@ -360,6 +355,7 @@ errorhandler:
 
         End Select
         a.Dispose()
+        x.Dispose()
     End Sub
 
     Public Sub expandCollapseAllTreeviewNodes(ByRef nodes As TreeNodeCollection, ByVal expand As Boolean)
