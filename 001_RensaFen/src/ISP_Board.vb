@@ -799,9 +799,10 @@ Module ISP_Board
 
     ''' <summary>
     ''' Picks a default board from the current family and device, taking the first enabled flag in a
-    ''' fixed order: SLP Rev3.3, Rev3.2, Rev3.1, Rev3.0. Only DC6388 falls back to EDP Rev2.0, and
-    ''' DC6088F5 only ever gets EDP Rev2.0. If the family or device is not listed, or no candidate
-    ''' flag is set, NowMSG_ISPBoard keeps its previous value.
+    ''' fixed order: SLP Rev3.3, Rev3.2, Rev3.1, Rev3.0. Only DC6388 falls back to EDP Rev2.0,
+    ''' DC6688F05S tries only SLP Rev3.0 and then Rev2.0, and DC6088F5 only ever gets EDP Rev2.0.
+    ''' If the family or device is not listed, or no candidate flag is set, NowMSG_ISPBoard keeps
+    ''' its previous value.
     ''' </summary>
     Sub InitialTargetISPBoard()
         Dim NowPF As String
@@ -837,7 +838,7 @@ Module ISP_Board
         ElseIf NowPF = "DC6688" Then
             ' Every DC6688 device that ISPBoard_FormLoad knows must appear here. Otherwise a new
             ' device inherits the board left over from the previous selection.
-            If NowDV = "DC6688BT" Or NowDV = "DC6688F2SPN" Or NowDV = "DC6688F2STR" Or NowDV = "DC6688F2SEN" Or NowDV = "DC6688FST" Or NowDV = "DC6688FLP" Or NowDV = "DC6688F2SER" Or NowDV = "DC6688F2T" Or NowDV = "DC6688FSE" Or NowDV = "DC6688FLT" Or NowDV = "DC6688FLE" Or NowDV = "DC6688F4SE" Or NowDV = "DC6688F2SCN" Or NowDV = "DC6688FLX" Or NowDV = "DC6688FSX" Or NowDV = "DC6688FLB" Or NowDV = "DC6688FSB" Or NowDV = "DC6688F05S" Then
+            If NowDV = "DC6688BT" Or NowDV = "DC6688F2SPN" Or NowDV = "DC6688F2STR" Or NowDV = "DC6688F2SEN" Or NowDV = "DC6688FST" Or NowDV = "DC6688FLP" Or NowDV = "DC6688F2SER" Or NowDV = "DC6688F2T" Or NowDV = "DC6688FSE" Or NowDV = "DC6688FLT" Or NowDV = "DC6688FLE" Or NowDV = "DC6688F4SE" Or NowDV = "DC6688F2SCN" Or NowDV = "DC6688FLX" Or NowDV = "DC6688FSX" Or NowDV = "DC6688FLB" Or NowDV = "DC6688FSB" Then
                 If ISPBOARD_DC6688SLP_USB_V3_3 = True Then
                     NowMSG_ISPBoard = "DCT-SLP Rev3.3"
                 ElseIf ISPBOARD_DC6688SLP_USB_V3_2 = True Then
@@ -846,6 +847,12 @@ Module ISP_Board
                     NowMSG_ISPBoard = "DC6688SLP-USB Rev3.1"
                 ElseIf ISPBOARD_DC6688SLP_USB_V3 = True Then
                     NowMSG_ISPBoard = "DC6688SLP-USB Rev3.0"
+                End If
+            ElseIf NowDV = "DC6688F05S" Then
+                If ISPBOARD_DC6688SLP_USB_V3 = True Then
+                    NowMSG_ISPBoard = "DC6688SLP-USB Rev3.0"
+                ElseIf ISPBOARD_DC6688SLP_USB_V2 = True Then
+                    NowMSG_ISPBoard = "DC6688SLP-USB Rev2.0"
                 End If
             End If
         ElseIf NowPF = "DC6088" Then
