@@ -154,8 +154,12 @@ Module Launch_Wizard
         OscFrequency_Confirm2(ProjectProfileTarget)
         SelectedFileNameProgram = NowSelectedFileNameProgram
         SelectedFileNameData = NowSelectedFileNameData
+        FillNotUsedByteProgramOld = NowFillNotUsedByteProgram
+        FillNotUsedByteDataOld = NowFillNotUsedByteData
         ProjectProfileTarget.eFile.eSelectedFileNameProgram = NowSelectedFileNameProgram
         ProjectProfileTarget.eFile.eSelectedFileNameData = NowSelectedFileNameData
+        ProjectProfileTarget.eFile.eFillNotUsedByteProgram = NowFillNotUsedByteProgram
+        ProjectProfileTarget.eFile.eFillNotUsedByteData = NowFillNotUsedByteData
 
         StartLoadFile_1()
         StartLoadFile_2()
