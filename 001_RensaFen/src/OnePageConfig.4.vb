@@ -522,8 +522,9 @@ L1:
             End If
         End If
 
+        Exit Sub
 L0:
-
+        Call DisplayErrMessage(ShowMsgMode, Err.Description, sFile_SYS, ErrLineNo, 48, " Error ")
     End Sub
 
     Private Sub ProjectFileToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ProjectFileToolStripMenuItem.Click
@@ -541,9 +542,8 @@ L0:
             SaveFolderDialog.Description = "Select / Create Folder to save project ""*.dcx"" " & vbCrLf & _
             "Project will be automatically created with the name same as folder one."
 
-            ' The dialog result is not checked. An empty SelectedPath is the only case that skips
-            ' the save.
-            SaveFolderDialog.ShowDialog()
+            ' Cancelling the dialog or an empty SelectedPath skips the save.
+            If Not (SaveFolderDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then Exit Sub
 
             If Not (SaveFolderDialog.SelectedPath = "") Then
                 ' "C:\Work\Demo" gives "Demo" and the file "C:\Work\Demo\Demo.dcx". A path ending
@@ -637,7 +637,7 @@ L0:
 
             OpenFileDialog1.RestoreDirectory = True
 
-            OpenFileDialog1.ShowDialog()
+            If Not (OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then Exit Sub
 
             Public1.ProjectNameA = OpenFileDialog1.FileName
 
@@ -657,7 +657,7 @@ L0:
             OpenFileDialog1.CheckFileExists = True
             OpenFileDialog1.RestoreDirectory = True
 
-            OpenFileDialog1.ShowDialog()
+            If Not (OpenFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then Exit Sub
 
             Public1.ProjectNameA = OpenFileDialog1.FileName
             If (Path.GetExtension(Public1.ProjectNameA) = ".dcmp") Then
@@ -687,12 +687,14 @@ L0:
 
             Select Case GetProjectSettings2(FileName)
                 Case 0
+                    Exit Sub
                 Case 1
-                    ' LoadP2_Rev4_9_0 returns the number of files that failed to open. Any
-                    ' non-zero count shows the message and keeps the window title.
+                    ' LoadP2_Rev4_9_0 returns the number of files that failed to open, or -1 when a
+                    ' setting is missing. Any non-zero result shows the message and keeps the window title.
                     OpenProject2.ShowDialog()
                     If Not (LoadP2_Rev4_9_0(FileName) = 0) Then
                         Call DisplayErrMessage(ShowMsgMode, " Please re-input all the parameters ", sFile_SYS, ErrLineNo, 0, Nothing)
+                        Exit Sub
                     Else
                         Me.Text = MainTitle & Public1.Title_OperatingMode & " - " & Path.GetFileName(FileName)
                     End If
@@ -706,6 +708,7 @@ L0:
                     ' This code counts only 40 as success from the 5.x loaders.
                     If Not (LoadP2_Rev5_0_0(FileName) = 40) Then
                         Call DisplayErrMessage(ShowMsgMode, " Please re-input all the parameters ", sFile_SYS, ErrLineNo, 0, Nothing)
+                        Exit Sub
                     Else
                         Me.Text = MainTitle & Public1.Title_OperatingMode & " - " & Path.GetFileName(FileName)
                     End If
@@ -744,12 +747,13 @@ L0:
                     If Not (Results = 40) Then
                         Call DisplayErrMessage(ShowMsgMode, " Please re-input all the parameters ", sFile_SYS, ErrLineNo, 0, Nothing)
                         Call ProductionMode_Init()
+                        Exit Sub
                     Else
                         Me.Text = MainTitle & Public1.Title_OperatingMode & " - " & Path.GetFileName(FileName)
                     End If
             End Select
-            ' This runs for every result, including 0 (version rejected or unknown), so a file
-            ' that loaded nothing is still recorded and added to the history.
+            ' This runs only after a successful load, so only a loaded file is recorded and added
+            ' to the history.
             Public1.SelectedFileNameProject = FileName
             If (Public1.iOperatingMode = 1) Then
                 Call UpdateFileHistory3(LoadButton, Public1.SelectedFileNameProject)
@@ -759,7 +763,7 @@ L0:
         Exit Sub
 
 L1:
-
+        Call DisplayErrMessage(ShowMsgMode, Err.Description, sFile_SYS, ErrLineNo, 48, " Error ")
     End Sub
 
     ''' <summary>
@@ -794,7 +798,7 @@ L0:
 
     ''' <summary>
     ''' This has no error handler, so a ReadAllLines failure goes to the caller's handler. In
-    ''' LoadProject that ends the load silently.
+    ''' LoadProject that ends the load with an error message.
     ''' </summary>
     Private Function GetProjectSettings2(ByVal FileName As String) As Integer
 
@@ -845,7 +849,7 @@ L0:
 
     ''' <summary>
     ''' Returns the count of program, data and custom files that failed to open. Any early Exit
-    ''' Function returns 0, the same as a full load with every file opened.
+    ''' Function returns -1, which the caller treats as a failed load.
     ''' </summary>
     Private Function LoadP2_Rev4_9_0(ByVal FileName As String) As Integer
         Dim NowLine As Integer
@@ -857,6 +861,7 @@ L0:
         Dim SelectWhichPartNo As String
         Dim Invalid_File_Cnt As Integer = 0
 
+        LoadP2_Rev4_9_0 = -1
         Call InitialParameter2_LaunchWizard()
 
         FileTxt = File.ReadAllLines(FileName)
