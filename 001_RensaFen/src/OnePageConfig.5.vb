@@ -584,24 +584,22 @@ Final_Step:
             ' no file is chosen.
             Call Launch_Wizard.SaveParameter_LaunchWizard2()
 
-            ' The handler is empty, so any runtime error in the dialog or in Create_DCMP_File ends
-            ' the sub with no message.
+            ' Any runtime error in the dialog or in Create_DCMP_File ends the sub and its
+            ' description is shown in a message box.
             On Error GoTo ErrorHandler
             SaveFileDialog1.Filter = ""
             SaveFileDialog1.Filter = "Production file (*.dcmp)|*.dcmp"
             SaveFileDialog1.RestoreDirectory = True
 
-            SaveFileDialog1.ShowDialog()
-
-            ' An empty name means no file was chosen, and nothing is written.
-            If SaveFileDialog1.FileName <> "" Then
+            ' A cancelled dialog or an empty name means no file was chosen, and nothing is written.
+            If SaveFileDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso SaveFileDialog1.FileName <> "" Then
                 Dim file_name As String = SaveFileDialog1.FileName
                 Call Create_DCMP_File(file_name)
             End If
         End If
         Exit Sub
 ErrorHandler:
-
+        Call DisplayErrMessage(ShowMsgMode, Err.Description, sFile_SYS, ErrLineNo, 48, " Error ")
     End Sub
 
 
