@@ -79,9 +79,10 @@ Module Part_No
     End Sub
     Public Sub PartNo_6388F30(ByRef Combo As ComboBox)
         Combo.Items.Clear()
-        ' Unlike its siblings, this method sets no SelectedIndex. For accounts other than
+        ' Like its siblings, this method restores SelectedIndex. For accounts other than
         ' "develop" and "labuser" the list stays empty.
         If frm_login.Account = "develop" Or frm_login.Account = "labuser" Then Combo.Items.Add("DC6388F30A")
+        Combo.SelectedIndex = SearchListIndex(Combo, RensaFen.Launch_Wizard.NowSelectWhichPartNo2)
     End Sub
     Public Sub PartNo_6688F2T(ByRef Combo As ComboBox)
         Combo.Items.Clear()
