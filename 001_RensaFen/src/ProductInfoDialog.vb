@@ -143,10 +143,10 @@ Friend Class ProductInfoDialog
                 ProdBuff1 = ReadBinaryToBuffer(ProjectProfileTarget.eFile.eFillNotUsedByteProgram, FileLength, "read.tmp", "")
                 NumberOfBytesToRead = FileLength
                 ' The byte at index FileLength, one past the data, is checked as a status flag. A
-                ' nonzero value sets AutoResult to 1 and stops here.
+                ' nonzero value sets AutoResult to 1 and stops the read.
                 If ProdBuff1(NumberOfBytesToRead) <> 0 Then
                     AutoResult = 1
-                    Exit Sub
+                    GoTo ExitLine
                 End If
                 ' On this board the family is the single byte at index 0, and the product code
                 ' sits at index 1, so the display routines get Offset 1. Hex$ does not pad, so
@@ -221,18 +221,18 @@ Friend Class ProductInfoDialog
                         Call Hw_SettingsB(20 + 5, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write3.tmp", "read.tmp")
                         Call ReadIC_Image1(StatusRTB1, StatusLine, ProjectProfileTarget, 64 + 13, ProdBuff2, Hw1)
                         If AutoResult <> 0 Then
-                            Exit Sub
+                            GoTo ExitLine
                         End If
                     ElseIf ProdBuff1(1) = &H95 Or ProdBuff1(1) = &H81 Or ProdBuff1(1) = &H81 Then
-                        ' For codes &H95 and &H81 the second block is read only when DC6688FSB is
-                        ' the selected device. Display6688CustomInfo uses the same check to pick
-                        ' MVC2Str2 and the "(From 64B)" labels.
-                        If ICFvDev = "DC6688FSB" Then
+                        ' For codes &H95 and &H81 the second block is read when DC6688FSB is the
+                        ' selected device, and for &H81 also with DC6688FSA or DC6688FS.
+                        ' Display6688CustomInfo uses the same check to pick MVC2Str2.
+                        If ICFvDev = "DC6688FSB" Or (ProdBuff1(1) = &H81 And (ICFvDev = "DC6688FSA" Or ICFvDev = "DC6688FS")) Then
                             Call CreatFile("write3.tmp", 64)
                             Call Hw_SettingsB(20 + 5, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write3.tmp", "read.tmp")
                             Call ReadIC_Image1(StatusRTB1, StatusLine, ProjectProfileTarget, 64 + 13, ProdBuff2, Hw1)
                             If AutoResult <> 0 Then
-                                Exit Sub
+                                GoTo ExitLine
                             End If
                         End If
                     Else
@@ -368,8 +368,9 @@ ExitLine:
                 PDInfo1.Nodes.Find("PDInfo1_1.4", True)(0).Nodes.Add("PDInfo1_1.4.1", ProdInfo4)
             End If
         ElseIf ProdInfo1 = "6688" Then
-            ' Product code 1, and codes &H95 and &H81 when DC6688FSB is selected, need the second
-            ' 64-byte block for their customer fields.
+            ' Product code 1, codes &H95 and &H81 when DC6688FSB is selected, and &H81 when
+            ' DC6688FSA or DC6688FS is selected, need the second 64-byte block for their customer
+            ' fields.
             If ProdBuff1(3) = &H1 Then
                 Call CreatFile("write3.tmp", 64)
                 Call Hw_SettingsB(5, ProjectProfileTarget.eMSG_ISPBoard, 0, 2, "write3.tmp", "read.tmp")
@@ -378,7 +379,7 @@ ExitLine:
                     Exit Sub
                 End If
             ElseIf ProdBuff1(3) = &H95 Or ProdBuff1(3) = &H81 Or ProdBuff1(3) = &H81 Then
-                If ICFvDev = "DC6688FSB" Then
+                If ICFvDev = "DC6688FSB" Or (ProdBuff1(3) = &H81 And (ICFvDev = "DC6688FSA" Or ICFvDev = "DC6688FS")) Then
                     Call CreatFile("write3.tmp", 64)
                     Call Hw_SettingsB(5, ProjectProfileTarget.eMSG_ISPBoard, 0, 2, "write3.tmp", "read.tmp")
                     Call ReadIC_Image3(TrV, ProjectProfileTarget, 37, ProdBuff2, Hw1)
@@ -453,6 +454,7 @@ ExitLine:
             If llRes <> 0 Then
                 PDInfo1.Refresh()
                 AutoResult = 2
+                Call CloseDevice()
                 Exit Sub
             End If
         Else
@@ -535,6 +537,7 @@ ExitLine:
                     If llRes <> 0 Then
                         PDInfo1.Refresh()
                         AutoResult = 2
+                        Call CloseDevice()
                         Exit Sub
                     End If
                 Else
@@ -554,7 +557,7 @@ ExitLine:
                     Exit Sub
                 End If
             ElseIf ProdBuff(3) = &H95 Or ProdBuff(3) = &H81 Or ProdBuff(3) = &H81 Then
-                If ICFvDev = "DC6688FSB" Then
+                If ICFvDev = "DC6688FSB" Or (ProdBuff(3) = &H81 And (ICFvDev = "DC6688FSA" Or ICFvDev = "DC6688FS")) Then
                     Call CreatFile("write3.tmp", 64)
                     Dwx = OpenDevice(B_Description, B_Serial, 0 + 37)
                     If Dwx = 0 Then
@@ -564,6 +567,7 @@ ExitLine:
                         If llRes <> 0 Then
                             PDInfo1.Refresh()
                             AutoResult = 2
+                            Call CloseDevice()
                             Exit Sub
                         End If
                     Else
