@@ -7,7 +7,7 @@ Module ProjectSetting
     Public Function CheckSW_RevValid(ByVal sNow_Rev As String, ByVal sTarget_Rev As String) As Boolean
         Dim sP1() = Split(sNow_Rev, ".")
         Dim sP2() = Split(sTarget_Rev, ".")
-        If CInt(sP1(0) & sP1(1) & sP1(2)) >= CInt(sP2(0) & sP2(1) & sP2(2)) Then
+        If New Version(CInt(sP1(0)), CInt(sP1(1)), CInt(sP1(2))) >= New Version(CInt(sP2(0)), CInt(sP2(1)), CInt(sP2(2))) Then
             Return True
         Else
             Return False
