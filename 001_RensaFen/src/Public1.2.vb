@@ -13,6 +13,7 @@ Partial Module Public1
             FileBytes(Index) = 0
         Next
         If System.IO.File.Exists(FileName) Then FileBytes = My.Computer.FileSystem.ReadAllBytes(FileName)
+        If FileBytes.Length < 3 Then ReDim Preserve FileBytes(2)
         If FileBytes(2) = 0 Then
             Return 0
         Else
