@@ -139,7 +139,7 @@ Partial Module Public1
         Next
 
         Select Case item
-            Case 1, 2, 3, 4, 5, 6, 9, 10, 11, FieldSt_DCMPfileSize
+            Case 1, 2, 3, 4, 5, 6, 9, 10, 11, FieldSt_DCMPfileSize, 14
                 ' Byte 0 is the command signature OR'd with part 2 of the oscillator divider, and
                 ' byte 1 is part 1. CShort throws OverflowException if osc_frequency returns a
                 ' value outside the Short range.
@@ -414,7 +414,7 @@ Partial Module Public1
         ' Bit 7 of byte 2 marks the command as a write. For items 33 and 34 it is also set in byte
         ' 10, the first payload byte after the second header at bytes 8 and 9. Item 3 leaves a
         ' two-byte buffer, so byte 2 does not exist for it.
-        Profile.eFile.eBufferLock(2) = Profile.eFile.eBufferLock(2) Or &H80
+        If item <> 3 Then Profile.eFile.eBufferLock(2) = Profile.eFile.eBufferLock(2) Or &H80
         If (item = 33 Or item = 34) Then
             Profile.eFile.eBufferLock(10) = Profile.eFile.eBufferLock(10) Or &H80
         End If
@@ -546,7 +546,7 @@ Partial Module Public1
     ''' </summary>
     Public Sub CommandCalBufferLock_w(ByVal item As Integer)
         CommandCalBufferLock(item)
-        BufferLock(2) = BufferLock(2) Or &H80
+        If item <> 3 Then BufferLock(2) = BufferLock(2) Or &H80
     End Sub
 
 #Region " CommandCalBufferLock_r "
@@ -620,6 +620,7 @@ Partial Module Public1
             BufferLock(3) = extract_byte_from_integer(CShort(DataToDisplay), 1)
 
         ElseIf item = 3 Then
+            Exit Sub
 
         ElseIf (item = &H4) Then  'Set Control Pin State
             If SelectWhichFamily = "DC6688" Then
