@@ -141,7 +141,7 @@ Partial Module Public1
         With RTB
             ' At position 0 nothing is added, so the log never starts with a blank line.
             If lCurPos > (0) Then
-                If .Text.Last = vbCrLf Then
+                If .Text.EndsWith(vbLf) Then
                 Else
                     lCurPos = InsertTextInRTB(RTB, lCurPos, vbCrLfA, Color.Black)
                 End If
@@ -226,13 +226,13 @@ Partial Module Public1
                 Return 3
         End Select
         Select Case DisplayErrMessage(ShowMsgMode, errormessage, sFile_SYS, ErrLineNo, TypeM, "Disk Error")
-            ' Replies map to 0 for &H1 or &H4, 1 for &H5, 2 for &H2 or &H3, and 3 for anything
-            ' else.
-            Case &H1, &H4
+            ' Replies map to 0 for &H1, &H4 or &H6, 1 for &H5, 2 for &H2, &H3 or &H7, and 3 for
+            ' anything else.
+            Case &H1, &H4, &H6
                 Return 0
             Case &H5
                 Return 1
-            Case &H2, &H3
+            Case &H2, &H3, &H7
                 Return 2
             Case Else
                 Return 3
@@ -455,7 +455,7 @@ Partial Module Public1
         If lRtn <> 0 Then
             ShowErrC(lRtn, sFile1, True)
             ProjectProfileController.eFile.eLastBufferProgramIndex = lRtn
-            Exit Function
+            Return lRtn
         End If
         ' The program is copied into the caller's BufferA at StrAddr, and that buffer is saved as
         ' write4.tmp.
