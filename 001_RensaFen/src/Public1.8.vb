@@ -96,6 +96,7 @@ Partial Module Public1
                 TextBuffer = "Failed !!" & vbCrLf
                 lCurPos = InsertTextInRTB(RTB, lCurPos, TextBuffer, Color.Red)
                 Result = 8
+                DLL.CloseDevice()
                 Exit Sub
             End If
         Else
