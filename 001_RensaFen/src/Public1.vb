@@ -620,7 +620,7 @@ Partial Module Public1
     ''' </summary>
     Public Function ReadBinaryToBuffer(FillNotUsedByteValue As Integer, LastBufferAIndex As Long, FileName1 As String, Optional Message1 As String = "") As Byte()
         Dim LineNo As Integer
-        Dim HexReader As IO.StreamReader
+        Dim HexReader As IO.StreamReader = Nothing
         Dim HexLine As String
         Dim RecordLength As Integer
         Dim RecordAddress As Long
@@ -782,7 +782,6 @@ Partial Module Public1
                 Else
                     ' Record types 3 and 5, and any other type not handled above, end the load
                     ' through the unknown error path with status 6.
-                    HexReader.Close()
                     GoTo UnknownError
                 End If
                 HexLine = HexReader.ReadLine()
@@ -812,6 +811,9 @@ AddressError:
 ' Also reached by any run-time error in this function. One example is a hex field whose character
 ' lies past F, which can push OneByteValue above 255.
 UnknownError:
+        If HexReader IsNot Nothing Then
+            HexReader.Close()
+        End If
         Public2.DisplayErrMessage(ShowMsgMode, "Unknown Error !", sFile_SYS, ErrLineNo, MsgBoxStyle.Critical, Nothing)
         BufferA(LastBufferAIndex) = 6
         Return BufferA
