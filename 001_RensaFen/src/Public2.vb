@@ -1538,6 +1538,7 @@ Module Public2
                         MyText = "Failed !!"
                         lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                         Result = 15
+                        DLL.CloseDevice()
                         Exit Function
                     End If
                 Else
@@ -1552,6 +1553,7 @@ Module Public2
                     MyText = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                     Result = 15
+                    DLL.CloseDevice()
                     Exit Function
                 End If
             End If
@@ -1625,6 +1627,7 @@ Module Public2
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                DLL.CloseDevice()
                 Exit Function
             End If
         Else
@@ -1681,6 +1684,7 @@ Module Public2
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                 RTB.Refresh()
                 AutoResult = 4
+                DLL.CloseDevice()
                 Exit Function
             End If
         Else
@@ -1813,7 +1817,7 @@ Module Public2
         If Count <> 0 Then
             Mylabel = "Error. Retry " & Count & " times..."
             MyText = Mylabel & vbNewLine & vbNewLine
-            RTB.Text = MyText
+            RTB.Text = ""
             TSL.Text = Mylabel & " Running. . ."
             lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Black)
 
@@ -1869,8 +1873,9 @@ Module Public2
 #Region "Read FTDI_EEPROM"
     ''' <summary>
     ''' On a good Status, it reads the /TM value from the EEPROM text into Trim_Txt with quotes
-    ''' removed. A missing or empty value sets PASS31_No_Trim_value. When iOption is set, "FFFF" is
-    ''' treated the same way. A failed Status sets iResult to 3.
+    ''' removed; sTrimV comes back without its surrounding spaces. A missing or empty value sets
+    ''' PASS31_No_Trim_value. When iOption is set, "FFFF" is treated the same way. A failed Status
+    ''' sets iResult to 3.
     ''' </summary>
     Sub Read_FTDI_EEPROM_TRIM(ByVal Status As Int32, ByRef EEP_Area As String,
         ByRef sTrimV As String, ByRef lCurPos As Int64, ByRef RTB As RichTextBox, ByRef iResult As Int32, ByVal iOption As Boolean)
@@ -1882,6 +1887,7 @@ Module Public2
             If bRet = True Then
                 'Read Trim Value
                 If sTrimV <> "" Then
+                    sTrimV = sTrimV.Trim()
                     Trim_Txt = sTrimV.Replace(Chr(34), "")
                     If iOption = True Then 'Open Trimming Command request option = True
                         ' Trim_Txt is assigned before this test, so "FFFF" is still stored even
@@ -1924,6 +1930,7 @@ Module Public2
             If bRet = True Then
                 'Read Trim Value
                 If sTrimV <> "" Then
+                    sTrimV = sTrimV.Trim()
                     Profile.eMVC.eTrim_Txt = sTrimV.Replace(Chr(34), "")
                     If iOption = True Then 'Open Trimming Command request option = True
                         If Profile.eMVC.eTrim_Txt = "FFFF" Then
@@ -1961,7 +1968,7 @@ Module Public2
         If bRet = True Then
             'Read USB Sub-ID
             If sUSBSubID <> "" Then
-                sUSBSubID = sUSBSubID.Replace(Chr(34), "")
+                sUSBSubID = sUSBSubID.Replace(Chr(34), "").Trim()
             Else
                 iResult = PASS62_No_USBsubID
             End If
@@ -1997,9 +2004,9 @@ Module Public2
 #End Region
 
     ''' <summary>
-    ''' Mode 0 shows a message box. Mode 1 appends ERRORn="message" to sFile1, but only if that file
-    ''' already exists. Other modes do nothing. The return value is 1 only when the Mode 1 file is
-    ''' missing, and 0 otherwise.
+    ''' Mode 0 shows a message box and returns its reply. Mode 1 appends ERRORn="message" to sFile1,
+    ''' but only if that file already exists; it returns 1 when that file is missing, else 0. Other
+    ''' modes do nothing and return 0.
     ''' </summary>
     Function DisplayErrMessage(ByVal Mode As Integer, ByVal sMessage As String,
      Optional ByVal sFile1 As String = Nothing,
@@ -2009,7 +2016,7 @@ Module Public2
         'Simple Application use Mode = 0, Partnum version use Mode 1
         Select Case Mode
             Case 0
-                MsgBox(sMessage, Button, sTitle)
+                Return MsgBox(sMessage, Button, sTitle)
 
             Case 1
 
@@ -2293,6 +2300,7 @@ Module Public2
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                 RTB.Refresh()
                 AutoResult = Stop_Read_Err
+                DLL.CloseDevice()
                 Exit Function
             End If
         Else
@@ -2358,6 +2366,7 @@ Err1:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                 RTB.Refresh()
                 AutoResult = Stop_Read_Err
+                DLL.CloseDevice()
                 Exit Function
             End If
         Else
@@ -2423,6 +2432,7 @@ Err1:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                 RTB.Refresh()
                 AutoResult = Stop_Read_Err
+                DLL.CloseDevice()
                 Exit Function
             End If
         Else
@@ -2486,6 +2496,7 @@ Err1:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                 RTB.Refresh()
                 AutoResult = Stop_Read_Err
+                DLL.CloseDevice()
                 Exit Function
             End If
         Else
@@ -2555,6 +2566,7 @@ Err1:
                 lCurPos = InsertTextInRTB(RTB, lCurPos, MyText, Color.Red)
                 RTB.Refresh()
                 AutoResult = Stop_Read_Err
+                DLL.CloseDevice3() 'Slave Mode
                 Exit Function
             End If
         Else
