@@ -498,7 +498,8 @@ Msg_Err:
             GoTo Msg_Err
         End Try
         '-------------------------------------------------------------------
-        For iRef = 1 To sFileF.Length
+        If sFileF.Length < 2 Then GoTo Msg_Err
+        For iRef = 1 To sFileF.Length - 1
             Select Case Path.GetExtension(sFileF(iRef))
                 Case ".dcx"
                     sFileC = IO.Path.Combine(sTempA, sFileF(iRef))
