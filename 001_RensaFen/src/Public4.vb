@@ -22,7 +22,7 @@ Module Public4
         If SLPU_Custom2 <> "" Then
             ' The image must be exactly 640 bytes (160 words of 4 bytes). Any other length, or a
             ' missing file, fails with AutoResult 63.
-            If File.Exists(SLPU_Custom2) = True And FileLen(SLPU_Custom2) = 640 Then '640 = 160*4
+            If File.Exists(SLPU_Custom2) = True AndAlso FileLen(SLPU_Custom2) = 640 Then '640 = 160*4
                 File.Copy(SLPU_Custom2, ProgramDirectoryPath & "\" & write_File, True)
 
                 Dim BufferA() As Byte = ReadBinaryToBuffer(0, 640, write_File, "")
@@ -100,6 +100,7 @@ Module Public4
             ISP_Rtn = DLL.hardware_settings_usb3_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile) 'Vsl=Hw8.5
 
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -151,6 +152,7 @@ Module Public4
             ISP_Rtn = DLL.hardware_settings_usb3_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile) 'Vsl=Hw8.5
 
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -183,6 +185,9 @@ Module Public4
         Dim tmp_MSG As String
 
         GetProductInfo4(RTB, lCurPos, Profile, rByteSize, FTDI_Clk_Div, Hw)
+        If AutoResult <> 0 Then
+            Exit Sub
+        End If
 
         ' Always reads 1024 bytes from DesFile, whatever rByteSize was. Index 1024 is the status
         ' byte.
@@ -293,6 +298,7 @@ Module Public4
             SaveFile(Hw.DesFile, ProgramDirectoryPath, zeroB)
             SL_Rtn = DLL.hardware_settings_usb2_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If SL_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -336,6 +342,7 @@ Module Public4
             SaveFile(Hw.DesFile, ProgramDirectoryPath, zeroB)
             SL_Rtn = DLL.hardware_settings_usb3_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If SL_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -377,6 +384,7 @@ Module Public4
             SaveFile(Hw.DesFile, ProgramDirectoryPath, zeroB)
             SL_Rtn = DLL.hardware_settings_usb2_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If SL_Rtn <> 0 Then
+                DLL.CloseDevice()
                 TrV.Refresh()
                 AutoResult = 2 'Fail,Write Information
                 Exit Sub
@@ -424,6 +432,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定-----------------------------
             ISP_Rtn = DLL.hardware_settings_usb3_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -472,6 +481,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定-----------------------------
             ISP_Rtn = DLL.hardware_settings_usb2_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -515,6 +525,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定-----------------------------
             ISP_Rtn = DLL.hardware_settings_usb2_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -574,6 +585,7 @@ Module Public4
             ISP_Rtn = DLL.hardware_settings_usb3_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile) 'Vsl=Hw8.5
 
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -624,6 +636,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定-----------------------------
             ISP_Rtn = DLL.hardware_settings_usb2_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -671,6 +684,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定-----------------------------
             ISP_Rtn = DLL.hardware_settings_usb2_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 TrV.Refresh()
                 AutoResult = 2 'Fail,Write Board Information
                 Exit Sub
@@ -716,6 +730,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定------------------
             ISP_Rtn = DLL.hardware_settings_usb3_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -753,6 +768,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定------------------
             ISP_Rtn = DLL.hardware_settings_usb2_01(Hw.item, Hw.BoardName, Hw.Timeout, Hw.Flash_Chip, Hw.SrcFile, Hw.DesFile)
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -880,6 +896,7 @@ Module Public4
 
             '-------A 失敗時顯示訊息並結束------------------
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -1225,6 +1242,7 @@ Module Public4
             '-------A 進行 EDP 介面的動作訂定------------------
             ISP_Rtn = DLL.hardware_settings_usb3_01(30, ProjectProfileController.eMSG_ISPBoard, Convert.ToInt16(iTimeout), 3, "write4.tmp", "read4.tmp")
             If ISP_Rtn <> 0 Then
+                DLL.CloseDevice()
                 tmp_MSG = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tmp_MSG, Color.Red)
                 RTB.Refresh()
@@ -1388,6 +1406,9 @@ Module Public4
 
         '---------- COMMAND 15 -- Erase Write -----------------------
         EraseWrite_IC2(RTB, lCurPos, ProjectProfileController, 94, Hw1)
+        If AutoResult <> 0 Then
+            Exit Sub
+        End If
 
 
         '---------- COMMAND 3 -- Read -------------------------------
@@ -1396,6 +1417,9 @@ Module Public4
 
         ' Replaces BufferF with the read-back image, and the checksums below are taken from it.
         ReadIC_Image2(RTB, lCurPos, ProjectProfileController, 37, BufferF, Hw1)
+        If AutoResult <> 0 Then
+            Exit Sub
+        End If
 
         '5.1-10.33
         CalculateCheckSum(ProjectProfileController.eMVC.eCheckSum(2), BufferF, 0,
@@ -1879,19 +1903,19 @@ Finish:
             sSubKey = tmp_SK.Split(" ")
             ' Only names with exactly one space and the SoftwareSLP prefix count.
             If sSubKey.Length = 2 And sSubKey(0) = "SoftwareSLP" Then
-                ' Versions compare as digits with the dots removed: "8.5.1" is 851 and "10.0.0" is
-                ' 1000, but "8.10.0" (8100) also beats "9.0.0" (900). A remainder that is not
-                ' numeric throws InvalidCastException.
+                ' Versions compare part by part, so "9.0.0" beats "8.10.0". A remainder that is
+                ' not numeric throws InvalidCastException.
                 sTmp = sSubKey(1).Replace(".", "")
                 iIntVer = sTmp
                 ' A version made only of zeros never beats the starting 0, so it is never chosen.
-                If iIntVer > iMaxVer Then
+                If iIntVer > 0 AndAlso (sMax = "" OrElse CompareVer(sSubKey(1), sMax) > 0) Then
                     sMax = sSubKey(1)
                     iMaxVer = iIntVer
                 End If
             End If
         Next
         If sMax <> "" Then
+            KeyHandle.Close()
             KeyHandle = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(SLP_Key + "\SoftwareSLP " + sMax, True)
             sPath = KeyHandle.GetValue("PATH")
         Else
@@ -1900,6 +1924,19 @@ Finish:
         End If
         KeyHandle.Close()
         Return True
+    End Function
+
+    Private Function CompareVer(ByVal sA As String, ByVal sB As String) As Integer
+        Dim aA() As String = sA.Split(".")
+        Dim aB() As String = sB.Split(".")
+        For i As Integer = 0 To Math.Max(aA.Length, aB.Length) - 1
+            Dim iA As Integer = If(i < aA.Length, CInt(aA(i)), 0)
+            Dim iB As Integer = If(i < aB.Length, CInt(aB(i)), 0)
+            If iA <> iB Then
+                Return iA.CompareTo(iB)
+            End If
+        Next
+        Return 0
     End Function
 
     Public Function GetProductVersion(ByVal sFile As String) As String
