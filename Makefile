@@ -26,6 +26,6 @@ run-evrivik: build
 	cd $(EVR) && PATH="$(CURDIR)/stubs/path:$$PATH" $(MONO) EVRIVIK.exe
 
 run-rensafen: build
-	cd $(RF) && PATH="$(CURDIR)/stubs/path:$$PATH" $(MONO) RensaFen.exe </dev/null
+	cd $(RF) && PATH="$(CURDIR)/stubs/path:$$PATH" $(MONO) RensaFen.exe
 
 .PHONY: build test run-evrivik run-rensafen

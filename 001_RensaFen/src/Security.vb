@@ -51,27 +51,29 @@ Module Security
             desencrypt.Key = System.Text.Encoding.ASCII.GetBytes(sKey)
             desencrypt.IV = System.Text.Encoding.ASCII.GetBytes(sKey)
             ' Create a file stream to read the encrypted file back.
-            Dim fsread As New FileStream(sEncryptedFile, FileMode.Open, FileAccess.Read)
-            ' Create crypto stream set to read and do a 
-            ' DES decryption transform on incoming bytes.
-            Dim desdencrypt As ICryptoTransform = desencrypt.CreateDecryptor(desencrypt.Key, desencrypt.IV)
-            Dim cryptostreamDecr As New CryptoStream(fsread, desdencrypt, CryptoStreamMode.Read)
-            ' Print out the contents of the decrypted file.
-            Dim fsDecrypted As StreamReader = New StreamReader(cryptostreamDecr)
-            Dim fsDecrypted_2 As StreamWriter = New StreamWriter(sTemp)
-            fsDecrypted_2.Write(fsDecrypted.ReadToEnd())
-            cryptostreamDecr.Close()
-            fsDecrypted.Close()
-            fsDecrypted_2.Close()
+            Using fsread As New FileStream(sEncryptedFile, FileMode.Open, FileAccess.Read)
+                ' Create crypto stream set to read and do a 
+                ' DES decryption transform on incoming bytes.
+                Dim desdencrypt As ICryptoTransform = desencrypt.CreateDecryptor(desencrypt.Key, desencrypt.IV)
+                Dim cryptostreamDecr As New CryptoStream(fsread, desdencrypt, CryptoStreamMode.Read)
+                ' Print out the contents of the decrypted file.
+                Dim fsDecrypted As StreamReader = New StreamReader(cryptostreamDecr)
+                Using fsDecrypted_2 As StreamWriter = New StreamWriter(sTemp)
+                    fsDecrypted_2.Write(fsDecrypted.ReadToEnd())
+                    cryptostreamDecr.Close()
+                    fsDecrypted.Close()
+                    fsDecrypted_2.Close()
+                End Using
+            End Using
 
             If sEncryptedFile = sDecryptedFile Then
                 File.Delete(sEncryptedFile)
                 My.Computer.FileSystem.RenameFile(sTemp, System.IO.Path.GetFileName(sDecryptedFile))
             End If
         Catch ex As Exception
+            Throw
         End Try
 
-        Console.ReadLine()
     End Sub
     Public Sub EncryptFile(ByVal sDecryptedFile As String, ByVal sEncryptedFile As String, ByVal sKey As String)
         Try
@@ -80,22 +82,23 @@ Module Security
             desencrypt.IV = System.Text.Encoding.ASCII.GetBytes(sKey)
             Dim desdencrypt As ICryptoTransform = desencrypt.CreateEncryptor(desencrypt.Key, desencrypt.IV)
 
-            Dim frPlain As FileStream = New FileStream(sDecryptedFile, FileMode.Open, FileAccess.Read)
-            Dim fe As New FileStream(sEncryptedFile, FileMode.Create, FileAccess.Write)
+            Using frPlain As FileStream = New FileStream(sDecryptedFile, FileMode.Open, FileAccess.Read)
+                Using fe As New FileStream(sEncryptedFile, FileMode.Create, FileAccess.Write)
 
-            Dim cryptostreamEncr As CryptoStream = New CryptoStream(fe, desdencrypt, CryptoStreamMode.Write)
+                    Dim cryptostreamEncr As CryptoStream = New CryptoStream(fe, desdencrypt, CryptoStreamMode.Write)
 
-            Dim bin As Byte() = New Byte(frPlain.Length - 1) {} '創建位元組數組而已
-            frPlain.Read(bin, 0, bin.Length)
-            cryptostreamEncr.Write(bin, 0, bin.Length)
+                    Dim bin As Byte() = New Byte(frPlain.Length - 1) {} '創建位元組數組而已
+                    frPlain.Read(bin, 0, bin.Length)
+                    cryptostreamEncr.Write(bin, 0, bin.Length)
 
-            cryptostreamEncr.Close()
-            frPlain.Close()
-            fe.Close()
+                    cryptostreamEncr.Close()
+                    frPlain.Close()
+                    fe.Close()
+                End Using
+            End Using
         Catch ex As Exception
             Console.WriteLine(ex.Message)
         End Try
-        Console.ReadLine()
     End Sub
 
     Public Sub EncryptFile2(ByVal sLine() As String, ByVal sEncryptedFile As String, ByVal sKey As String)
@@ -119,7 +122,6 @@ Module Security
         Catch ex As Exception
             Console.WriteLine(ex.Message)
         End Try
-        Console.ReadLine()
     End Sub
 
 End Module

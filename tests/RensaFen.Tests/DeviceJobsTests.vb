@@ -282,9 +282,6 @@ Public Class DeviceJobsTests
     Public Sub ReadChecksTheSettingsBlockTheSlpBoardHolds()
         Dim prog = Program("prog.bin", 4096, 1)
         Dim plain = "", withId = "", idCode = -1
-        ' The read ends in Console.ReadLine (Security.EncryptFile2); a window program has no
-        ' console input, so the line is there at once.
-        Console.SetIn(New StringReader(""))
         WithWindow(Sub(f)
                        Choose(f, Slp, prog)
                        f.ConfigButton.PerformClick()
