@@ -549,6 +549,11 @@ Module SelectOscFrequency
         Else
             If Combo.Visible = True Then
                 Dim LoadedString As String
+                If Combo.SelectedItem Is Nothing Then
+                    TrashB = CByte(DisplayErrMessage(ShowMsgMode, "Frequency field is empty!", sFile_SYS, ErrLineNo, 16, Nothing))
+                    Result = 2
+                    Return Result
+                End If
                 LoadedString = CStr(Combo.SelectedItem)
                 Launch_Wizard.NowSelectWhichFrequency = Single.Parse(LoadedString.Trim())
                 Result = 1
