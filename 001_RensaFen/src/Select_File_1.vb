@@ -533,7 +533,7 @@ Module Select_File_1
     ''' </summary>
     Public Sub StartLoadFile_1(ByRef Profile As ProjectProfile)
         If Profile.eFile.eSelectedFileNameProgram <> "" Then
-            LoadFileProgramSubProcedure3(ProjectProfileTarget)
+            LoadFileProgramSubProcedure3(Profile)
         End If
 
     End Sub
