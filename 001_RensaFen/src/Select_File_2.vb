@@ -359,6 +359,9 @@ Module Select_File_2
 
                     p = CalBufferSize(SPIBoardProgramSize, 2)
 
+                ElseIf MSG_ISPBoard2 = "FT2232D TEST Rev1.0" Or MSG_ISPBoard2 = "DCT-EDP Rev3.0" Then '六代
+
+                    p = CalBufferSize(SPIBoardProgramSize, 2)
 
                 ElseIf MSG_ISPBoard2 = "DCT-SLP Rev3.3" Or MSG_ISPBoard2 = "DC6688SLP-USB Rev3.2" Or MSG_ISPBoard2 = "DC6688SLP-USB Rev3.1" Or MSG_ISPBoard2 = "DC6688SLP-USB Rev3.0" Or MSG_ISPBoard2 = "DC6688SLP-USB Rev2.0" Then '六代
 
@@ -589,7 +592,7 @@ Module Select_File_2
         ' user browsed to.
         CommonDialog.RestoreDirectory = False
 
-        CommonDialog.ShowDialog()
+        If CommonDialog.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dummy = CommonDialog.FileName
         CheckFile(Combo, CButton, Label, OButton1, OButton2, OButton3, BufferA, IndexA, Dummy, "Data", FileSize1, NowFillNotUsedByteData, True, True)
         AutoSizeBox(Combo)
