@@ -45,6 +45,7 @@ Module VerifyDC6088F5
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             Status = hardware_settings_usb2_DC6088F5(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Status <> 0 Then
+                Call CloseDevice()
                 ErrMsg = "Failed !!"
                 FPtrTmp = InsertTextInRTB(RTB, FPtrTmp, ErrMsg, System.Drawing.Color.Red)
                 RTB.Refresh()
@@ -82,6 +83,7 @@ Module VerifyDC6088F5
             If ReadData(4) = 0 Then
                 ErrMsg = vbNewLine & "No Readback Access" & vbNewLine & vbNewLine & "Verifying. . .Failed !!"
                 FPtrTmp = InsertTextInRTB(RTB, FPtrTmp, ErrMsg, System.Drawing.Color.Red)
+                AutoResult = 1
             ElseIf ReadData(4) = 3 Then
                 ErrMsg = vbNewLine & "Normal Access" & vbNewLine & vbNewLine & "Verifying. . ."
                 FPtrTmp = InsertTextInRTB(RTB, FPtrTmp, ErrMsg, System.Drawing.Color.Black)
@@ -97,6 +99,7 @@ Module VerifyDC6088F5
                 If OpenResult = 0 Then
                     Status = hardware_settings_usb2_DC6088F5(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                     If Status <> 0 Then
+                        Call CloseDevice()
                         ErrMsg = "Failed !!"
                         FPtrTmp = InsertTextInRTB(RTB, FPtrTmp, ErrMsg, System.Drawing.Color.Red)
                         RTB.Refresh()
