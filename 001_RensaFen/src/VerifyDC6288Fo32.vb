@@ -53,6 +53,7 @@ Module VerifyDC6288Fo32
                 RTBIndex = InsertTextInRTB(RTB, RTBIndex, Str1, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                CloseDevice()
                 Exit Sub
             End If
         Else
@@ -113,6 +114,7 @@ Module VerifyDC6288Fo32
                         RTBIndex = InsertTextInRTB(RTB, RTBIndex, Str1, Color.Red)
                         RTB.Refresh()
                         AutoResult = 2
+                        CloseDevice()
                         Exit Sub
                     End If
                 Else
