@@ -51,6 +51,7 @@ Module VerifyDC6388F30
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             Result = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Result <> 0 Then
+                CloseDevice()
                 MSG = "Failed !!"
                 ActiveRTBPosition = InsertTextInRTB(RTB, ActiveRTBPosition, MSG, Color.Red)
                 RTB.Refresh()
@@ -101,7 +102,7 @@ Module VerifyDC6388F30
         End If
 
         'Data Flash Memory
-        DataFlashLockStatus = ReadBuff(4) / &H10
+        DataFlashLockStatus = ReadBuff(4) \ &H10
 
         MSG = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
         ActiveRTBPosition = InsertTextInRTB(RTB, ActiveRTBPosition, MSG, Color.Black)
@@ -134,6 +135,7 @@ Module VerifyDC6388F30
             If Result = 0 Then
                 Result = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If Result <> 0 Then
+                    CloseDevice()
                     MSG = "Failed !!"
                     ActiveRTBPosition = InsertTextInRTB(RTB, ActiveRTBPosition, MSG, Color.Red)
                     RTB.Refresh()
