@@ -52,6 +52,7 @@ Module VerifyDC6388FD32
 
             iTmp = hardware_settings_usb2_02(&H3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If (iTmp <> 0) Then
+                CloseDevice()
                 sMsg = "Failed !!"
                 RTBPosition = InsertTextInRTB(RTB, RTBPosition, sMsg, Color.Red)
                 RTB.Refresh()
@@ -109,6 +110,7 @@ Module VerifyDC6388FD32
             If tempRet2 = 0 Then
                 iTmp = hardware_settings_usb2_02(&H5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If (iTmp <> 0) Then
+                    CloseDevice()
                     sMsg = "Failed !!"
                     RTBPosition = InsertTextInRTB(RTB, RTBPosition, sMsg, Color.Red)
                     RTB.Refresh()
