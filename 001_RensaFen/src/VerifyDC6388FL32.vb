@@ -53,6 +53,7 @@ Module VerifyDC6388FL32
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             Return_Lock = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Return_Lock <> 0 Then
+                CloseDevice()
                 MSG = "Failed !!"
                 InsertPoint = InsertTextInRTB(RTB, InsertPoint, MSG, Color.Red)
                 RTB.Refresh()
@@ -112,6 +113,7 @@ Module VerifyDC6388FL32
             If Err_Result = 0 Then
                 Result = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If Result <> 0 Then
+                    CloseDevice()
                     MSG = "Failed !!"
                     InsertPoint = InsertTextInRTB(RTB, InsertPoint, MSG, Color.Red)
                     RTB.Refresh()
