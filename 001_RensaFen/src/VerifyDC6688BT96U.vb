@@ -225,7 +225,7 @@ Module VerifyDC6688BT96U
             cnt1 = cnt2
             If mybytes(cnt1) <> 0 Then                                              '---'Something is wrong
                 AutoResult = 1
-                Exit Sub
+                GoTo L888
             End If
 
             ' On this path the lock byte is at offset 2 of the reply, not offset 4 as in Run3.
@@ -257,10 +257,13 @@ Module VerifyDC6688BT96U
             If mybytesCheck = &H33 Then
                 Hw_SettingsB(25, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")
                 Call ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, &H4D, mybytes, Hw1)
+                If AutoResult <> 0 Then
+                    GoTo L888
+                End If
                 Call CalculateCheckSumByDevice(2, mybytes, ProjectProfileTarget)
                 ProgRet = DC_Verify(ProjectProfileTarget.eFlashSize.eProgSize + ProjectProfileTarget.eFlashSize.eDataSize, "write.tmp", "read.tmp", 0, CalBufferSize(ProjectProfileTarget.eFlashSize.eProgSize, 2) - 1, 1)
                 DataRet = DC_Verify(ProjectProfileTarget.eFlashSize.eProgSize + ProjectProfileTarget.eFlashSize.eDataSize, "write.tmp", "read.tmp", CalBufferSize(ProjectProfileTarget.eFlashSize.eProgSize, 2), (ProjectProfileTarget.eFile.eLastBufferProgramIndex + ProjectProfileTarget.eFile.eLastBufferDataIndex - 1), 1)
-                Call DisplayResult_DC6688FL96U(RTB, lCurPos, ProgRet, DataRet, ProjectProfileTarget)
+                Call DisplayResult_DC6688BT96U(RTB, lCurPos, ProgRet, DataRet, ProjectProfileTarget)
 
             Else
                 Call Unclassified_DC6688BT96U(RTB, lCurPos)
