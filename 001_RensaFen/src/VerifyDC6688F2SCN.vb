@@ -127,7 +127,7 @@ Module VerifyDC6688F2SCN
         ' the run fails here.
         If ucBuffer(CInt(lIndex)) <> &H0 Then
             AutoResult = eResult.FAIL
-            Return
+            GoTo l_Close
         End If
 
         ' The lock status is the low nibble of the third byte. For example 0x53 gives 0x3.
@@ -166,6 +166,7 @@ Module VerifyDC6688F2SCN
             ' ucBuffer is reused and overwritten with the flash image.
             Hw_SettingsB(eIspToolStringIndex.DC6688_CHG_150ms_NO_READ_, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")
             ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, FTDI_DIV_DC6688F2SCN_Rd(CUInt(ProjectProfileTarget.eSelectWhichFrequency)), ucBuffer, Hw1)
+            If AutoResult <> eResult.PASS Then GoTo l_Close
             '-----------------------------------------------------------------------------------------
             '  Calculate Check Sum
             '-----------------------------------------------------------------------------------------
