@@ -96,7 +96,7 @@ Module VerifyDC6688F2SEN
             ' status is decoded.
             If (ArrayTemp(lIndex) <> &H0) Then
                 AutoResult = 1
-                Return
+                GoTo L0
             End If
 
             ' The low nibble of byte 2 is the lock status. For example, &H53 gives 3, which means
@@ -127,6 +127,7 @@ Module VerifyDC6688F2SEN
             If (CurrentLock = &H3) Then
                 Hw_SettingsB(25, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")
                 ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, FTDI_DIV_DC6688F2SEN_Rd(ProjectProfileTarget.eSelectWhichFrequency), ArrayTemp, Hw1)
+                If (AutoResult <> 0) Then GoTo L0
 
                 CalculateCheckSumByDevice(2, ArrayTemp, ProjectProfileTarget)
                 '=====================================================================Verify Program Memory
