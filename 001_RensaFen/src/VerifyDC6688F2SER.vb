@@ -62,6 +62,7 @@ Module VerifyDC6688F2SER
             Call SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             RT = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If RT <> 0 Then
+                CloseDevice()
                 Mesg = "Failed !!"
                 L_start = InsertTextInRTB(RTB, L_start, Mesg, Color.Red)
                 RTB.Refresh()
@@ -146,6 +147,7 @@ Module VerifyDC6688F2SER
             If DLLResult = 0 Then
                 RT = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If RT <> 0 Then
+                    CloseDevice()
                     Mesg = "Failed !!"
                     L_start = InsertTextInRTB(RTB, L_start, Mesg, Color.Red)
                     RTB.Refresh()
