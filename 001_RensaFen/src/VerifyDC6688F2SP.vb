@@ -51,6 +51,7 @@ Module VerifyDC6688F2SP
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             Device_Result = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Device_Result <> 0 Then
+                CloseDevice()
                 PrintText = "Failed !!"
                 print_index = InsertTextInRTB(RTB, print_index, PrintText, Color.Red)
                 RTB.Refresh()
@@ -91,9 +92,9 @@ Module VerifyDC6688F2SP
             ' An unknown lock value marks a failure but does not stop the data check.
             AutoResult = 1
         End If
-        ' The / operator divides as a Double and CByte rounds to the nearest value. For example,
+        ' The \ operator divides as an integer and drops the remainder. For example,
         ' 0x30 (48) gives 3.
-        dataflashlock = CByte(readbackarray(4) / 16)
+        dataflashlock = CByte(readbackarray(4) \ 16)
         PrintText = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
         print_index = InsertTextInRTB(RTB, print_index, PrintText, Color.Black)
         If dataflashlock = 0 Then
@@ -123,6 +124,7 @@ Module VerifyDC6688F2SP
             If temp_int = 0 Then
                 Device_Result = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If Device_Result <> 0 Then
+                    CloseDevice()
                     PrintText = "Failed !!"
                     print_index = InsertTextInRTB(RTB, print_index, PrintText, Color.Red)
                     RTB.Refresh()
