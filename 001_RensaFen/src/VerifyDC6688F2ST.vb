@@ -70,6 +70,7 @@ Module VerifyDC6688F2ST
                 RTBColorPointer = InsertTextInRTB(RTB, RTBColorPointer, MSG, Color.Red)
                 RTB.Refresh()
                 Public1.AutoResult = 2
+                DLL.CloseDevice()
                 Exit Sub
             End If
         Else
@@ -141,6 +142,7 @@ Module VerifyDC6688F2ST
                     RTBColorPointer = InsertTextInRTB(RTB, RTBColorPointer, MSG, Color.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    DLL.CloseDevice()
                     Exit Sub
                 End If
             Else
