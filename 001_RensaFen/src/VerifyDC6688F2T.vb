@@ -48,6 +48,7 @@ Module VerifyDC6688F2T
             SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             ErrorRun = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") ' Verify
             If ErrorRun <> 0 Then
+                CloseDevice()
                 TextMessage = "Failed !!"
                 XpointNext = InsertTextInRTB(RTB, XpointNext, TextMessage, Color.Red)
                 RTB.Refresh()
@@ -110,6 +111,7 @@ Module VerifyDC6688F2T
             If OperatError = 0 Then
                 ErrorRun = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp") ' Verify
                 If ErrorRun <> 0 Then
+                    CloseDevice()
                     TextMessage = "Failed !!"
                     XpointNext = InsertTextInRTB(RTB, XpointNext, TextMessage, Color.Red)
                     RTB.Refresh()
