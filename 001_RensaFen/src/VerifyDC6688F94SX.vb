@@ -59,6 +59,7 @@ Module VerifyDC6688F94SX
 
             SaveBuffer = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If SaveBuffer <> 0 Then
+                CloseDevice()
                 Message = "Failed !!"
                 RTB_Start = InsertTextInRTB(RTB, RTB_Start, Message, Color.Red)
                 RTB.Refresh()
@@ -106,7 +107,7 @@ Module VerifyDC6688F94SX
             AutoResult = 1
         End If
 
-        DATAFALSHCodeProtectStatus = buffer(4) / 16
+        DATAFALSHCodeProtectStatus = buffer(4) \ 16
 
         Message = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
         RTB_Start = InsertTextInRTB(RTB, RTB_Start, Message, Color.Black)
@@ -140,6 +141,7 @@ Module VerifyDC6688F94SX
 
                 SaveBuffer = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If SaveBuffer <> 0 Then
+                    CloseDevice()
                     Message = "Failed !!"
                     RTB_Start = InsertTextInRTB(RTB, RTB_Start, Message, Color.Red)
                     RTB.Refresh()
