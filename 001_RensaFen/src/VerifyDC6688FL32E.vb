@@ -49,6 +49,7 @@ Module VerifyDC6688FL32E
 
             CT = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If CT Then
+                CloseDevice()
                 Str = "Failed !!"
                 TextLength = Public1.InsertTextInRTB(RTB, TextLength, Str, Color.Red)
                 RTB.Refresh()
@@ -106,6 +107,7 @@ Module VerifyDC6688FL32E
             If ErrCode = 0 Then
                 CT = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If CT Then
+                    CloseDevice()
                     Str = "Failed !!"
                     TextLength = Public1.InsertTextInRTB(RTB, TextLength, Str, Color.Red)
                     RTB.Refresh()
