@@ -193,7 +193,7 @@ Module VerifyDC6688FL32T
         act_endAddr = endpos
         If FlashWriteBuffer2(act_endAddr) Then
             AutoResult = 1
-            Exit Sub
+            GoTo 1
         End If
         FLS_Status = FlashWriteBuffer2(2) 'Read Flash Status
 
@@ -222,6 +222,9 @@ Module VerifyDC6688FL32T
 
             Hw_SettingsB(25, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")
             ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, 77, FlashWriteBuffer2, Hw1) 'send "_send_image" command
+            If (AutoResult) Then
+                GoTo 1
+            End If
             CalculateCheckSumByDevice(2, FlashWriteBuffer2, ProjectProfileTarget)
             rtn1 = DC_Verify(ProjectProfileTarget.eFlashSize.eProgSize + ProjectProfileTarget.eFlashSize.eDataSize, "write.tmp", "read.tmp", 0, CalBufferSize(ProjectProfileTarget.eFlashSize.eProgSize, 2) - 1, 1)
             rtn2 = DC_Verify(ProjectProfileTarget.eFlashSize.eProgSize + ProjectProfileTarget.eFlashSize.eDataSize, "write.tmp", "read.tmp", CalBufferSize(ProjectProfileTarget.eFlashSize.eProgSize, 2), (ProjectProfileTarget.eFile.eLastBufferProgramIndex + ProjectProfileTarget.eFile.eLastBufferDataIndex - 1), 1)
