@@ -35,6 +35,7 @@ Module VerifyDC6688FL32TH
             Call SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             Res = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             If Res <> 0 Then
+                CloseDevice()
                 Response = "Failed !!"
                 InsertMode = InsertTextInRTB(RTB, InsertMode, Response, System.Drawing.Color.Red)
                 RTB.Refresh()
@@ -94,6 +95,7 @@ Module VerifyDC6688FL32TH
                 If t = 0 Then
                     Res = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                     If Res <> 0 Then
+                        CloseDevice()
                         Response = "Failed !!"
                         InsertMode = InsertTextInRTB(RTB, InsertMode, Response, System.Drawing.Color.Red)
                         RTB.Refresh()
