@@ -49,6 +49,7 @@ Module VerifyDC6688FL96P
                 counter = InsertTextInRTB(RTB, counter, msg, Color.Red)
                 RTB.Refresh()
                 AutoResult = 2
+                DLL.CloseDevice()
                 Exit Sub
             End If
         Else
@@ -115,6 +116,7 @@ Module VerifyDC6688FL96P
                     counter = InsertTextInRTB(RTB, counter, msg, Color.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    DLL.CloseDevice()
                     Exit Sub
                 End If
             Else
