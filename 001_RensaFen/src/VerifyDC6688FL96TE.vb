@@ -59,6 +59,7 @@ Module VerifyDC6688FL96TE
             InsertStart = InsertTextInRTB(RTB, InsertStart, MSG, InsertColor.Red)
             RTB.Refresh()
             AutoResult = 2
+            CloseDevice()
             Exit Sub
         End If
 
@@ -111,6 +112,7 @@ Module VerifyDC6688FL96TE
                     InsertStart = InsertTextInRTB(RTB, InsertStart, MSG, InsertColor.Red)
                     RTB.Refresh()
                     AutoResult = 2
+                    CloseDevice()
                     Exit Sub
                 End If
                 CloseDevice()
