@@ -253,7 +253,7 @@ Module VerifyDC6688FL96U
 
         If buffer(ProductIDLen) <> 0 Then
             AutoResult = RET_FAIL
-            Exit Sub
+            GoTo PowerOff
         End If
 
         ' On this path the lock status is at offset 2. Run3 reads it from offset 4.
@@ -284,6 +284,9 @@ Module VerifyDC6688FL96U
         If FlashStatus = 51 Then
             Hw_SettingsB(25, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")
             ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, 77, buffer, Hw1)
+            If AutoResult <> RET_SUCCESS Then
+                GoTo PowerOff
+            End If
 
             CalculateCheckSumByDevice(2, buffer, ProjectProfileTarget)
             i = DC_Verify(ProjectProfileTarget.eFlashSize.eProgSize + ProjectProfileTarget.eFlashSize.eDataSize, "write.tmp", "read.tmp", _
