@@ -34,6 +34,7 @@ Module VerifyDC6688FL96X
             B1 = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             ' Any nonzero return from the board transfer counts as failure.
             If B1 Then
+                Call CloseDevice()
                 MSG = "Failed !!"
                 ii = InsertTextInRTB(RTB, ii, MSG, Color.Red)
                 RTB.Refresh()
@@ -93,6 +94,7 @@ Module VerifyDC6688FL96X
             If OpenStatus = 0 Then
                 B1 = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 If B1 Then
+                    Call CloseDevice()
                     MSG = "Failed !!"
                     ii = InsertTextInRTB(RTB, ii, MSG, Color.Red)
                     RTB.Refresh()
