@@ -94,6 +94,7 @@ Module VerifyDC6688FLB
             SaveFile("command.tmp", Public1.ProgramDirectoryPath, BufferLock)
             Result_hw = DLL.hardware_settings_usb2_DC6688FLB(&H3, Public1.MSG_ISPBoard, &H0, &H2, "write.tmp", "read.tmp")
             If Result_hw <> 0 Then
+                DLL.CloseDevice()
                 Status = "Failed !!"
                 RTB_PLen = InsertTextInRTB(RTB, RTB_PLen, Status, Color.Red)
                 RTB.Refresh()
@@ -138,7 +139,7 @@ Module VerifyDC6688FLB
 
         ' The data flash lock is taken from read(4) divided by 16 and checked against the same
         ' codes.
-        byLockDFB = read(4) / 16
+        byLockDFB = read(4) \ 16
 
         Status = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
         RTB_PLen = InsertTextInRTB(RTB, RTB_PLen, Status, Color.Black)
@@ -170,6 +171,7 @@ Module VerifyDC6688FLB
             If Open_Status = 0 Then
                 Result_hw = DLL.hardware_settings_usb2_DC6688FLB(&H5, Public1.MSG_ISPBoard, &H0, &H2, "write.tmp", "read.tmp")
                 If Result_hw <> 0 Then
+                    DLL.CloseDevice()
                     Status = "Failed !!"
                     RTB_PLen = InsertTextInRTB(RTB, RTB_PLen, Status, Color.Red)
                     RTB.Refresh()
@@ -193,6 +195,7 @@ Module VerifyDC6688FLB
 
             read_max_bytes = total_bytes
             If read(read_max_bytes) <> 0 Then  'Read failed
+                AutoResult = 1
                 Exit Sub
             End If
 
