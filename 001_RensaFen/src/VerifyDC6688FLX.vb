@@ -45,7 +45,7 @@ Module VerifyDC6688FLX
             Call SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
             i3 = CInt(hardware_settings_usb2_DC6688FLX(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp"))
             If i3 <> 0 Then
-
+                CloseDevice()
                 DataStr = "Failed !!"
                 Result1_TS = InsertTextInRTB(RTB, Result1_TS, DataStr, Color.Red)
                 RTB.Refresh()
@@ -102,6 +102,7 @@ Module VerifyDC6688FLX
             If i4 = 0 Then
                 i3 = CInt(hardware_settings_usb2_DC6688FLX(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp"))
                 If i3 <> 0 Then
+                    CloseDevice()
                     DataStr = "Failed !!"
                     Result1_TS = InsertTextInRTB(RTB, Result1_TS, DataStr, Color.Red)
                     RTB.Refresh()
