@@ -69,6 +69,7 @@ Module VerifyDC6688FSB
       CommandCalBufferLock(3)
       SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
       If hardware_settings_usb2_DC6688FSB(3, MSG_ISPBoard, 0, &H2, "write.tmp", "read.tmp") <> 0 Then
+        CloseDevice()
         temp = "Failed !!"
         StartPosition = InsertTextInRTB(RTB, StartPosition, temp, Color.Red)
         RTB.Refresh()
@@ -146,6 +147,7 @@ Module VerifyDC6688FSB
       tempErr = OpenDevice_EDP(B_Description, B_Serial, &H25)
       If (tempErr = 0) Then
         If hardware_settings_usb2_DC6688FSB(5, MSG_ISPBoard, 0, &H2, "write.tmp", "read.tmp") <> 0 Then
+          CloseDevice()
           temp = "Failed !!"
           StartPosition = InsertTextInRTB(RTB, StartPosition, temp, Color.Red)
           RTB.Refresh()
@@ -253,6 +255,7 @@ Module VerifyDC6688FSB
       CommandCalBufferLock(3)
       SaveFile("command.tmp", ProgramDirectoryPath, BufferLock)
       If hardware_settings_usb2_DC6688FSB(3, MSG_ISPBoard, 0, &H2, "write.tmp", "read.tmp") <> 0 Then
+        CloseDevice()
         temp = "Failed !!"
         StartPosition = InsertTextInRTB(RTB, StartPosition, temp, Color.Red)
         RTB.Refresh()
@@ -307,6 +310,7 @@ Module VerifyDC6688FSB
       tempErr = OpenDevice_EDP(B_Description, B_Serial, &H25)
       If (tempErr = 0) Then
         If hardware_settings_usb2_DC6688FSB(5, MSG_ISPBoard, 0, &H2, "write.tmp", "read.tmp") <> 0 Then
+          CloseDevice()
           temp = "Failed !!"
           StartPosition = InsertTextInRTB(RTB, StartPosition, temp, Color.Red)
           RTB.Refresh()
