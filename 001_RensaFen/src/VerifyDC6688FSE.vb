@@ -76,9 +76,9 @@ Module VerifyDC6688FSE
             End If
 
             Dim ReadMode_DLK As Byte
-            ' Takes the high nibble through division and rounding. For example, 0x34 / 0x10 =
-            ' 3.25, which becomes 3.
-            ReadMode_DLK = CByte(Temp_array(&H4) / &H10)
+            ' Takes the high nibble through integer division. For example, 0x34 \ 0x10 =
+            ' 3, and 0x3C \ 0x10 is also 3.
+            ReadMode_DLK = CByte(Temp_array(&H4) \ &H10)
 
             lCurPos = InsertTextInRTB(RTB, lCurPos, vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf, Color.Black)
             If ReadMode_DLK = &H0 Then
