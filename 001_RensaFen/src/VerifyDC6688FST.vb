@@ -91,8 +91,6 @@ Module VerifyDC6688FST
         '------------------------------------------------------------------------------------------------------
         sMsgData = "Checking Program Flash Memory Lock Status. . ." & vbCrLf
         lCurPos = InsertTextInRTB(RTB, lCurPos, sMsgData, Color.Black)
-        sMsgData = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ."
-        lCurPos = InsertTextInRTB(RTB, lCurPos, sMsgData, Color.Black)
         RTB.Refresh()
         '------------------------------------------------------------------------------------------------------
         Hw_SettingsB(3, ProjectProfileTarget.eMSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
@@ -120,7 +118,7 @@ Module VerifyDC6688FST
                     AutoResult = 1
                 End If
                 '------------------------------------------------------------------------------------------------------
-                reg2 = (bufferUsed(4) / 16)   'Checking Data Flash Memory Lock Byte - Granularity
+                reg2 = (bufferUsed(4) \ 16)   'Checking Data Flash Memory Lock Byte - Granularity
                 sMsgData = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sMsgData, Color.Black)
                 If reg2 = 0 Then
@@ -219,7 +217,7 @@ Module VerifyDC6688FST
         lPosition = lDataSize
         If bufferUsed(lPosition) <> 0 Then
             AutoResult = 1
-            Exit Sub
+            GoTo PowerOffExit
         Else
             '------------------------------------------------------------------------------------------------------
             reg1 = bufferUsed(2) And &HF    'Check Program Flash Memory Lock Byte - Granularity
@@ -235,7 +233,7 @@ Module VerifyDC6688FST
                 AutoResult = 1
             End If
             '------------------------------------------------------------------------------------------------------
-            reg2 = (bufferUsed(2) / 16)   'Checking Data Flash Memory Lock Byte - Granularity
+            reg2 = (bufferUsed(2) \ 16)   'Checking Data Flash Memory Lock Byte - Granularity
             sMsgData = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
             lCurPos = InsertTextInRTB(RTB, lCurPos, sMsgData, Color.Black)
             If reg2 = 0 Then
@@ -260,6 +258,7 @@ Module VerifyDC6688FST
                 ' Same readback rule as in Run3: either region at 3 allows the compare.
                 Hw_SettingsB(25, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")  '20150820
                 ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, 77, bufferUsed, Hw1)
+                If AutoResult <> 0 Then GoTo PowerOffExit
                 CalculateCheckSumByDevice(2, bufferUsed, ProjectProfileTarget)		'20170609
                 ' Same ranges as in Run3. The first block is 0..63, and the image runs from 64 to
                 ' eLastBufferProgramIndex + 63.
