@@ -68,9 +68,6 @@ Module VerifyDC6688FSX
         '------------------------- Read Info 'Program Flash Memory Lock Status -------------------------
         str = "Checking Program Flash Memory Lock Status. . ." & vbCrLf
         lCurPos = InsertTextInRTB(RTB, lCurPos, str, Color.Black)
-
-        str = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ."
-        lCurPos = InsertTextInRTB(RTB, lCurPos, str, Color.Black)
         RTB.Refresh()
         '//////////////////////////// 1.1 Read Product Information /////////////////////////////
         Hw_SettingsB(3, ProjectProfileTarget.eMSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
@@ -103,7 +100,7 @@ Module VerifyDC6688FSX
         End If
         ' The data lock is classified the same way as Lock1: 0 means no readback, 3 means normal,
         ' and any other value sets AutoResult to 1.
-        Lock2 = CByte(TmpByte(&H4) / 16) ',Lock2: 11b:for Normal Status, 00b,01b,10b:for Error Status
+        Lock2 = CByte(TmpByte(&H4) \ 16) ',Lock2: 11b:for Normal Status, 00b,01b,10b:for Error Status
         str = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
         lCurPos = InsertTextInRTB(RTB, lCurPos, str, Color.Black)
         If Lock2 = 0 Then
@@ -200,10 +197,10 @@ Module VerifyDC6688FSX
         If AutoResult <> 0 Then GoTo PowerOffExit
         dataBufferSize = FileLen("read.tmp")
         TmpByte = ReadBinaryToBuffer(ProjectProfileTarget.eFile.eFillNotUsedByteProgram, dataBufferSize, Hw1.DesFile)
-        ' This exit skips PowerOffExit, so power and channel are left as they are.
+        ' This exit goes through PowerOffExit, so the chip is powered off and channel 0 is selected.
         If TmpByte(dataBufferSize) <> 0 Then
             AutoResult = 1
-            Exit Sub
+            GoTo PowerOffExit
         End If
 
         '///////////////////////////////////////////////////////////////////////////////////////
@@ -219,7 +216,7 @@ Module VerifyDC6688FSX
             lCurPos = InsertTextInRTB(RTB, lCurPos, str, Color.Red)
             AutoResult = 1
         End If
-        Lock2 = CByte(TmpByte(2) / 16) ',Lock2: 11b:for Normal Status, 00b,01b,10b:for Error Status
+        Lock2 = CByte(TmpByte(2) \ 16) ',Lock2: 11b:for Normal Status, 00b,01b,10b:for Error Status
         str = vbCrLf & vbCrLf & "Checking Data Flash Memory Lock Status. . ." & vbCrLf
         lCurPos = InsertTextInRTB(RTB, lCurPos, str, Color.Black)
         If Lock2 = 0 Then
@@ -244,6 +241,7 @@ Module VerifyDC6688FSX
         If (Lock1 = 3) Or (Lock2 = 3) Then
             Hw_SettingsB(25, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")
             ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, FTDI_DIV_DC6688FSX_Rd(ProjectProfileTarget.eSelectWhichFrequency), TmpByte, Hw1)
+            If AutoResult <> 0 Then GoTo PowerOffExit
 
 
             '------------------------- Program Flash Memory Verify -------------------------
