@@ -154,9 +154,9 @@ Public Class Form1
     Private Sub RstDeviceCombo()
         Dim TempResult As Integer
 
+        SelectDeviceCombo_Event = False
         SelectDeviceCombo.Items.Clear()
         NowSelectWhichDevice = ""
-        SelectDeviceCombo_Event = False
 
         If NowSelectWhichFamily = "" Then
             NowSelectWhichDevice = ""
@@ -238,10 +238,8 @@ Public Class Form1
 
     'Re-Setting the PartNo Combo
     Private Sub RstPartNoCombo()
-        SelectPartNoCombo.Items.Clear()
-
-
         SelectPartNoCombo_Event = False
+        SelectPartNoCombo.Items.Clear()
 
         NowSelectWhichPartNo2 = ""
 
