@@ -237,6 +237,8 @@ Module Part_No
                         PartNo_6688FL64X(Combo)
                     Case "DC6688FLB"
                         PartNo_6688FLB(Combo)
+                    Case "DC6688F05S"
+                        PartNo_6688F05S(Combo)
 
                 End Select
             Case "DC6088"
