@@ -45,7 +45,12 @@ Public Module Ui
             If f.Visible AndAlso f.Modal AndAlso f.GetType().Assembly Is GetType(Form).Assembly Then
                 Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 If text IsNot Nothing Then Messages.Add(CStr(text.GetValue(f)))
-                f.DialogResult = Answer
+                ' A file or folder dialog comes back OK only through its own button, as a user's pick.
+                If Answer = DialogResult.OK AndAlso f.AcceptButton IsNot Nothing AndAlso text Is Nothing Then
+                    f.BeginInvoke(New Action(AddressOf CType(f.AcceptButton, Button).PerformClick))
+                Else
+                    f.DialogResult = Answer
+                End If
             End If
         Next
     End Sub
