@@ -79,6 +79,8 @@ Public Class Form1Tests
                    Assert.Equal("DC6688F2SCN/F2SCNP", f.SelectPartNoCombo.Text)
                    Assert.False(f.SelectPartNoCombo.Enabled)
                    Assert.Contains(Module1.sMark_1, f.LblRemark2.Text)
+                   Pick(f.SelectDeviceCombo, "DC6688F05S")
+                   Assert.Equal({"DC6688F05S/SN/SP"}, Entries(f.SelectPartNoCombo))
 
                    ' A new family clears the levels below.
                    Pick(f.SelectFamilyCombo, "DC6288")

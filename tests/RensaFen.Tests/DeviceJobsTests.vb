@@ -258,6 +258,26 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub VerifyOfAChipLockedAgainstReadbackFails()
+        Dim prog = Program("prog.bin", 4096, 1)
+        Dim log = "", status = ""
+        WithWindow(Sub(f)
+                       Pick(f.SelectFamilyCombo, "DC6088")
+                       Pick(f.SelectDeviceCombo, "DC6088F5")
+                       Pick(f.SelectPartNoCombo, "DC6088F5 (32KB)")
+                       Pick(f.SelectSLBoardCombo, Edp)
+                       Browse(f, f.ProgBrowseButton, prog)
+                       f.ProgLockCheckBox.Checked = True
+                       f.ConfigButton.PerformClick()
+                       f.VerifyButton.PerformClick()
+                       log = f.AutoRichTextBox1.Text
+                       status = f.StatusLabel.Text
+                   End Sub)
+        Assert.Contains("No Readback Access" & vbLf & vbLf & "Verifying. . .Failed !!", log.Replace(vbCr, ""))
+        Assert.Equal("Error!", status)
+    End Sub
+
+    <Fact>
     Public Sub EraseBlanksTheChipAndVerifyThenReportsTheMismatch()
         Dim prog = Program("prog.bin", 4096, 1)
         Dim erased = "", erasedStatus = "", verified = "", verifiedStatus = ""

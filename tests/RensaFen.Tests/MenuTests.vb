@@ -163,6 +163,10 @@ Public Class MenuTests
         Assert.Equal("DC6688F16SE/SET", project(Array.IndexOf(project, "Part No:") + 1))
 
         Dim dcx = Path.Combine(folder, "Demo.dcx")
+        ' The same project as an older build, 7.0.10, saved it.
+        Dim older = Path.Combine(folder, "Older.dcx")
+        Dim saved = Array.IndexOf(project, "SLP Version:") + 1
+        File.WriteAllLines(older, project.Select(Function(l, i) If(i = saved, "7.0.10", l)), Text.Encoding.Unicode)
         InWindow(Sub(f)
                      Assert.Empty(ImportList(f))
                      Assert.Equal("-Please Select-", f.SelectFamilyCombo.Text)
@@ -171,6 +175,11 @@ Public Class MenuTests
                      Assert.Equal({dcx}, ImportList(f))
 
                      Pick(f.SelectFamilyCombo, "DC6288")
+                     ' Cancelled, the open dialog loads nothing.
+                     Ui.Answer = DialogResult.Cancel
+                     f.LoadMenuItem.PerformClick()
+                     Ui.Answer = DialogResult.OK
+                     Assert.Equal("DC6288", f.SelectFamilyCombo.Text)
                      f.LoadButton.DropDownItems(2).PerformClick()
                      Application.DoEvents()
                      Assert.Equal(Chosen(src), Choices(f))
@@ -178,6 +187,11 @@ Public Class MenuTests
 
                      File.Delete(dcx)
                      f.LoadButton.DropDownItems(2).PerformClick()
+                     Assert.Equal({" Project File not found !! "}, Messages)
+
+                     Pick(f.SelectFamilyCombo, "DC6288")
+                     Import(f, older)
+                     Assert.Equal(Chosen(src), Choices(f))
                      Assert.Equal({" Project File not found !! "}, Messages)
                  End Sub)
     End Sub
@@ -427,6 +441,9 @@ Public Class MenuTests
         File.WriteAllText(eeprom, "/S:0200")
         Dim setting = Path.Combine(NewFolder("ft"), "boards.txt")
         File.WriteAllLines(setting, {"Description:DC6688SLP-USB", "Serial:", "DC190601", "DC150601", "", "Description:DC6688EDP-USB", "Serial:", "DC190601", "", "END"})
+        ' A line of twelve boards.
+        Dim twelve = Path.Combine(NewFolder("ft"), "line.txt")
+        File.WriteAllLines(twelve, Enumerable.Range(1, 12).SelectMany(Function(i) {"Description:Board" & i, "Serial:", "DC19060" & i, ""}).Concat({"END"}))
         Dim seen As New List(Of String)
         Try
             InWindow(Sub(f)
@@ -440,13 +457,17 @@ Public Class MenuTests
                                                         seen.Add(String.Join("|", Entries(d.SerialCombo)))
                                                         d.TestButton.PerformClick()
                                                         seen.Add(d.FtRichTextBox1.Text.Replace(vbCr, ""))
+                                                        Choose(d.OpenFileDialog1, twelve)
+                                                        d.SettingButton.PerformClick()
+                                                        seen.Add(String.Join("|", Entries(d.DescriptionCombo)))
                                                     End Sub)
                          f.SLP_USB_FT.PerformClick()
                      End Sub, develop:=True)
         Finally
             File.Delete(eeprom)
         End Try
-        Assert.Equal({"DC6688SLP-USB|DC6688EDP-USB", "DC190601|DC150601: DC190601", "DC190601", "0) Open Board. . .Done !!" & vbLf & "1) USB Sub-ID. . .0200 Done !!" & vbLf}, seen)
+        Assert.Equal({"DC6688SLP-USB|DC6688EDP-USB", "DC190601|DC150601: DC190601", "DC190601", "0) Open Board. . .Done !!" & vbLf & "1) USB Sub-ID. . .0200 Done !!" & vbLf,
+                      String.Join("|", Enumerable.Range(1, 12).Select(Function(i) "Board" & i))}, seen)
         Assert.Empty(Messages)
     End Sub
 
