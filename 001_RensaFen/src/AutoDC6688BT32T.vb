@@ -1096,9 +1096,8 @@ L0:
             .OverwritePrompt = False
             .RestoreDirectory = False
             .FileName = "Output1"
-            Dim DlgResult As DialogResult = .ShowDialog()
             ' A cancelled dialog or an empty FileName takes the delete branch.
-            If DlgResult = DialogResult.OK And .FileName <> "" Then
+            If .ShowDialog() = DialogResult.OK AndAlso .FileName <> "" Then
                 ' The file is renamed to the chosen name inside the program folder, copied to the
                 ' chosen folder, then removed locally. Any error jumps to L0, which ends the Sub
                 ' without a message.

@@ -714,9 +714,7 @@ Public Sub OutFile_DC6688FSB(ByVal VOLT_TB As TextBox, ByVal PLK_CKB As CheckBox
     Save_DB.OverwritePrompt = False
     Save_DB.RestoreDirectory = False
     Save_DB.FileName = "Output1"
-    Dim DlgRes As System.Windows.Forms.DialogResult = Save_DB.ShowDialog()
-
-    If DlgRes = System.Windows.Forms.DialogResult.OK And Save_DB.FileName <> "" Then
+    If Save_DB.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso Save_DB.FileName <> "" Then
         'Rename To User Define the FileName
         Dim sPath As String
         sPath = My.Application.Info.DirectoryPath

@@ -476,8 +476,7 @@ L1:
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Dim SaveRes As DialogResult = Save_DB.ShowDialog()
-        If SaveRes = DialogResult.OK And Save_DB.FileName <> "" Then
+        If Save_DB.ShowDialog() = DialogResult.OK AndAlso Save_DB.FileName <> "" Then
             Dim Path As String = My.Application.Info.DirectoryPath
             ' The file is looked for under the application directory, so this relies on SaveFile
             ' having written write2.tmp there.

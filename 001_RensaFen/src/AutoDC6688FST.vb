@@ -1136,9 +1136,7 @@ L1:
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1"
-        Dim DlgResult As DialogResult = Save_DB.ShowDialog()
-
-        If DlgResult = DialogResult.OK And Save_DB.FileName <> "" Then
+        If Save_DB.ShowDialog() = DialogResult.OK AndAlso Save_DB.FileName <> "" Then
 
             BaseFilePath = My.Application.Info.DirectoryPath
 
