@@ -37,7 +37,6 @@ Module AutoDC6688F2SER
                 AutolCurPos = Display_Retry(AutolCurPos, RTB, TSL, TSPB, 3 - RetryConter)
 
                 'Step 4 is to read ID value.
-                '1.51 modify for issue RLINK-55 (Implement new fearture to auto ISP Tool)
                 AutolCurPos = Run2_DC6688F2SER_P4(AutolCurPos, RTB)
                 'Step 4 ended.
 
@@ -58,7 +57,6 @@ Module AutoDC6688F2SER
                         'Step 2 ended.
 
                         'Step 3 is to Program ID, Qty value.
-                        '1.51 modify for issue RLINK-55 (Implement new fearture to auto ISP Tool)
                         If AutoResult = 0 And ProgIC = True Then
                             ' Step 3 runs only when step 2 left AutoResult at 0 and ProgIC is set.
                             Call Run2_DC6688F2SER_P3(AutolCurPos, RTB, item)
@@ -305,7 +303,6 @@ Error_Handler:
         '1.42 added utilize nodule to control hrd_settings_usb_02 in 1M from xilinx.
         If status = ISP_SUCCESS Then
             bOpened = True
-            '1.51 modify for issue RLINK-55 (Implement new fearture to auto ISP Tool)
             result = hardware_settings_usb_02(item, "", iTimeout, 0, "write.tmp", "read.tmp", 0)
             '1.52 read value from file no other use, need magic to active power board.
             If result <> ISP_SUCCESS Then
