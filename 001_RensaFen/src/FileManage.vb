@@ -327,22 +327,22 @@ errorhandler:
         Const PicWidth As Integer = 25
         Dim x As New TextBox
         Dim a As Graphics = x.CreateGraphics
-        Dim ForeColor As Double
-        Dim BackColor As Double
+        Dim TextWidth As Double
+        Dim SpaceWidth As Double
         Dim numSpaces As Integer
         Dim RemainingSpace As Double
 
         x.Text = txt
         x.Width = Combo.Width
-        ' ForeColor holds the measured width of txt, and BackColor holds the extra width that one
-        ' leading space adds.
-        ForeColor = a.MeasureString(x.Text, x.Font, x.Width, StringFormat.GenericTypographic).Width
-        RemainingSpace = Combo.Width - PicWidth - ForeColor
+        ' TextWidth is the measured width of txt, and SpaceWidth the extra width that one leading
+        ' space adds.
+        TextWidth = a.MeasureString(x.Text, x.Font, x.Width, StringFormat.GenericTypographic).Width
+        RemainingSpace = Combo.Width - PicWidth - TextWidth
         x.Text = " " & txt
-        BackColor = a.MeasureString(x.Text, x.Font, x.Width, StringFormat.GenericTypographic).Width - ForeColor
+        SpaceWidth = a.MeasureString(x.Text, x.Font, x.Width, StringFormat.GenericTypographic).Width - TextWidth
         ' Example: combo 200, text 75, space 5 gives (200 - 25 - 75) / 5 = 20 spaces, or 10 when
         ' centered.
-        numSpaces = CInt(RemainingSpace / BackColor)
+        numSpaces = CInt(RemainingSpace / SpaceWidth)
         ' Other alignment values add no item.
         Select Case Alignment
             Case ContentAlignment.MiddleCenter
