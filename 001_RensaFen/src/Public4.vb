@@ -1895,7 +1895,6 @@ Finish:
         Dim sMax As String
         Dim sTmp As String
         Dim iIntVer As Integer
-        Dim iMaxVer As Integer = 0
         sMax = ""
         sPath = ""
         KeyHandle = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Evririx", True) 'SOftwareSLP
@@ -1907,10 +1906,9 @@ Finish:
                 ' not numeric throws InvalidCastException.
                 sTmp = sSubKey(1).Replace(".", "")
                 iIntVer = sTmp
-                ' A version made only of zeros never beats the starting 0, so it is never chosen.
-                If iIntVer > 0 AndAlso (sMax = "" OrElse CompareVer(sSubKey(1), sMax) > 0) Then
+                ' A version made only of zeros is never chosen.
+                If iIntVer > 0 AndAlso (sMax = "" OrElse New Version(sSubKey(1)) > New Version(sMax)) Then
                     sMax = sSubKey(1)
-                    iMaxVer = iIntVer
                 End If
             End If
         Next
@@ -1924,19 +1922,6 @@ Finish:
         End If
         KeyHandle.Close()
         Return True
-    End Function
-
-    Private Function CompareVer(ByVal sA As String, ByVal sB As String) As Integer
-        Dim aA() As String = sA.Split(".")
-        Dim aB() As String = sB.Split(".")
-        For i As Integer = 0 To Math.Max(aA.Length, aB.Length) - 1
-            Dim iA As Integer = If(i < aA.Length, CInt(aA(i)), 0)
-            Dim iB As Integer = If(i < aB.Length, CInt(aB(i)), 0)
-            If iA <> iB Then
-                Return iA.CompareTo(iB)
-            End If
-        Next
-        Return 0
     End Function
 
     Public Function GetProductVersion(ByVal sFile As String) As String
