@@ -584,11 +584,7 @@ Module AutoDC6388FL32
         Exit Sub
 L0:
         DisplayErrMessage(ShowMsgMode, "Output File Save Fail!", sFile_SYS, ErrLineNo, 0, Nothing)
-        If System.IO.File.Exists(My.Application.Info.DirectoryPath & "\write2.tmp") Then
-            FileManage.DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
-        ElseIf Save_DB.FileName <> "" Then
-            FileManage.DeleteFile(My.Application.Info.DirectoryPath & "\" & System.IO.Path.GetFileName(Save_DB.FileName))
-        End If
+        FileManage.DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
 
 
     End Sub

@@ -862,8 +862,9 @@ L0:
         Else            '當取消時, 則刪除暫存的write2.tmp檔
             DeleteFile(My.Application.Info.DirectoryPath & "\" & "write2.tmp")
         End If
+        Exit Sub
 L0:
-        If Err.Number <> 0 Then MsgBox(Err.Description, MsgBoxStyle.Exclamation, Save_DB.Title)
+        DisplayErrMessage(ShowMsgMode, "Output File Fail! " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
 

@@ -790,7 +790,7 @@ L0:
         Exit Sub
 
 L0:
-        MsgBox(Err.Description, MsgBoxStyle.Exclamation, Save_DB.Title)
+        DisplayErrMessage(ShowMsgMode, "Output File Fail! " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
         DeleteFile(My.Application.Info.DirectoryPath + "\write2.tmp")
     End Sub
 

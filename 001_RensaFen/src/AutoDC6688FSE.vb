@@ -488,7 +488,7 @@ L1:
         End If
         Exit Sub
 ErrHand:
-        MsgBox(Err.Description)
+        DisplayErrMessage(ShowMsgMode, "Output File Fail! " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
 
     End Sub
 
