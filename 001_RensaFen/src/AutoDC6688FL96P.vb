@@ -567,15 +567,15 @@ Module AutoDC6688FL96P
     Public Sub OutFile_DC6688FL96P(ByVal VOLT_TB As System.Windows.Forms.TextBox, ByVal PLK_CKB As System.Windows.Forms.CheckBox, ByVal DEV_CBB As System.Windows.Forms.ComboBox, ByVal QTY_TB As System.Windows.Forms.TextBox, ByVal MSK_TB As System.Windows.Forms.TextBox, ByVal ID_CKB As System.Windows.Forms.CheckBox, ByVal QTY_CKB As System.Windows.Forms.CheckBox, ByVal BUZ_CKB As System.Windows.Forms.CheckBox, ByVal Save_DB As System.Windows.Forms.SaveFileDialog)
         Dim lCurPos As Long
         lCurPos = 0
-        ReloadFile2_DC6688FL96P() 'MCU File and HEX File
+        If ReloadFile2_DC6688FL96P() <> 0 Then Exit Sub 'MCU File and HEX File
         ClrSLInfoB(BufferWholeBodyTx, 0, 1024, &HFF)
-        Run2_DC6688FL96P_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB)
+        If Run2_DC6688FL96P_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB) = False Then Exit Sub
         ' This overrides the quantity fields that P1 wrote. The exported file always has byte 97 =
         ' &H80, no quantity, and a refreshed second copy of bytes 128..255.
         LoadProgQty2()
         SaveFile("write2.tmp", ProgramDirectoryPath, BufferWholeBodyTx)
-        ' Errors from here on jump silently to L0. The reload and image build above are not
-        ' covered.
+        ' Errors from here on jump to L0, which shows a message. A failed reload or image build
+        ' above has already ended the export.
         On Error GoTo L0
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
@@ -583,7 +583,7 @@ Module AutoDC6688FL96P
         Save_DB.RestoreDirectory = False
 
         Save_DB.FileName = "Output1"
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         If Save_DB.FileName <> "" Then
             Dim TmpString As String
             TmpString = My.Application.Info.DirectoryPath
@@ -595,7 +595,9 @@ Module AutoDC6688FL96P
         Else
             DeleteFile(My.Application.Info.DirectoryPath & "\write2.tmp")
         End If
+        Exit Sub
 L0:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail! " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
 
     Public Sub UPdateCustomerInfo_DC6688FL96P()

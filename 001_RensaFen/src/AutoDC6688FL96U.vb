@@ -1087,31 +1087,30 @@ L0:     PowerOffOnIC(RTB, lCurPos, 0, 7, ProjectProfileController)          ' Po
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining Or System.Runtime.CompilerServices.MethodImplOptions.NoOptimization)>
     Public Sub OutFile_DC6688FL96U(ByVal VOLT_TB As TextBox, ByVal PLK_CKB As CheckBox, ByVal DEV_CBB As ComboBox, ByVal QTY_TB As TextBox, ByVal MSK_TB As TextBox,
                                ByVal ID_CKB As CheckBox, ByVal QTY_CKB As CheckBox, ByVal BUZ_CKB As CheckBox, ByVal Save_DB As SaveFileDialog, ByVal TMPCO_TB As TextBox)
-        Dim tempResult As Integer
         Dim lCurPos As Long = 0
-        tempResult = ReloadFile2_DC6688FL96U(ProjectProfileTarget) ' Reload File
+        If ReloadFile2_DC6688FL96U(ProjectProfileTarget) <> 0 Then Exit Sub ' Reload File
 
         '---------before programming IC-------------------------------------------------
         ClrSLInfoB(ProjectProfileTarget.eFile.eBufferWholeBodyTx, 0, 1024, 255)
-        Run2_DC6688FL96U_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget)
+        If Run2_DC6688FL96U_P1(VOLT_TB, PLK_CKB, DEV_CBB, QTY_TB, MSK_TB, ID_CKB, QTY_CKB, BUZ_CKB, TMPCO_TB, ProjectProfileTarget) = False Then Exit Sub
         ' Runs after P1, so its quantity bytes replace whatever LoadProgQty wrote.
         LoadProgQty2(ProjectProfileTarget.eFile.eBufferWholeBodyTx)
         SaveFile("write2.tmp", ProgramDirectoryPath, ProjectProfileTarget.eFile.eBufferWholeBodyTx)
         '----------------------------------------------------------------------------------------
-        On Error GoTo DoNothing
+        On Error GoTo OutputFail
         '-----------------------------------------------------------------------------------------------------
         Save_DB.Filter = "Binary File (*.bin)|*.bin"
         Save_DB.Title = "Output File As"
         Save_DB.OverwritePrompt = False
         Save_DB.RestoreDirectory = False
         Save_DB.FileName = "Output1" ' default file name
-        Save_DB.ShowDialog()
+        If Save_DB.ShowDialog() <> DialogResult.OK Then Save_DB.FileName = ""
         ' The file is renamed in the application directory, copied to the chosen folder, and the
         ' renamed local copy is removed.
         If Save_DB.FileName <> "" Then
             Dim sDir As String = My.Application.Info.DirectoryPath
             ' Rename raises if a file with that name already exists in the application directory.
-            ' The handler then ends the sub with no message, leaving write2.tmp in place.
+            ' The handler then shows a message, leaving write2.tmp in place.
             Rename(sDir & "\write2.tmp", sDir & "\" & System.IO.Path.GetFileName(Save_DB.FileName))
             FileManage.FileCopy_Renamed(sDir & "\" & System.IO.Path.GetFileName(Save_DB.FileName), FileManage.GetFilepath(Save_DB.FileName))
             FileManage.DeleteFile(sDir & "\" & System.IO.Path.GetFileName(Save_DB.FileName))
@@ -1120,7 +1119,8 @@ L0:     PowerOffOnIC(RTB, lCurPos, 0, 7, ProjectProfileController)          ' Po
         End If
         '----------------------------------------------------------------------------------
         Exit Sub
-DoNothing:
+OutputFail:
+        DisplayErrMessage(ShowMsgMode, "Output File Fail! " & Err.Description, sFile_SYS, ErrLineNo, 0, Nothing)
     End Sub
     ''' <summary>
     ''' Refreshes the model, version, checksum and, with TrimOE_Enable set, trim text as four-digit

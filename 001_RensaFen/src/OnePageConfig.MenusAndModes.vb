@@ -514,14 +514,13 @@ ErrHand:
     ''' <summary>
     ''' No browse routine exists for the custom info file, so the dialog is used as
     ''' OpenFile1ClickProcess1 uses it for the program file: the name it holds afterwards is
-    ''' loaded, and an empty name loads nothing.
+    ''' loaded, and a cancelled dialog or an empty name loads nothing.
     ''' </summary>
     Private Sub CustBrowseButton_Click(sender As Object, e As EventArgs) Handles CustBrowseButton.Click
         OpenFileDialog1.Filter = "Intel hex file (*.hex)|*.hex|Binary File (*.bin)|*.bin"
         OpenFileDialog1.CheckFileExists = True
         OpenFileDialog1.RestoreDirectory = False
-        OpenFileDialog1.ShowDialog()
-        If OpenFileDialog1.FileName <> "" Then
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK AndAlso OpenFileDialog1.FileName <> "" Then
             Call TakeCustFile(OpenFileDialog1.FileName)
         End If
     End Sub

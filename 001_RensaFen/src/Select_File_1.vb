@@ -633,7 +633,7 @@ Module Select_File_1
         ' With RestoreDirectory False, the dialog may change the process current directory. Later
         ' relative paths then resolve against the folder the user picked.
         CommonDialog.RestoreDirectory = False
-        CommonDialog.ShowDialog()
+        If CommonDialog.ShowDialog() <> DialogResult.OK Then Exit Sub
         FileName1 = CommonDialog.FileName
         ' The chosen name is checked with UpdateCombo True, so it also goes into the history list.
         CheckFile(Combo, CButton, Label, OButton1, OButton2, OButton3, BufferA, IndexA, FileName1, "Program", FileSize1, Launch_Wizard.NowFillNotUsedByteProgram, False, True)
