@@ -166,9 +166,7 @@ Module VerifyDC6288FT32
                             ' is looked at.
                             If ReadBuffer(lLastOffset) <> 0 Then
                                 AutoResult = 1
-                                PowerOffOnIC(RTB, lCurPos, 0, 7, ProjectProfileController)
-                                SelectProgChannel(RTB, lCurPos, 0)
-                                Exit Sub
+                                GoTo PowerOff
                             End If
                             ' Here the lock byte sits at offset 2, not at offset 4 as in Run3.
                             ReadLockByte = ReadBuffer(2)
@@ -196,7 +194,7 @@ Module VerifyDC6288FT32
                                 If ReadLockByte = 51 Then
                                     Hw_SettingsB(25, ProjectProfileTarget.eMSG_ISPBoard, 0, 4, "write.tmp", "read.tmp")
                                     ReadIC_Image1(RTB, lCurPos, ProjectProfileTarget, 77, ReadBuffer, Hw1)
-                                    If AutoResult = 0 Then
+                                    If AutoResult <> 0 Then GoTo PowerOff
                                     'entry check sum
                                     CalculateCheckSumByDevice(2, ReadBuffer, ProjectProfileTarget)
                                     'verify process
@@ -206,7 +204,6 @@ Module VerifyDC6288FT32
                                                             CalBufferSize(ProjectProfileTarget.eFlashSize.eProgSize, 2), ProjectProfileTarget.eFile.eLastBufferProgramIndex + _
                                                             ProjectProfileTarget.eFile.eLastBufferDataIndex - 1, 1)
                                     DisplayResult_DC6288FT32(RTB, lCurPos, bIsReadLockOK, eIsVerifyOK, ProjectProfileTarget)
-                                    End If
                                 Else
                                     Unclassified_DC6288FT32(RTB, lCurPos)
                                 End If
@@ -216,8 +213,8 @@ Module VerifyDC6288FT32
                 End If
             End If
         End If
-        ' Reached on every path except result 3, which leaves before this. The trailing-byte check
-        ' makes the same two calls itself before it leaves.
+        ' Reached on every path except result 3, which leaves before this.
+PowerOff:
         PowerOffOnIC(RTB, lCurPos, 0, 7, ProjectProfileController)
         SelectProgChannel(RTB, lCurPos, 0)
     End Sub
