@@ -168,6 +168,7 @@ Module AutoDC6688FL96P
 
 
             If lTmp1 <> 0 Then
+                CloseDevice()
                 sTmpStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sTmpStr, Color.Red)
                 RTB.Refresh()
@@ -256,6 +257,7 @@ Module AutoDC6688FL96P
             lTmp1 = hardware_settings_usb_02(item, "", g_Delay, 0, "write.tmp", "read.tmp", 0)
             If lTmp1 <> 0 Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
                 sTmpStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sTmpStr, Color.Red)
 
@@ -329,6 +331,7 @@ Module AutoDC6688FL96P
                     iTmp = hardware_settings_usb2_01(1, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             End Select
             If iTmp <> 0 Then
+                CloseDevice()
                 sTmpStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sTmpStr, Color.Red)
                 RTB.Refresh()
@@ -351,6 +354,7 @@ Module AutoDC6688FL96P
                     iTmp = hardware_settings_usb2_01(5, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             End Select
             If iTmp <> 0 Then
+                CloseDevice()
                 sTmpStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sTmpStr, Color.Red)
                 RTB.Refresh()
@@ -458,6 +462,7 @@ Module AutoDC6688FL96P
                         iTmp = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
                 End Select
                 If iTmp Then
+                    CloseDevice()
                     sTmpStr = "Failed !!"
                     lCurPos = InsertTextInRTB(RTB, lCurPos, sTmpStr, Color.Red)
                     RTB.Refresh()
@@ -517,6 +522,7 @@ Module AutoDC6688FL96P
                     iTmp = hardware_settings_usb2_01(3, MSG_ISPBoard, 0, 2, "write.tmp", "read.tmp")
             End Select
             If iTmp Then
+                CloseDevice()
                 sTmpStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, sTmpStr, Color.Red)
                 RTB.Refresh()

@@ -256,6 +256,7 @@ L3:     AutoResult = 102
             ErrThis = hardware_settings_usb_02(7, "", 0, 0, "write.tmp", "read.tmp", 0) '  myTimeout BufferDataSize
 
             If ErrThis <> 0 Then
+                CloseDevice()
                 tempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tempStr, Color.Red)
                 RTB.Refresh()
@@ -560,6 +561,7 @@ L0:
             DllResult = hardware_settings_usb_02(item, "", Timeout, 0, B_Description + "write.tmp", B_Description + "read.tmp", 0) '  myTimeout BufferDataSize
             If DllResult <> 0 Then
                 ResetXilinx(20, 1300)
+                CloseDevice()
                 tempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tempStr, Color.Red)
                 RTB.Refresh()
@@ -888,6 +890,7 @@ L1:     AutoResult = 27
         If DllResult = 0 Then
             ErrThis = hardware_settings_usb3_01(27, ProjectProfileController.eMSG_ISPBoard, 0, 3, "write.tmp", "read.tmp")
             If ErrThis <> 0 Then
+                CloseDevice()
                 tempStr = "Failed !!"
                 lCurPos = InsertTextInRTB(RTB, lCurPos, tempStr, Color.Red)
                 RTB.Refresh()

@@ -195,10 +195,9 @@ Module Launch_Wizard
         OscFrequency_Confirm2()
         SelectedFileNameProgram = NowSelectedFileNameProgram
         FillNotUsedByteProgramOld = NowFillNotUsedByteProgram
-        ' Removes as many leading characters as GetFilepath(UI_Mode(1)) has. For example, an
-        ' 8-character path "C:\Proj\" turns "C:\Proj\d.hex" into "d.hex". This assumes the data
-        ' file lies under that path.
-        If NowSelectedFileNameData <> "" Then SelectedFileNameData = NowSelectedFileNameData.Remove(0, GetFilepath(UI_Mode(1)).Length) Else SelectedFileNameData = NowSelectedFileNameData
+        ' A data file under the project's folder, GetFilepath(UI_Mode(1)), is kept by the rest of its
+        ' path: "C:\Proj\" turns "C:\Proj\d.hex" into "d.hex". One elsewhere keeps its full path.
+        If NowSelectedFileNameData <> "" AndAlso NowSelectedFileNameData.StartsWith(GetFilepath(UI_Mode(1)), StringComparison.OrdinalIgnoreCase) Then SelectedFileNameData = NowSelectedFileNameData.Remove(0, GetFilepath(UI_Mode(1)).Length) Else SelectedFileNameData = NowSelectedFileNameData
         FillNotUsedByteDataOld = NowFillNotUsedByteData
 
         ' Runs after SelectedFileNameData and the fill byte are set above.

@@ -28,10 +28,9 @@ Module LoadCusInfo
         Public1.CustVersion = Launch_Wizard.NowCustVersion
     End Sub
     Public Sub LoadCusInfo_Confirm3()
-        If Launch_Wizard.NowSelectedFileNameCustom <> "" Then
-            ' This assumes the stored name starts with the directory returned by GetFilepath,
-            ' whose length is cut from the front. A name shorter than that path makes Remove
-            ' throw. An empty name is copied unchanged.
+        If Launch_Wizard.NowSelectedFileNameCustom <> "" AndAlso Launch_Wizard.NowSelectedFileNameCustom.StartsWith(FileManage.GetFilepath(Public1.UI_Mode(1)), StringComparison.OrdinalIgnoreCase) Then
+            ' A name under the directory returned by GetFilepath loses that directory from its
+            ' front. A name elsewhere, or an empty one, is copied unchanged.
             Public1.SelectedFileNameCustom = Launch_Wizard.NowSelectedFileNameCustom.Remove(0, FileManage.GetFilepath(Public1.UI_Mode(1)).Length)
         Else
             Public1.SelectedFileNameCustom = Launch_Wizard.NowSelectedFileNameCustom

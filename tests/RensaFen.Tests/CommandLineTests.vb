@@ -407,7 +407,14 @@ Public Class CommandLineTests
 
     <Fact>
     Public Sub EmtSavesTheChoicesMadeAndEndsWith0()
-        Dim dcx = Path.Combine(NewFolder(), "ide.dcx")
+        ' The data and customer files lie outside the project's folder, in a shorter path.
+        Dim outside = NewFolder()
+        Dim dcx = Path.Combine(outside, "proj", "ide.dcx")
+        IO.Directory.CreateDirectory(Path.GetDirectoryName(dcx))
+        Dim data = Path.Combine(outside, "data.bin")
+        File.WriteAllBytes(data, Enumerable.Repeat(CByte(9), 500).ToArray())
+        Dim cust = Path.Combine(outside, "cust.bin")
+        File.WriteAllBytes(cust, {&H12, &H34, &H56, &H78, 0, 0, &HA5, &H5A})
         Dim title = ""
         Dim code = InMode({"/EMT", dcx}, "",
                           Sub(f)
@@ -417,6 +424,10 @@ Public Class CommandLineTests
                               Pick(f.SelectPartNoCombo, "DC6688FL32TT")
                               Pick(f.SelectSLBoardCombo, "DCT-SLP Rev3.3")
                               Pick(f.SelectProgSizeCombo, "16")
+                              f.OpenFileDialog1.FileName = data
+                              f.DataBrowseButton.PerformClick()
+                              f.OpenFileDialog1.FileName = cust
+                              f.CustBrowseButton.PerformClick()
                               ' The big button a user clicks is "OK" here.
                               CType(f.GetChildAtPoint(f.ConfigButton.Location + New Drawing.Size(5, 5), GetChildAtPointSkip.Invisible), Button).PerformClick()
                           End Sub)
@@ -424,9 +435,13 @@ Public Class CommandLineTests
         Assert.Equal("Programming Settings", title)
         Assert.Equal(0, code)
         Dim saved = File.ReadAllLines(dcx)
-        For Each pair In {({"Part No:", "DC6688FL32TT"}), ({"ISP Board:", "DCT-SLP Rev3.3"}), ({"Program Flash Size:", "16"})}
+        For Each pair In {({"Part No:", "DC6688FL32TT"}), ({"ISP Board:", "DCT-SLP Rev3.3"}), ({"Program Flash Size:", "16"}),
+                          ({"Data Flash Memory:", data}), ({"Input Customer Information:", cust})}
             Assert.Equal(pair(1), saved(Array.IndexOf(saved, pair(0)) + 1))
         Next
+        ' Both files are copied beside the project.
+        Assert.Equal(File.ReadAllBytes(data), File.ReadAllBytes(Path.Combine(outside, "proj", "data.bin")))
+        Assert.Equal(File.ReadAllBytes(cust), File.ReadAllBytes(Path.Combine(outside, "proj", "cust.bin")))
         ' The program reads it back as a project of a part it supports.
         Assert.Equal(0, RunExe("/APR:" & dcx))
     End Sub
